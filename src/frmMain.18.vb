@@ -1,0 +1,473 @@
+Imports VideoKifu.modVideoKifu
+
+Imports System.IO
+Imports System.Threading
+Imports System.ComponentModel
+Imports System.Drawing.Imaging
+
+Imports DirectShowLib
+Imports Emgu.CV
+Imports Emgu.Util
+Imports Emgu.CV.Util
+Imports Emgu.CV.Structure
+Imports Emgu.CV.CvEnum
+Imports System.Runtime.InteropServices
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Builds the .vk text and returns the path of the file written or reused, or a message
+    ''' starting with a space. Esistente is True only when an existing file with the same header is
+    ''' reused; the two early returns leave it untouched.
+    ''' </summary>
+    Private Function SaveVK(ByRef Esistente As Boolean) As String
+        Dim S, It, NomeFile, Testa As String
+        Dim L As Double
+        Dim SD As String()
+        Dim I, j As Integer
+        Dim PT As Point3D
+        Dim file2 As TextWriter
+        Dim FS As TextReader
+
+        It = "[VideoKifu by Paolo Ferri & Luca Rinaldi]" & vbCrLf
+
+        ' At least two rows are needed; positions are rows 0 to Count-2, and Count-1 is also the
+        ' tag that opens the state section.
+        If (DG < 0) Or (lstMosse.Rows.Count < 2) Then
+            Return " " & D("Error", -1) & ":" & vbCrLf & D("It is impossible to save the analysis of the game.", -1)
+        End If
+
+        ' porta avanti o indietro alla posizione corrente tutte le pedine rilevate
+        If cmd0.Enabled Then cmdMiniGoban_Click(cmd0, EventArgs.Empty)
+        If Not String.IsNullOrEmpty(VKTV.GameID) Then
+            NomeFile = NomeFileCompleto(".vk", True)
+        Else
+            Return " "
+        End If
+
+        ' versione
+        Esistente = False
+
+        It &= D("VK version: ", -1) & Versione
+        If optIT.Checked Then
+            It &= "-IT" & vbCrLf
+        Else
+            It &= "-EN" & vbCrLf
+        End If
+        ' Analisi 0 records the source name; otherwise the name derived for the .mp4.
+        If Analisi = 0 Then
+            It &= D("Video file: ", -1) & NomeSorgenteVideo & vbCrLf
+        Else
+            It &= D("Video file: ", -1) & NomeFileCompleto(".mp4", False) & vbCrLf
+        End If
+        It &= D("Tracking .: ", -1)
+        If chkDisableTracking.Checked Then
+            It &= D("Manual", -1) & vbCrLf
+        Else
+            It &= D("Automatic", -1) & vbCrLf
+        End If
+        It &= D("Spacing ..: ", -1)
+        If SpaziaturaHT Then
+            It = It & D("Computed", -1) & vbCrLf
+        Else
+            It = It & D("Projective", -1) & vbCrLf
+        End If
+        It = It & D("Positions : ", -1) & Format(lstMosse.Rows.Count - 1) & vbCrLf
+        It = It & D("Goban ....: ", -1) & Format(DG) & "×" & Format(DG) & vbCrLf
+
+        It = It & D("Colour ...: ", -1) & Format(GobanRGB.R, "000") & "-" & Format(GobanRGB.G, "000") & "-" & Format(GobanRGB.B, "000") & vbCrLf
+        ' In screenshot mode or without a capture device, focus and zoom are saved as -1 and the
+        ' resolution comes from the window rectangle.
+        If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
+            L = -1
+        Else
+            L = CaptureZ.GetCaptureProperty(CapProp.Focus)
+        End If
+        It = It & D("CamFocus .: ", -1) & Format(L) & vbCrLf
+        If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
+            L = WinRect.Right - WinRect.Left
+        Else
+            L = CaptureZ.GetCaptureProperty(CapProp.FrameWidth)
+        End If
+        It = It & D("CamResH ..: ", -1) & Format(L) & vbCrLf
+        If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
+            L = WinRect.Bottom - WinRect.Top
+        Else
+            L = CaptureZ.GetCaptureProperty(CapProp.FrameHeight)
+        End If
+        It = It & D("CamResV ..: ", -1) & Format(L) & vbCrLf
+        It = It & D("CamShiftH : ", -1) & Format(Offset.X) & vbCrLf
+        It = It & D("CamShiftV : ", -1) & Format(Offset.Y) & vbCrLf
+        It = It & D("CamSizeH .: ", -1) & Format(Ritaglio.Width) & vbCrLf
+        It = It & D("CamSizeV .: ", -1) & Format(Ritaglio.Height) & vbCrLf
+        If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
+            L = -1
+        Else
+            L = CaptureZ.GetCaptureProperty(CapProp.Zoom)
+        End If
+        It = It & D("CamZoom ..: ", -1) & Format(L) & vbCrLf
+        It = It & D("Rotation .: ", -1) & Format(cboRotazione.SelectedIndex) & vbCrLf
+        If chkUSM.Checked Then
+            It = It & D("USMFilter : ", -1) & D("Enabled", -1) & vbCrLf
+        Else
+            It = It & D("USMFilter : ", -1) & D("Disabled", -1) & vbCrLf
+        End If
+        It = It & D("USMAmount : ", -1) & Trim(txtFattore.Text) & vbCrLf
+        It = It & D("USMRadius : ", -1) & Trim(txtRaggio.Text) & vbCrLf
+        It = It & D("USMThrshld: ", -1) & Trim(txtSoglia.Text) & vbCrLf
+        ' Always written as 6, not read from the source.
+        It = It & D("VirtualFPS: ", -1) & Format(6) & vbCrLf
+        It = It & D("VKTV ID ..: ", -1) & VKTV.GameID & vbCrLf & vbCrLf
+        It = It & "[" & D("Game details", -1) & "]" & vbCrLf
+        It = It & D("White ....: ", -1) & txtBianco.Text & vbCrLf
+        It = It & D("White rank: ", -1) & cboRankBianco.Text & vbCrLf
+        It = It & D("White team: ", -1) & txtTeamBianco.Text & vbCrLf
+        It = It & D("Black ....: ", -1) & txtNero.Text & vbCrLf
+        It = It & D("Black rank: ", -1) & cboRankNero.Text & vbCrLf
+        It = It & D("Black team: ", -1) & txtTeamNero.Text & vbCrLf
+        It = It & D("Komi .....: ", -1) & cboKomi.Text & vbCrLf
+        It = It & D("Handicap .: ", -1) & cboHandicap.Text & vbCrLf
+        It = It & D("Rules ....: ", -1) & Regole.Nome & vbCrLf
+        ' The five values are joined with no separator, so their order is the format.
+        It = It & D("Details ..: ", -1) & Bool01(Regole.ConteggioTerritorio) & Bool01(Regole.SuicidioAmmesso) & Format(Regole.Ko, "00") & Bool01(Regole.HandicapInHoshi) & Bool01(Regole.IllecitoSconfitta) & vbCrLf
+        It = It & D("Main time : ", -1) & txtTempo.Text & vbCrLf
+        It = It & D("Byo-yomi .: ", -1) & txtByoyomi.Text & vbCrLf
+        It = It & D("Result ...: ", -1) & cboEsito.Text & vbCrLf
+        It = It & D("Place ....: ", -1) & txtLuogo.Text & vbCrLf
+        It = It & D("Date .....: ", -1) & txtData.Text & vbCrLf
+        It = It & D("Event ....: ", -1) & txtEvento.Text & vbCrLf
+        It = It & D("Round ....: ", -1) & txtTurno.Text & vbCrLf
+        It = It & D("Game name : ", -1) & txtTitolo.Text & vbCrLf
+
+        For I = 0 To lstMosse.Rows.Count - 2
+            It = It & SaveVKNuovoFrame(I) & vbCrLf
+        Next
+        It = It & vbCrLf & vbCrLf & vbCrLf
+
+        ' pezzi catturati
+        It = It & "[" & Format(lstMosse.Rows.Count - 1) & "]" & vbCrLf
+        It = It & D("Captured .: ", -1)
+        For Each PT In Catturate
+            It = It & Format(PT.P.X, "00") & ";" & Format(PT.P.Y, "00") & "|"
+        Next
+        ' Drops the trailing separator; with no captures the line ends at the label and is left as
+        ' is.
+        If It.EndsWith("|") Then It = Strings.Left(It, Len(It) - 1)
+        It = It & vbCrLf
+        It = It & D("Counting .: ", -1) & Format(Conteggio) & vbCrLf
+
+        ' indice fotogrammi
+        It = It & D("Frame ....: ", -1) & Format(Math.Max(OldFrame, IndiceFotogramma())) & vbCrLf
+
+        ' stato partita
+        It = It & D("Phase ....: ", -1) & Format(Fase) & vbCrLf
+        It = It & D("MoveStatus: ", -1) & StatoMosse & vbCrLf
+
+        ' tempo di Inizio analisi
+        It = It & D("TotalTime : ", -1) & Format(InizioAnalisi.ToUniversalTime.Year, "0000") & "-" & Format(InizioAnalisi.ToUniversalTime.Month, "00") & "-" &
+                    Format(InizioAnalisi.ToUniversalTime.Day, "00") & "T" & Format(InizioAnalisi.ToUniversalTime.Hour, "00") & ":" &
+                    Format(InizioAnalisi.ToUniversalTime.Minute, "00") & ":" & Format(InizioAnalisi.ToUniversalTime.Second, "00") & "Z/" &
+                    "PT" & FormattaTempo(Now.Subtract(InizioAnalisi).TotalSeconds, False, True) & vbCrLf
+
+        ' riferimento degli ultimi 4 vertici della griglia
+        S = ""
+        ' j outer, i inner: corners come out as (0,0), (DG1,0), (0,DG1), (DG1,DG1); on 19×19 DG1
+        ' is 18.
+        For j = 0 To 1
+            For i = 0 To 1
+                S = S & Format(Goban(i * (DG1), j * (DG1)).X, "0000") & ";" & Format(Goban(i * (DG1), j * (DG1)).Y, "0000") & "|"
+            Next
+        Next
+        It = It & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
+
+        ' verifica copia esistente
+        On Error GoTo 40
+
+        ' Testa runs up to and including the "[" of the "[N]" tag, N being the position count;
+        ' InStr is 1-based, so Left keeps that bracket. It covers settings, game details and every
+        ' frame block, but not captures, counting, frame, phase, time or vertices, so a file
+        ' differing only there still counts as the same game.
+        Testa = Strings.Left(It, InStr(It, "[" & Format(lstMosse.Rows.Count - 1) & "]"))
+        SD = Directory.GetFiles(Path.GetDirectoryName(NomeFileCompleto(".vk", False)), "*.vk")
+        ' Exchange sort in the shell's natural string order, so "game2.vk" comes before
+        ' "game10.vk" and the first match in that order is the one reused. An empty folder gives
+        ' UBound -1 and both loops are skipped.
+        For I = 0 To UBound(SD) - 1
+            For j = I + 1 To UBound(SD)
+                If StrCmpLogicalW(SD(I), SD(j)) = 1 Then
+                    S = SD(I)
+                    SD(I) = SD(j)
+                    SD(j) = S
+                End If
+            Next
+        Next
+        For I = 0 To UBound(SD)
+            FS = File.OpenText(SD(I))
+            S = FS.ReadToEnd
+            ' Same cut as Testa: j is the 1-based position of "[", so Left(S, j) ends with that
+            ' bracket in both strings.
+            j = InStr(S, "[" & Format(lstMosse.Rows.Count - 1) & "]")
+            If j > 0 Then
+                If Strings.Left(S, j) = Testa Then
+                    Esistente = True
+                    NomeFile = SD(I)
+                    FS.Close()
+                    Exit For
+                End If
+            End If
+            FS.Close()
+        Next
+
+        ' crea file su FS
+        If Esistente = False Then
+            file2 = File.CreateText(NomeFile)
+            file2.Write(It)
+            file2.Flush()
+            file2.Close()
+        End If
+
+        ' torna al chiamante
+        On Error GoTo 0
+        Return NomeFile
+
+        ' gestione errori
+40:     S = " " & D("Error", -1) & " " & Err.Number & ":" & vbCrLf & Err.Description & vbCrLf & vbCrLf &
+               D("It is impossible to save the analysis of the game.", -1)
+        If Not IsNothing(FS) Then FS.Dispose()
+        If Not IsNothing(file2) Then file2.Dispose()
+        If File.Exists(NomeFile) Then Kill(NomeFile)
+        On Error GoTo 0
+
+        Return S
+    End Function
+
+    Private Function SaveVKNuovoFrame(ByVal n As Integer) As String
+        Dim l, S, It As String
+        Dim SH As Boolean = False
+        Dim I, j As Integer
+
+        S = ""
+        It = "" & vbCrLf & vbCrLf & vbCrLf
+
+        ' numero e informazioni sulla mossa corrente
+        It = It & "[" & Format(n) & "]" & vbCrLf
+        It = It & D("Frame ....: ", -1) & Format(Partita.Fotogramma(n)) & vbCrLf
+        It = It & D("Move .....: ", -1) & Format(NumeroMossa(n), "000") & ":" & XY2Go(Partita.Mossa(n).X, Partita.Mossa(n).Y, -1) & " (" & Format(Partita.Mossa(n).X) & ";" & Format(Partita.Mossa(n).Y) & ")" & vbCrLf
+
+        ' riferimento degli ultimi 4 vertici della griglia
+        For j = 0 To 1
+            For i = 0 To 1
+                ' (0,0) marks a vertex not found; it takes the previous position's value and is
+                ' stored back in Partita.Vertici. SaveVK writes positions in ascending order, so
+                ' the previous one is already filled and a run of missing vertices inherits the
+                ' last known one.
+                If (n > 0) And (n <= Numero) AndAlso (Partita.Vertici(i, j, n) = New Point(0, 0)) Then
+                    Partita.Vertici(i, j, n) = Partita.Vertici(i, j, n - 1)
+                End If
+                S = S & Format(Partita.Vertici(i, j, n).X, "0000") & ";" & Format(Partita.Vertici(i, j, n).Y, "0000") & "|"
+            Next
+        Next
+        It = It & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
+        It = It & D("Warnings .: ", -1) & Format(Partita.Avvisi(n)) & vbCrLf
+
+        ' spaziatura solo in caso di tracking automatico
+        It = It & D("Spacings .: ", -1)
+
+        ' Exit For leaves only the inner loop; SH stays True anyway.
+        If n > 0 Then
+            For j = 0 To 3
+                For i = 0 To (DG1)
+                    ' Index 0 is compared here, but only 1 to DG1 are written below.
+                    If Partita.SpaziHT(i, j, n) <> Partita.SpaziHT(i, j, n - 1) Then
+                        SH = True
+                        Exit For
+                    End If
+                Next
+            Next
+        Else
+            ' The first position always carries a full spacing table, so later "Unchanged" entries
+            ' have one to refer to.
+            SH = True
+        End If
+
+        If SH Then
+            ' scrive su file solo se il frame possiede spaziatura diversa da quello precedente
+            It = It & vbCrLf
+            For j = 0 To 3
+                S = "  "
+                For i = 1 To DG1
+                    S = S & " " & Format(Partita.SpaziHT(i, j, n), "000000")
+                Next
+                It = It & S & vbCrLf
+            Next
+        Else
+            It = It & D("Unchanged", -1) & vbCrLf
+        End If
+
+        ' scrive su file la goKifu
+        l = vbCrLf & "  "
+        For i = 1 To DG
+            l = l & " " & Mid(Coordinate, i, 1)
+        Next
+        It = It & l & vbCrLf
+        For j = 0 To DG1
+            ' Rows are numbered from the top down: on 19×19, j=0 is "19" and j=18 is "01".
+            l = Format(DG - j, "00") & " "
+            For i = 0 To DG1
+                Select Case Partita.Posizione(i, j, n)
+                    Case 0
+                        ' Hoshi points are looked up as a column letter then a row letter counted
+                        ' from "a"; i=3, j=3 gives "dd".
+                        If InStr(CoordinateHoshi(), ChrW(i + 97) & ChrW(j + 97)) > 0 Then
+                            l = l & "+ "
+                        Else
+                            l = l & "∙ "
+                        End If
+                    Case 1
+                        ' puntino per le nere
+                        If i = Partita.Mossa(n).X And j = Partita.Mossa(n).Y Then
+                            ' The last move is bracketed by turning the space before it into "["
+                            ' and using the space after it for "]", so every cell stays two
+                            ' characters wide and columns stay aligned.
+                            If Strings.Right(l, 1) = "]" Then
+                                l = Strings.Left(l, Len(l) - 1) & "|"
+                            Else
+                                l = Strings.Left(l, Len(l) - 1) & "["
+                            End If
+                            l = l & "●]"
+                        Else
+                            l = l & "● "
+                        End If
+                    Case -1
+                        ' puntino per le bianche
+                        If i = Partita.Mossa(n).X And j = Partita.Mossa(n).Y Then
+                            If Strings.Right(l, 1) = "]" Then
+                                l = Strings.Left(l, Len(l) - 1) & "|"
+                            Else
+                                l = Strings.Left(l, Len(l) - 1) & "["
+                            End If
+                            l = l & "o]"
+                        Else
+                            l = l & "o "
+                        End If
+                End Select
+            Next i
+            It = It & l & Format(DG - j, "00") & vbCrLf
+        Next j
+        l = "  "
+        For i = 1 To DG
+            l = l & " " & Mid(Coordinate, i, 1)
+        Next
+        It = It & l
+        Return It
+    End Function
+
+    Public Function SaveVKTV(ByVal Terminare As Boolean, ByVal Async As Boolean) As String
+        Dim it As String
+        it = ""
+
+        ' Finishing, a loaded .vk or Status 4 bypass the minimum-positions check below; Terminare
+        ' serves nothing else.
+        Terminare = Terminare Or CaricatoVK Or (Status = 4)
+        If (lstMosse.Rows.Count < 2) And (Terminare = False) Then
+            Return it
+        End If
+
+        If String.IsNullOrEmpty(VKTV.GameID) Then
+            Return it
+
+        Else
+
+            ' VKTVstrings must already hold at least six entries.
+            VKTVstrings(0) = cboRankBianco.Text
+
+            VKTVstrings(1) = cboRankNero.Text
+            VKTVstrings(2) = cboEsito.Text
+            VKTVstrings(3) = cboKomi.Text
+
+            ' Index 0 writes nothing; index k writes k+1, so index 1 gives "2".
+            If cboHandicap.SelectedIndex > 0 Then
+                VKTVstrings(4) = Format(cboHandicap.SelectedIndex + 1)
+            Else
+                VKTVstrings(4) = ""
+            End If
+
+            ' Index 5 uses the rule set's own name instead of a translated key; both branches end
+            ' with "]".
+            If cboRegoleV.SelectedIndex <> 5 Then
+                VKTVstrings(5) = D(DKey(cboRegoleV.Text, L), 0) & "]"
+            Else
+                VKTVstrings(5) = Regole.Nome & "]"
+            End If
+        End If
+
+        ' Async only starts tmrVKTV and returns "" at once; the synchronous path returns what
+        ' VKTVstarter gives.
+        If Async Then
+            tmrVKTV.Enabled = True
+            Return it
+
+        Else
+            Cursor = Cursors.WaitCursor
+            it = VKTVstarter()
+            Cursor = Cursors.Default
+            Return it
+        End If
+
+    End Function
+
+    ''' <summary>
+    ''' Blocks until cmdPosizioneNero is hidden while pumping messages, so other event handlers can
+    ''' run during the wait.
+    ''' </summary>
+    Private Sub SceltaPosizioneNero()
+        cmdPosizioneNero.Visible = True
+        DisegnaPosN(Status = 4)
+
+        Do While cmdPosizioneNero.Visible
+            System.Windows.Forms.Application.DoEvents()
+            ' Pause in milliseconds between message pumps.
+            Thread.Sleep(H_PochiCentriTrovati)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Sign of the cross product of P2-P1 and P-P1: 0 when P lies on the line, opposite signs on
+    ''' the two sides. P1=(0,0), P2=(1,0), P=(0,1) gives 1.
+    ''' </summary>
+    Private Function Semipiano(ByVal P1 As Drawing.PointF, ByVal P2 As Drawing.PointF, ByVal P As Drawing.PointF) As Integer
+        Dim s As Integer
+        s = Math.Sign((P2.X - P1.X) * (P.Y - P1.Y) - (P2.Y - P1.Y) * (P.X - P1.X))
+        Return s
+    End Function
+
+    ''' <summary>
+    ''' Pixel offset in the frame between grid point (x,y) on the board plane and the same point
+    ''' raised by 2*z/DG1; on 19×19, z=9 gives height 1. CInt rounds each component to the nearest
+    ''' integer.
+    ''' </summary>
+    Private Function ShiftLocale(ByVal PV As Point7D, ByVal x As Integer, ByVal y As Integer, ByVal z As Double) As Size
+        Dim P0, P1, P As PointF
+
+        P = PdVPiantaDaGoban(New PointF(x, y), LatoOrtogonale)
+        P0 = PdVFrameDaPianta(P.X, P.Y, 0, PV)
+        P1 = PdVFrameDaPianta(P.X, P.Y, 2 * z / DG1, PV)
+        Return New Size(CInt(P1.X - P0.X), CInt(P1.Y - P0.Y))
+    End Function
+
+    Private Function SogliaOtsu(ByRef img As Image(Of Bgr, Byte)) As Integer
+        Dim GraySrc As Image(Of Gray, Byte)
+        Dim New_Threshold As Image(Of Gray, Byte)
+        Dim Soglia As Double
+
+        ' Otsu needs a single 8-bit channel, hence the grey conversion.
+        GraySrc = img.Convert(Of Gray, Byte)()
+        New_Threshold = img.Convert(Of Gray, Byte)()
+        ' With Otsu the threshold argument is ignored and the computed one is returned; the output
+        ' image is not used.
+        Soglia = CvInvoke.Threshold(GraySrc, New_Threshold, 255, 0, ThresholdType.Otsu)
+        Return CInt(Soglia)
+    End Function
+
+End Class

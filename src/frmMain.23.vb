@@ -1,0 +1,514 @@
+Imports System.Drawing.Drawing2D
+Imports System.Drawing.Imaging
+Imports System.IO
+Imports System.Runtime.InteropServices
+Imports System.Security.Principal
+Imports System.Text.Json
+Imports Emgu.CV
+Imports Emgu.CV.CvEnum
+Imports Emgu.CV.Structure
+Imports Emgu.CV.Util
+Partial Public Class frmMain
+
+    Private Sub cboEsito_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboEsito.Leave
+
+        Dim Stringa As String
+
+        ' Spaces are dropped and case folded, so "b + 3" and "B+3" are read the same way.
+        Stringa = Trim(cboEsito.Text.ToLower.Replace(" ", ""))
+        If String.IsNullOrEmpty(Stringa) Then Exit Sub
+        ' "?" and "0" are accepted and the text is left exactly as typed.
+        If Stringa = D("?", -1) Or Stringa = D("0", -1) Then Exit Sub
+        ' Only the first letter is compared, so any word starting like the Draw text becomes Draw.
+        If Strings.Left(Stringa, 1) = LCase(Strings.Left(D("Draw", -1), 1)) Then
+            cboEsito.Text = D("Draw", -1)
+            Exit Sub
+        ElseIf Strings.Left(Stringa, 1) = LCase(Strings.Left(D("Void", -1), 1)) Then
+            cboEsito.Text = D("Void", -1)
+            Exit Sub
+        ElseIf UCase(Strings.Left(Stringa, 2)) = D("B", -1) & "+" Or UCase(Strings.Left(Stringa, 2)) = D("W", -1) & "+" Then
+            If Len(Stringa) = 2 Then
+                cboEsito.Text = UCase(Stringa)
+                Exit Sub
+            Else
+                Dim Punti As Double
+
+                ' Val reads the leading number after the sign. For example, "b+6.5" gives 6.5 and
+                ' is written as "B+6.5".
+                Punti = Val(Strings.Right(Stringa, Len(Stringa) - 2))
+                If Punti > 0 Then
+                    cboEsito.Text = UCase(Strings.Left(Stringa, 2)) & Format(Int(Punti), "")
+                    ' Any fractional part is written as .5, so "w+3.2" becomes "W+3.5".
+                    If Punti <> Int(Punti) Then cboEsito.Text = cboEsito.Text & ".5"
+                    Exit Sub
+                End If
+                ' A single letter after the sign is matched against the third character of the
+                ' W+F, W+R and W+T texts.
+                If Len(Stringa) = 3 Then
+                    If Strings.Right(Stringa, 1) = LCase(Mid(D("W+F", -1), 3, 1)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2) & Mid(D("W+F", -1), 3, 1))
+                        Exit Sub
+                    ElseIf Strings.Right(Stringa, 1) = LCase(Mid(D("W+R", -1), 3, 1)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2) & Mid(D("W+R", -1), 3, 1))
+                        Exit Sub
+                    ElseIf Strings.Right(Stringa, 1) = LCase(Mid(D("W+T", -1), 3, 1)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2) & Mid(D("W+T", -1), 3, 1))
+                        Exit Sub
+                    End If
+                Else
+                    ' Longer text is matched on its first two letters after the sign. For example,
+                    ' "b+re" becomes "B+" plus the rest of the W+Resign text.
+                    If Mid(Stringa, 3, 2) = LCase(Mid(D("W+Forfeit", -1), 3, 2)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2)) & Strings.Right(D("W+Forfeit", -1), Len(D("W+Forfeit", -1)) - 2)
+                        Exit Sub
+                    ElseIf Mid(Stringa, 3, 2) = LCase(Mid(D("W+Resign", -1), 3, 2)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2)) & Strings.Right(D("W+Resign", -1), Len(D("W+Resign", -1)) - 2)
+                        Exit Sub
+                    ElseIf Mid(Stringa, 3, 2) = LCase(Mid(D("W+Time", -1), 3, 2)) Then
+                        cboEsito.Text = UCase(Strings.Left(Stringa, 2)) & Strings.Right(D("W+Time", -1), Len(D("W+Time", -1)) - 2)
+                        Exit Sub
+                    End If
+                End If
+            End If
+        End If
+        ' Unrecognised input is cleared and focus goes back to the box, so a bad result is never
+        ' left in the field.
+        Beep()
+        cboEsito.Text = ""
+        cboEsito.Select()
+
+    End Sub
+
+    Private Sub cboFPS_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFPS.SelectedIndexChanged
+
+        If cboFPS.SelectedIndex >= 0 Then VFPindex = cboFPS.SelectedIndex
+
+    End Sub
+
+    Private Sub cboHandicap_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboHandicap.Leave
+
+        ' Choosing the first entry leaves the box with no selection.
+        If cboHandicap.SelectedIndex = 0 Then cboHandicap.SelectedIndex = -1
+
+    End Sub
+
+    Private Sub cboKomi_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboKomi.Enter
+
+        cboKomi.SelectAll()
+
+    End Sub
+
+    Private Sub cboKomi_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cboKomi.KeyPress
+
+        ' Only digits, comma, minus, point and backspace get through. Chr(0) cancels the key.
+        If e.KeyChar <> ControlChars.Back And e.KeyChar <> "," And e.KeyChar <> "-" And e.KeyChar <> "." And (e.KeyChar < "0"c Or e.KeyChar > "9"c) Then e.KeyChar = Chr(0)
+        ' A comma is turned into a point before the checks below, so a comma is also refused when
+        ' a point is already present.
+        If e.KeyChar = "," Then e.KeyChar = "."c
+        If e.KeyChar = "-" And InStr(cboKomi.Text, "-") > 0 Then e.KeyChar = Chr(0)
+        If e.KeyChar = "." And InStr(cboKomi.Text, ".") > 0 Then e.KeyChar = Chr(0)
+        ' A minus is only accepted in the first position.
+        If e.KeyChar = "-" And cboKomi.SelectionStart <> 0 Then e.KeyChar = Chr(0)
+
+    End Sub
+
+    Private Sub cboKomi_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboKomi.Leave
+
+        If String.IsNullOrEmpty(cboKomi.Text) Then Exit Sub
+        ' Rounds to the nearest half. For example, 6.3 * 2 = 12.6, CInt gives 13, and 13 / 2 =
+        ' 6.5. CInt rounds halves to even, so 6.25 gives 12.5, then 12, then 6. Val reads only a
+        ' point as the decimal separator, so the separator is forced back to a point.
+        cboKomi.Text = Format(CInt(Val(cboKomi.Text) * 2) / 2, "0.#").Replace(",", ".")
+        ' Whole values must not keep a trailing separator.
+        If cboKomi.Text.EndsWith(".") Then cboKomi.Text = Strings.Left(cboKomi.Text, Len(cboKomi.Text) - 1)
+
+    End Sub
+
+    Private Sub cboLarghezza_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboLarghezza.SelectedIndexChanged
+
+        DimensioniKifu()
+
+    End Sub
+
+    Private Sub cboRankBianco_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cboRankBianco.KeyPress
+
+        ' Square brackets delimit SGF property values, so they are refused in rank fields.
+        If e.KeyChar = "[" Or e.KeyChar = "]" Then e.KeyChar = Chr(0)
+
+    End Sub
+
+    Private Sub cboRankBianco_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboRankBianco.Leave
+
+        cboRankBianco.Text = Trim(cboRankBianco.Text)
+
+    End Sub
+
+    Private Sub cboRankNero_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cboRankNero.KeyPress
+
+        If e.KeyChar = "[" Or e.KeyChar = "]" Then e.KeyChar = Chr(0)
+
+    End Sub
+
+    Private Sub cboRankNero_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboRankNero.Leave
+
+        cboRankNero.Text = Trim(cboRankNero.Text)
+
+    End Sub
+
+    Private Sub cboRegoleV_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboRegoleV.SelectedIndexChanged
+
+        ' Each index sets a complete rule set. Any index past the fixed ones takes the custom
+        ' rules.
+        Select Case cboRegoleV.SelectedIndex
+            Case 0
+                Regole.Nome = D("AGA", -1)
+                Regole.ConteggioTerritorio = False
+                Regole.SuicidioAmmesso = False
+                Regole.Ko = 2
+                Regole.HandicapInHoshi = False
+                Regole.IllecitoSconfitta = False
+            Case 1
+                Regole.Nome = D("Chinese", -1)
+                Regole.ConteggioTerritorio = False
+                Regole.SuicidioAmmesso = False
+                Regole.Ko = 1
+                Regole.HandicapInHoshi = False
+                Regole.IllecitoSconfitta = False
+            Case 2
+                Regole.Nome = D("Japanese", -1)
+                Regole.ConteggioTerritorio = True
+                Regole.SuicidioAmmesso = False
+                Regole.Ko = 0
+                Regole.HandicapInHoshi = True
+                Regole.IllecitoSconfitta = True
+            Case 3
+                Regole.Nome = D("GOE", -1)
+                Regole.ConteggioTerritorio = False
+                Regole.SuicidioAmmesso = True
+                Regole.Ko = 4
+                Regole.HandicapInHoshi = False
+                Regole.IllecitoSconfitta = True
+            Case 4
+                Regole.Nome = D("NZ", -1)
+                Regole.ConteggioTerritorio = False
+                Regole.SuicidioAmmesso = True
+                Regole.Ko = 2
+                Regole.HandicapInHoshi = False
+                Regole.IllecitoSconfitta = False
+            Case Else
+                Regole = RegolePersonalizzate
+        End Select
+        ' The name is shortened to fit the button width left over after "...".
+        cmdRegole.Text = Ridimensiona(Regole.Nome, cmdRegole.Font, cmdRegole.ClientSize.Width - TextRenderer.MeasureText("...", cmdRegole.Font).Width, False) & "..."
+
+    End Sub
+
+    Private Sub cboWebcam_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboWebcam.SelectedIndexChanged
+
+        SelectedWebcam = cboWebcam.Text
+        ResetTimeMachine()
+        ' The IP camera and screenshot entries need a side field, so the combo is narrowed and no
+        ' longer anchored on the right.
+        If SelectedWebcam = D("IP camera", -1) Or SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1) Then
+            cboWebcam.Anchor = AnchorStyles.Top Or AnchorStyles.Left
+            cboWebcam.Width = txtWebcam.Left - cboWebcam.Left - 1
+            If SelectedWebcam = D("IP camera", -1) Then
+                lblWebcam.Text = D("Address (press <Enter> to confirm):", -1)
+                txtWebcam.Text = LiveIP
+                txtWebcam.Visible = True
+                cboFinestre.Visible = False
+                txtWebcam.Select()
+            Else
+                lblWebcam.Text = D("Exact name of the window to be captured:", -1)
+                cboFinestre.Text = LiveForm
+                cboFinestre.Visible = True
+                txtWebcam.Visible = False
+                cboFinestre.Select()
+            End If
+            lblWebcam.Visible = True
+        Else
+            lblWebcam.Visible = False
+            txtWebcam.Visible = False
+            cboFinestre.Visible = False
+            cboWebcam.Width = cmdWebcam.Left - cboWebcam.Left
+            cboWebcam.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        End If
+        Application.DoEvents()
+        cmdWebcam.Enabled = cboWebcam.SelectedIndex >= 0
+        ' Assigning True to an option that is already checked raises no CheckedChanged event, so
+        ' in that case the source is restarted directly.
+        If optWebcam.Checked = True Then
+            SorgenteVideo(True)
+        Else
+            optWebcam.Checked = True
+        End If
+        Ritaglio = New Size(-1, -1)
+
+    End Sub
+
+    Private Sub chkKifu_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkKifu.CheckedChanged
+
+        txtLarghezza.Enabled = chkKifu.Checked
+        cboLarghezza.Enabled = chkKifu.Checked
+        lblDPI.Enabled = chkKifu.Checked
+        txtDPI.Enabled = chkKifu.Checked
+        If chkKifu.Checked = True Then
+            tipInfo.SetToolTip(cmdCreate, D("Create SGF file and kifu", -1))
+            DimensioniKifu()
+            ' Any error from moving focus is ignored.
+            On Error Resume Next
+            txtLarghezza.Select()
+            On Error GoTo 0
+        Else
+            tipInfo.SetToolTip(cmdCreate, D("Create SGF file", -1))
+        End If
+        Dim I As Integer
+
+        ' Create is enabled only after phase 2 with a finished or recorded game, and only when no
+        ' row carries a warning above the mask. The last grid row is not checked.
+        Dim Errore As Boolean = Fase > 2 And (Status = VideoKifuStatus.Finished Or Status = VideoKifuStatus.Recorded)
+        For I = 0 To lstMosse.Rows.Count - 2
+            If Partita.Avvisi(I) > I_MascheraBitAvvisi Then Errore = False
+        Next
+        cmdCreate.Enabled = Errore
+
+    End Sub
+
+    Private Sub chkTooltip_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkTooltips.CheckedChanged
+
+        stsStatus.ShowItemToolTips = chkTooltips.Checked
+        tipInfo.Active = chkTooltips.Checked
+
+    End Sub
+
+    Private Sub chkUSM_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkUSM.CheckedChanged
+
+        fraUSM.Enabled = chkUSM.Checked
+
+    End Sub
+
+    Private Sub chkVisualizzazione_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkMostraFotogramma.CheckedChanged, chkDecorazioni.CheckedChanged, chkRettifica.CheckedChanged
+
+        If Status = VideoKifuStatus.Finished Or Status = VideoKifuStatus.Recorded Then
+            ' Tag holds the three display settings as one string, for example "TrueFalseTrue".
+            ' After the game ends, any difference from it means the view needs a refresh.
+            If CStr(fraVisualizzazione.Tag) <> chkMostraFotogramma.Checked.ToString & chkDecorazioni.Checked.ToString & chkRettifica.Checked.ToString Then
+                fraVisualizzazione.Text = D("&Display (refresh needed)", -1)
+            Else
+                fraVisualizzazione.Text = D("&Display (these options may slow down VideoKifu)", -1)
+            End If
+        Else
+            ' While the game is running, the current settings become the reference.
+            fraVisualizzazione.Tag = chkMostraFotogramma.Checked.ToString & chkDecorazioni.Checked.ToString & chkRettifica.Checked.ToString
+        End If
+        chkDecorazioni.Enabled = chkMostraFotogramma.Checked
+
+    End Sub
+
+    Private Sub cmdAggiornaElencoWebcam_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAggiornaElencoWebcam.Click
+
+        Dim DsDevices() As DirectShowLib.DsDevice = DirectShowLib.DsDevice.GetDevicesOfCat(DirectShowLib.FilterCategory.VideoInputDevice)
+        Dim c As DirectShowLib.DsDevice
+        Dim I As Integer
+        Dim WB As Integer = -1
+        Dim W As String = ""
+
+        Cursor = Cursors.WaitCursor
+        Analisi = 1
+        cmdAggiornaElencoWebcam.Enabled = False
+        ' The selected name is remembered so it can be selected again after the list is rebuilt.
+        If cboWebcam.SelectedIndex >= 0 Then W = cboWebcam.SelectedItem.ToString
+        ' The open capture is released before the device list is replaced.
+        If Not IsNothing(CaptureZ) Then CaptureZ.Dispose()
+        cboWebcam.Items.Clear()
+        ' Devices come first, so a device's list position is the index passed to VideoCapture.
+        For Each c In DsDevices
+            cboWebcam.Items.Add(c.Name)
+        Next
+        cboWebcam.Items.Add(D("IP camera", -1))
+        cboWebcam.Items.Add(D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1))
+        ' The drop-down is as wide as its longest entry.
+        cboWebcam.DropDownWidth = TextRenderer.MeasureText(D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1), cboWebcam.Font).Width
+        ' The stored index is clamped to the items present. For example, 7 with 5 items gives 4.
+        cboFPS.SelectedIndex = Math.Max(0, Math.Min(VFPindex, cboFPS.Items.Count - 1))
+        For I = 0 To cboWebcam.Items.Count - 1
+            If Not String.IsNullOrEmpty(W) AndAlso W = cboWebcam.Items(I).ToString Then WB = I
+        Next
+        If WB >= 0 Then
+            If WB < cboWebcam.Items.Count - 1 Then
+                CaptureZ = New VideoCapture(WB)
+            End If
+            cboWebcam.SelectedIndex = WB
+        End If
+        cmdAggiornaElencoWebcam.Enabled = True
+        cboWebcam.Enabled = cboWebcam.Items.Count > 0
+        cmdWebcam.Enabled = cboWebcam.SelectedIndex >= 0 And optWebcam.Checked
+        Cursor = Cursors.Default
+        If cboWebcam.Items.Count > 0 Then
+            cboWebcam.Select()
+        Else
+            cmdAggiornaElencoWebcam.Select()
+        End If
+        cboFinestre.Items.Clear()
+        ' The window list is refilled through an EnumWindows callback.
+        EnumWindowsDllImport(AddressOf FillActiveWindowsList, 0)
+
+    End Sub
+
+    Private Sub cmdAggiungi_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAggiungi.Click
+
+        Dim I As Integer
+        Dim J As Integer
+
+        I = lstMosse.CurrentCell.RowIndex
+        ' At most 999 rows are allowed, matching the three-digit move numbers.
+        If I < 0 Or lstMosse.Rows.Count < 1 Or lstMosse.Rows.Count > 999 Then Exit Sub
+        If IndicePrimaBianca() < 0 And ColoreMossa(NumeroMossa(I)) = D("W", -1) And Fase = 2 Then Fase = 3
+        ' Entries are shifted down starting from the end, so each one is copied before it is
+        ' overwritten.
+        For J = lstMosse.Rows.Count - 1 To I + 1 Step -1
+            CopiaPartitaSenzaPosizione(J - 1, J)
+        Next
+        ' When inserting at the last row, the previous row (or row 0) is copied into it.
+        If I = lstMosse.Rows.Count - 1 Then CopiaPartitaSenzaPosizione(Math.Max(0, I - 1), I)
+        If Popup.CoordinatePietra = Passo Then
+            ' A pass is stored with warning value 8. Any other move is marked reliable.
+            Partita.Avvisi(I) = 8
+        Else
+            Partita.Avvisi(I) = I_MossaAffidabile
+        End If
+        Partita.Mossa(I) = Popup.CoordinatePietra
+        ' The popup coordinate goes back to pass after use.
+        Popup.CoordinatePietra = Passo
+        lstMosse.Rows.Insert(I)
+        ' A string sender such as "Popup+12" carries the source row in its digits. A "+" in
+        ' position 6 also writes the move number.
+        If sender.ToString.StartsWith("Popup") Then
+            J = Val(Mid(sender, 7))
+            If Mid(sender.ToString, 6, 1) = "+" Then lstMosse(0, I).Value = "  " & Format(NumeroMossa(J), "000") & "."
+            lstMosse(1, I).Value = " " & XY2Go(Partita.Mossa(I).X, Partita.Mossa(I).Y, NumeroMossa(J))
+        Else
+            If NumeroMossa(I) > 0 Then lstMosse(0, I).Value = "  " & Format(NumeroMossa(NumeroMossa(I)), "000") & "."
+            lstMosse(1, I).Value = " " & XY2Go(Partita.Mossa(I).X, Partita.Mossa(I).Y, NumeroMossa(I))
+        End If
+        ' An insertion inside the handicap stones makes the handicap one stone larger before it is
+        ' rebuilt from the list.
+        If I < H.Pietre Then H.Pietre += 1
+        H = HandicapDaLista(True)
+        HandicapSet(H)
+        RicostruzionePosizioneELista(True)
+        ' Calls whose sender starts with "VideoKifu" leave the selection where it is.
+        If Not sender.ToString.StartsWith("VideoKifu") Then
+            lstMosse.CurrentCell = lstMosse.Rows(I).Cells(1)
+            lstMosse_SelectionChanged(Me, EventArgs.Empty)
+            lstMosse_CellClick(Me, New DataGridViewCellEventArgs(1, I))
+        End If
+        Catturate.Clear()
+
+    End Sub
+
+    Private Sub cmdArresta_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdArresta.MouseDown
+
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        ' Holding the button starts the timer. Releasing it or leaving the button cancels the
+        ' timer.
+        cmdArresta.Text = "-5"
+        tmrArresta.Enabled = True
+
+    End Sub
+
+    Private Sub cmdArresta_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdArresta.MouseLeave
+
+        tmrArresta.Enabled = False
+        cmdArresta.Text = ""
+
+    End Sub
+
+    Private Sub cmdArresta_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmdArresta.MouseUp
+
+        tmrArresta.Enabled = False
+        cmdArresta.Text = ""
+
+    End Sub
+
+    Private Sub cmdAvviso_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAvviso.Click
+
+        cmdAvviso.Visible = False
+
+    End Sub
+
+    Private Sub cmdBroadcast_Click(sender As Object, e As EventArgs) Handles lblBroadcast.Click, cmdBroadcast.Click
+
+        If sender.ToString = D("Broadcast:", -1) Then
+            frmBroadcast.Left = Left + stsStatus.Width - frmBroadcast.Width + H_AreaTroppoGrande
+            frmBroadcast.Top = Top + Height - DQ
+        Else
+            frmBroadcast.Left = Left + tabContenitore.Left + cmdBroadcast.Left + 18
+            frmBroadcast.Top = Top + tabContenitore.Top + cmdBroadcast.Top + 58
+        End If
+        ' The window is kept fully within the screen bounds, with the right and bottom edges
+        ' corrected before the left and top.
+        If frmBroadcast.Left + frmBroadcast.Width > My.Computer.Screen.Bounds.Width Then frmBroadcast.Left = My.Computer.Screen.Bounds.Width - frmBroadcast.Width
+        If frmBroadcast.Left < 0 Then frmBroadcast.Left = 0
+        If frmBroadcast.Top + frmBroadcast.Height > My.Computer.Screen.Bounds.Height Then frmBroadcast.Top = My.Computer.Screen.Bounds.Height - frmBroadcast.Height
+        If frmBroadcast.Top < 0 Then frmBroadcast.Top = 0
+        frmBroadcast.Tag = "True"
+        frmBroadcast.Show()
+
+    End Sub
+
+    Private Sub cmdConfermaGriglia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdConfermaGriglia.Click
+
+        DisegnaGrigliaCalibrazione(False, True)
+        cmdConfermaGriglia.Visible = False
+        lstMosse.Enabled = True
+        cmdAggiungi.Enabled = True
+        cmdTogli.Enabled = True
+        cmdScambiaPietre.Enabled = True
+        cmdCreate.Enabled = Fase > 2
+        fraFlusso.Enabled = True
+        InizializzaRitagli()
+        RipristinaMiniGoban()
+        ' The grid is computed from the vertices before the board is copied for asynchronous use.
+        CalcolaGrigliaDaVertici(Goban, True, True)
+        CopiaGoban(Goban, GobanAsync)
+        H2ImpostaVariabiliGlobali(GobanEsteso, GobanEstInd, Nothing, Nothing, Nothing, -1, 0, 0)
+        InizializzaBirapporti()
+        ' The vertex ratio is fixed at the moment the grid is confirmed.
+        BirapportoVerticiConfermato = BirapportoVertici
+        PdV7D = PdV()
+        ' The image is square, with DG + 1 cells of DQ pixels on each side.
+        FileAttualeQ = New Image(Of Bgr, Byte)((DG + 1) * DQ, (DG + 1) * DQ)
+        cmdGriglia.Enabled = True
+        cmdGriglia.Select()
+
+    End Sub
+
+    Private Sub cmdCreate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCreate.Click
+
+        Dim A As Boolean
+        Dim Avvisi() As String
+
+        Avvisi = CreazioneElencoAvvisi("")
+        ' The grid button state is saved so it can be disabled while the dialogs are open and then
+        ' restored.
+        A = cmdGriglia.Enabled
+        cmdMiniGoban_Click(cmd0, EventArgs.Empty)
+        ' The tooltip tag is cleared during creation and set to "Show" at the end.
+        lblToolTip.Tag = ""
+        cmdGriglia.Enabled = False
+        ' An empty second entry means there are no warnings. Otherwise the warnings are appended
+        ' and the box becomes a warning box.
+        If String.IsNullOrEmpty(Avvisi(1)) Then
+            MsgBox(CreazioneKifuSGF(), MsgBoxStyle.Information, "VideoKifu by Luca Bianchi & Paolo Verdi")
+        Else
+            MsgBox(CreazioneKifuSGF() & vbCrLf & vbCrLf & Avvisi(1), MsgBoxStyle.Exclamation, "VideoKifu by Luca Bianchi & Paolo Verdi - " & D("Warning!", -1))
+        End If
+        If Status <> VideoKifuStatus.Recorded And Not IsNothing(FrameTemporaneo) Then picFrame.Image = FrameTemporaneo.ToBitmap
+        If picEquazione.Visible Then picEquazione.Visible = False
+        cmdGriglia.Enabled = A
+        lblToolTip.Tag = "Show"
+
+    End Sub
+
+End Class

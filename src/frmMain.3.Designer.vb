@@ -1,0 +1,49 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lstMosse As System.Windows.Forms.DataGridView
+    Friend WithEvents picStones As System.Windows.Forms.PictureBox
+    Friend WithEvents cmdExit As System.Windows.Forms.Button
+    Friend WithEvents cmdInfo As System.Windows.Forms.Button
+    Friend WithEvents cmdAggiungi As System.Windows.Forms.Button
+    Friend WithEvents cmdTogli As System.Windows.Forms.Button
+    Friend WithEvents stsStatus As System.Windows.Forms.StatusStrip
+    Friend WithEvents lblStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tabContenitore As System.Windows.Forms.TabControl
+    Friend WithEvents fraComandi As System.Windows.Forms.GroupBox
+    Friend WithEvents picIcona As System.Windows.Forms.PictureBox
+    Friend WithEvents cmdPosizioneNero As System.Windows.Forms.Button
+    Friend WithEvents imlBottoni As System.Windows.Forms.ImageList
+    Friend WithEvents cboEsito As System.Windows.Forms.ComboBox
+    Friend WithEvents cmd0 As System.Windows.Forms.Button
+    Friend WithEvents cmdCreate As System.Windows.Forms.Button
+    Friend WithEvents fraFrame As System.Windows.Forms.GroupBox
+    Friend WithEvents fraFlusso As System.Windows.Forms.GroupBox
+    Friend WithEvents lblToolTip As System.Windows.Forms.Label
+    Friend WithEvents tmrArresta As System.Windows.Forms.Timer
+    Friend WithEvents tmrHover As System.Windows.Forms.Timer
+    Friend WithEvents tipInfo As System.Windows.Forms.ToolTip
+    Friend WithEvents clmN As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents clmMossa As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents tabOpzioni As System.Windows.Forms.TabPage
+    Friend WithEvents fraLingua As GroupBox
+    Friend WithEvents optIT As RadioButton
+    Friend WithEvents optEN As RadioButton
+    Friend WithEvents fraVisualizzazione As GroupBox
+    Friend WithEvents chkDecorazioni As CheckBox
+    Friend WithEvents chkRettifica As CheckBox
+    Friend WithEvents chkMostraFotogramma As CheckBox
+    Friend WithEvents trbMosse As TrackBar
+    Friend WithEvents cmdConfermaGriglia As Button
+    Friend WithEvents optKO As RadioButton
+    Friend WithEvents cmdScoreOK As Button
+    Friend WithEvents cmdDestinazione As Button
+    Friend WithEvents cmdAggiornaElencoWebcam As System.Windows.Forms.Button
+    Friend WithEvents txtDestinazione As TextBox
+    Friend WithEvents lblDestinazione As Label
+    Friend WithEvents cboWebcam As ComboBox
+    Friend WithEvents cmdFile As Button
+    Friend WithEvents txtFile As TextBox
+    Friend WithEvents optWebcam As RadioButton
+    Friend WithEvents optFile As RadioButton
+End Class

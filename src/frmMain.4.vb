@@ -1,0 +1,542 @@
+Option Explicit On
+
+Imports System.IO
+Imports System.Drawing
+Imports System.Drawing.Drawing2D
+Imports System.Drawing.Text
+Imports System.Runtime.InteropServices
+Imports System.Security.Cryptography
+Imports System.Text
+Imports System.Linq
+Imports System.Windows.Forms
+Imports System.ComponentModel
+Imports Microsoft.Win32
+Imports System.Media
+
+Imports Emgu.CV
+Imports Emgu.CV.Structure
+Imports Emgu.CV.CvEnum
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Const DQ = 25
+
+    Public Function Decrypt(ByVal inputInString As String, Optional ByVal Password As String = "") As String
+        ' TripleDES takes a 24-byte key and an 8-byte IV, one 64-bit block.
+        Dim key() As Byte = New Byte(23) {}
+        Dim iv() As Byte = New Byte(7) {}
+        InizializzaTDES(Password, key, iv)
+        ' Invalid Base64 throws here, outside the Try, so it reaches the caller.
+        Dim encryptedBytes As Byte() = Convert.FromBase64String(inputInString)
+        Dim bytesToBeDecrypted As Byte() = encryptedBytes
+        Dim unicode As New UTF8Encoding
+        Dim tripleDES As New TripleDESCryptoServiceProvider()
+        Dim transform As ICryptoTransform = tripleDES.CreateDecryptor(key, iv)
+        Dim destStream As New MemoryStream()
+        Dim destStreamCrypto As New CryptoStream(destStream, transform, CryptoStreamMode.Write)
+        'tutto in try così se la chiave è sbagliata si blocca
+        Try
+            destStreamCrypto.Write(bytesToBeDecrypted, 0, bytesToBeDecrypted.Length)
+            ' A wrong password usually fails here on padding. Every exception inside the Try
+            ' returns an empty string.
+            destStreamCrypto.FlushFinalBlock()
+            destStream.Position = 0
+            ' In VB the bound is the last index, so the array has exactly Length bytes. An empty
+            ' result gives bound -1 and an empty array.
+            Dim decryptedBytes(CInt(destStream.Length - 1)) As Byte
+            destStream.Read(decryptedBytes, 0, CInt(destStream.Length))
+            ' Closing the CryptoStream also closes destStream, so the read must come first.
+            destStreamCrypto.Close()
+
+            Return New UTF8Encoding().GetString(decryptedBytes)
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
+    Private Sub DeMassimizzaForm()
+        ' FormStatus holds state, left, top, width and height, in that order, saved earlier.
+        If (chkMassimizza.Checked And (WindowState <> FormStatus(0))) Then
+            WindowState = FormStatus(0)
+            Left = FormStatus(1)
+            Top = FormStatus(2)
+            Width = FormStatus(3)
+            Height = FormStatus(4)
+            ' Lets the restored size take effect before the caller continues.
+            Application.DoEvents()
+        End If
+    End Sub
+
+    Private Function DimensionePietra(ByVal x As Integer, ByVal y As Integer, Optional ByVal Tipo As Integer = enmDP.AngoloXForzato) As Double
+        'x e y in notazione SGF
+        'restituisce la dimensione orizzontale oppure verticale di una pietra oppure dell'angolo tra due linee del goban
+        Dim D1 As Double, D2 As Double
+        Dim x1 As Integer, y1 As Integer
+
+
+        ' Every failure returns -1 instead of throwing. Callers that add sizes must allow for it,
+        ' as the Math.Max(..., 5) radius below does.
+        If (DG <= 0) Or (x < 0) Or (y < 0) Or (x > DG1) Or (y > DG1) Then Return -1
+        ' The neighbour is always taken toward the board centre so x + x1 stays within 0..DG1.
+        ' With DG1 = 18, x = 3 uses column 4 and x = 9 or more uses the column before.
+        If (x < DG1 \ 2) Then x1 = 1 Else x1 = -1
+        If (y < DG1 \ 2) Then y1 = 1 Else y1 = -1
+        If (Not PuntoInterno(Goban(x, y))) Or (Not PuntoInterno(Goban(x + x1, y))) Or (Not PuntoInterno(Goban(x, y + y1))) Then Return -1
+
+        Select Case Tipo
+            Case enmDP.Maggiore
+                D1 = Modulo(Goban(x, y), Goban(x + x1, y))
+                D2 = Modulo(Goban(x, y), Goban(x, y + y1))
+                If D1 > D2 Then Return D1 Else Return D2
+            Case enmDP.Minore
+                D1 = Modulo(Goban(x, y), Goban(x + x1, y))
+                D2 = Modulo(Goban(x, y), Goban(x, y + y1))
+                If D1 < D2 Then Return D1 Else Return D2
+            Case enmDP.Orizzontale
+                Return Modulo(Goban(x, y), Goban(x + x1, y))
+            Case enmDP.Verticale
+                Return Modulo(Goban(x, y), Goban(x, y + y1))
+            Case enmDP.AngoloXForzato
+                Dim DL As Double, DA As Double
+                DL = Math.Abs(Goban(x, y + y1).X - Goban(x, y).X)
+                DA = Math.Abs(Goban(x, y + y1).Y - Goban(x, y).Y)
+                D1 = Math.Abs(Goban(x + x1, y).X - Goban(x, y).X)
+                D2 = Math.Abs(Goban(x + x1, y).Y - Goban(x, y).Y)
+                If 4 * Math.Abs(D2 - DA) > D2 + DA Then 'le rette y=Dy e x=Dx sono molto divergenti
+                    ' The two neighbour offsets (D1,D2) and (DL,DA) are taken as points of one
+                    ' axis-aligned ellipse x²/w² + y²/h² = 1 centred on the intersection, and this
+                    ' returns its horizontal semi-axis w. The test above keeps D2² − DA² clear of
+                    ' zero.
+                    Return Math.Sqrt(Math.Abs((D2 * D2 * DL * DL - D1 * D1 * DA * DA) / (D2 * D2 - DA * DA)))
+                Else
+                    ' When D2 and DA differ by no more than a quarter of their sum, for example 10
+                    ' and 9, the ellipse formula is ill-conditioned, so the two horizontal offsets
+                    ' are combined instead.
+                    Return (D1 + DL) / Math.Sqrt(2)
+                End If
+            Case enmDP.AngoloYForzato
+                Dim DL As Double, DA As Double
+                DL = Math.Abs(Goban(x, y + y1).X - Goban(x, y).X)
+                DA = Math.Abs(Goban(x, y + y1).Y - Goban(x, y).Y)
+                D1 = Math.Abs(Goban(x + x1, y).X - Goban(x, y).X)
+                D2 = Math.Abs(Goban(x + x1, y).Y - Goban(x, y).Y)
+                If 4 * Math.Abs(D1 - DL) > D1 + DL Then  'le rette y=Dy e x=Dx sono molto divergenti
+                    ' Same ellipse as in AngoloXForzato, solved for the vertical semi-axis h, with
+                    ' the roles of the X and Y offsets swapped.
+                    Return Math.Sqrt(Math.Abs((D1 * D1 * DA * DA - D2 * D2 * DL * DL) / (D1 * D1 - DL * DL)))
+                Else
+                    Return (D2 + DA) / Math.Sqrt(2)
+                End If
+            Case enmDP.AngoloOrizzontale
+                If Not (PuntoInterno(Goban(0, y))) Or (Not PuntoInterno(Goban(DG1, y))) Then Return -1
+                D1 = Goban(DG1, y).X - Goban(0, y).X
+                D2 = Goban(DG1, y).Y - Goban(0, y).Y
+                If D1 = 0 Then
+                    Return PiQuarti(2)
+                Else
+                    ' Image Y grows downward, so D2 is negated to give a mathematical angle. A
+                    ' vertical line returns PiQuarti(2) instead of dividing by zero.
+                    Return Math.Atan(-D2 / D1)
+                End If
+            Case enmDP.AngoloVerticale
+                If Not (PuntoInterno(Goban(x, 0))) Or (Not PuntoInterno(Goban(x, DG1))) Then Return -1
+                D1 = Goban(x, 0).X - Goban(x, DG1).X
+                D2 = Goban(x, 0).Y - Goban(x, DG1).Y
+                If D1 <> 0 Then
+                    D1 = Math.Atan(-D2 / D1)
+                Else
+                    D1 = PiQuarti(2)
+                End If
+                ' Atan gives a value in (−π/2, π/2). Negative results are moved up by π, so this
+                ' angle always lies in [0, π).
+                If D1 < 0 Then Return D1 + Math.PI Else Return D1
+            Case enmDP.dX
+                Return Math.Abs(Goban(x, y).X - Goban(x + x1, y).X)
+            Case enmDP.dY
+                Return Math.Abs(Goban(x, y).Y - Goban(x, y + y1).Y)
+            Case Else
+                Return -1
+        End Select
+    End Function
+    Private Sub DimensioniKifu()
+        ' DPI only matters for the converted units, so index 2, which shows Tag as it is, disables
+        ' it.
+        If chkKifu.Checked And (cboLarghezza.SelectedIndex <> 2) Then
+            lblDPI.Enabled = True
+            txtDPI.Enabled = True
+        Else
+            lblDPI.Enabled = False
+            txtDPI.Enabled = False
+        End If
+
+        Select Case cboLarghezza.SelectedIndex
+            Case 0
+                ' An empty or non-numeric DPI is reset to 300 before dividing.
+                If Val(txtDPI.Text) = 0 Then txtDPI.Text = "300"
+                ' Tag is a pixel width. 1200 px at 300 DPI gives 10.16 cm here and 4 inches in
+                ' case 1.
+                Dim Larg As String = Format(Val(cboLarghezza.Tag) * 2.54 / Val(txtDPI.Text), "0.###")
+                ' Format follows the current culture, so a decimal comma is turned into a dot.
+                If InStr(Larg, ",") > 0 Then Mid(Larg, InStr(Larg, ","), 1) = "."
+                txtLarghezza.Text = Larg
+            Case 1
+                If Val(txtDPI.Text) = 0 Then txtDPI.Text = "300"
+                Dim Larg As String = Format(Val(cboLarghezza.Tag) / Val(txtDPI.Text), "0.###")
+                If InStr(Larg, ",") > 0 Then Mid(Larg, InStr(Larg, ","), 1) = "."
+                txtLarghezza.Text = Larg
+            Case 2
+                txtLarghezza.Text = CStr(cboLarghezza.Tag)
+        End Select
+    End Sub
+
+    Private Function Direzione(x As Integer, y As Integer) As Integer
+        'x,y in coordinate sgf
+        'torna la direzione del vettore
+        'non si puo` lavorare in coord. immagine perchè le dimensioni x e y non sono confrontabili
+        '8 1 2
+        '7 0 3
+        '6 5 4
+
+        Dim Ang As Single
+
+        ' Offsets with a squared length under 3, such as (1,1), count as no movement and return 0.
+        If (x * x + y * y) < 3 Then
+            Return 0
+        Else
+            ' SGF y grows downward. It is negated so Atan2 measures angles counterclockwise.
+            y = -y
+            Ang = Math.Atan2(y, x)
+            ' The bounds are odd multiples of π/8, giving 45° sectors centred on each compass
+            ' direction. A value exactly on a bound takes the first matching test.
+            If Ang >= -0.3926991F AndAlso Ang <= 0.3926991F Then Return 3
+            If Ang >= 0.3926991F AndAlso Ang <= 1.1780972F Then Return 2
+            If Ang >= 1.1780972F AndAlso Ang <= 1.9634954F Then Return 1
+            If Ang >= 1.9634954F AndAlso Ang <= 2.7488935F Then Return 8
+            If Ang >= 2.7488935F AndAlso Ang <= 3.1415927F Then Return 7
+
+            If Ang >= -3.1415927F AndAlso Ang <= -2.7488935F Then Return 7
+            If Ang >= -2.7488935F AndAlso Ang <= -1.9634954F Then Return 6
+            If Ang >= -1.9634954F AndAlso Ang <= -1.1780972F Then Return 5
+            If Ang >= -1.1780972F AndAlso Ang <= -0.3926991F Then Return 4
+
+            Return 0
+        End If
+    End Function
+
+    Private Sub DisegnaCoordinate(ByVal PN As String, ByVal FStyle As FontStyle, ByRef gr As Graphics)
+        Dim CoordinateTesto As PointF
+        Dim F As Font, X As Integer, C As String
+        Dim FD As Double
+        ' With DG1 = 18 this gives 1.25, and with DG1 = 8 it gives 1.05.
+        FD = (89 + 2 * DG1) / 100
+        C = " "
+        ' The factor is clamped to 0.6..1 and scaled from display to image height. With a 700 px
+        ' box the clamp gives 1. While minimized the previous value is kept.
+        If WindowState <> FormWindowState.Minimized Then FontRatio = 1.6 * Math.Min(Math.Max((2 * picFrame.Height + 393) / 1765, 0.6), 1) * CDbl(picFrame.Image.Height) / picFrame.Height
+
+        For X = 0 To DG1
+            Select Case PN
+                Case "N"
+                    C = Format(X + 1, "")
+                Case "S"
+                    C = Format(DG - X, "")
+                Case "E"
+                    ' The letter string has no I, so DG - X indexes column letters from the far
+                    ' side.
+                    C = Mid(Coordinate, DG - X, 1)
+                Case "W"
+                    C = Mid(Coordinate, X + 1, 1)
+            End Select
+
+            If chkRettifica.Checked Then
+                F = New Font("Arial", 10 * FontRatio, FStyle, GraphicsUnit.Pixel)
+            Else
+                ' Without rectification the size grows from 8.5 to 11.5 times FontRatio across the
+                ' edge.
+                F = New Font("Arial", (3 * X / DG1 + 8.5) * FontRatio, FStyle, GraphicsUnit.Pixel)
+            End If
+            CoordinateTesto = CalcolaCoordinateTesto(0, X, 1, 0, FD, F, C)
+            OutlinedPrint(gr, F, C, CoordinateTesto, True)
+
+            CoordinateTesto = CalcolaCoordinateTesto(DG1, X, -1, 0, FD, F, C)
+            OutlinedPrint(gr, F, C, CoordinateTesto, True)
+
+            Select Case PN
+                Case "N"
+                    C = Mid(Coordinate, DG - X, 1)
+                Case "S"
+                    C = Mid(Coordinate, X + 1, 1)
+                Case "E"
+                    C = Format(DG - X, "")
+                Case "W"
+                    C = Format(X + 1, "")
+            End Select
+            If chkRettifica.Checked Then
+                F = New Font("Arial", 10 * FontRatio, FStyle, GraphicsUnit.Pixel)
+            Else
+                F = New Font("Arial", 12 * FontRatio, FStyle, GraphicsUnit.Pixel)
+            End If
+            CoordinateTesto = CalcolaCoordinateTesto(X, DG1, 0, -1, FD, F, C)
+            OutlinedPrint(gr, F, C, CoordinateTesto, True)
+
+            If chkRettifica.Checked Then
+                F = New Font("Arial", 10 * FontRatio, FStyle, GraphicsUnit.Pixel)
+            Else
+                F = New Font("Arial", 8 * FontRatio, FStyle, GraphicsUnit.Pixel)
+            End If
+            CoordinateTesto = CalcolaCoordinateTesto(X, 0, 0, 1, FD, F, C)
+            OutlinedPrint(gr, F, C, CoordinateTesto, True)
+        Next
+    End Sub
+    Sub DisegnaIconaBroadcast()
+        If VKTV.OGSEnabled Or VKTV.FTPEnabled Then
+            lblBroadcast.Image = imlIcone.Images("BroadcastON.png")
+        Else
+            lblBroadcast.Image = imlIcone.Images("BroadcastOFF.png")
+        End If
+    End Sub
+    Sub DisegnaDecorazioniGoban(Coordinate As Boolean, Interno As Boolean, Optional FStyle As FontStyle = FontStyle.Bold, Optional PietraEvidenziata As Integer = -1, Optional ForzaRettRosso As Boolean = False)
+        'costruisce il goban virtuale disegnato su frame
+        Dim X As Integer, Y As Integer, Mossa As Integer, DR As Single
+        Dim FR As Single
+        ' This local Graphics shadows the Goban field, which is reached here only through
+        ' Me.Goban.
+        Dim Goban As Graphics, IlRaggio As Integer, Pn As Pen
+        Dim PG As Point
+
+        FR = 0.92  'rapporto raggio pietra
+        picFrame.Tag = ""
+        If DG < 0 Then Exit Sub
+        ' A zero coordinate at the last intersection means the grid has no points yet, so nothing
+        ' is drawn.
+        If Me.Goban(DG1, DG1).X = 0 Or Me.Goban(DG1, DG1).Y = 0 Then Exit Sub
+        ' If the conversion fails, bmpFrame keeps its previous bitmap.
+        Try
+            'Goban come immagine di salvataggio
+            If ForzaRettRosso Then
+                bmpFrame = CType(picFrame.Image, Bitmap)
+            ElseIf chkRettifica.Checked Then
+                bmpFrame = FileAttualeQ.ToBitmap()
+            Else
+                bmpFrame = FileAttuale.ToBitmap()
+            End If
+        Catch ex As Exception
+        End Try
+        ' In replay or review, when not analysing, the position after move Numero is shown.
+        ' Otherwise the previous one is shown, never below 0.
+        If ((Status = enmStato.Replay) Or (Status = enmStato.Revisione)) And (Analisi = 0) Then
+            Mossa = Numero
+        Else
+            Mossa = Math.Max(Numero - 1, 0)
+        End If
+        Goban = Graphics.FromImage(bmpFrame)
+
+        If chkDecorazioni.Checked Or Coordinate Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+            DisegnaCoordinate("S", FStyle, Goban)
+        End If
+
+        'disegno pietre
+        If chkDecorazioni.Checked Or Interno Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+            If chkRettifica.Checked Then
+                ' The Integer assignment rounds 10/3 to 3, and DR becomes 2. Stones here sit on a
+                ' fixed DQ = 25 pixel lattice offset by one square, and their diameter is FR*25 =
+                ' 23.
+                IlRaggio = Math.Max(10 / 3, 3)
+                DR = Math.Max(2 * IlRaggio / 5, 2) 'raggio evidenziazione pietre ultima mossa
+                For X = 0 To DG1
+                    For Y = 0 To DG1
+                        Select Case Partita.Posizione(X, Y, Mossa)
+                            Case 1
+                                Pn = New Pen(Color.Black, DR)
+                            Case -1
+                                Pn = New Pen(Color.White, DR)
+                            Case Else
+                                Pn = New Pen(Color.Red, DR)
+                        End Select
+                        ' Points are indexed as X + Y*DG, the same encoding DisegnaPietra uses for
+                        ' negative n.
+                        If PietraEvidenziata = X + Y * DG Then
+                            Pn = New Pen(SystemColors.Highlight, 2 * DR)
+                        End If
+                        Pn.Alignment = PenAlignment.Center
+                        If Partita.Posizione(X, Y, Mossa) = 0 Then
+                            PG = QDaFrame(Me.Goban(X, Y))
+                            Goban.DrawLine(Pn, PG.X - IlRaggio, PG.Y, PG.X + IlRaggio + 1, PG.Y)
+                            Goban.DrawLine(Pn, PG.X, PG.Y - IlRaggio, PG.X, PG.Y + IlRaggio + 1)
+                        Else
+                            PG = New Point((X + 1) * DQ, (Y + 1) * DQ)
+                            Goban.DrawEllipse(Pn, PG.X - FR * 25 / 2, PG.Y - FR * 25 / 2, FR * 25, FR * 25)
+                        End If
+                    Next
+                Next
+            Else
+
+                '4-5 diametro pietre
+                '6-7 pendenza retta goban
+                IlRaggio = Math.Max((DimensionePietra(DG1 \ 2, DG1 \ 2, enmDP.AngoloXForzato) + DimensionePietra(DG1 \ 2, DG1 \ 2, enmDP.AngoloYForzato)) / 15, 5)
+                DR = Math.Max(2 * IlRaggio / 5, 2) 'raggio evidenziazione pietre ultima mossa
+                For X = 0 To DG1
+                    For Y = 0 To DG1
+                        Select Case Partita.Posizione(X, Y, Mossa)
+                            Case 1
+                                Pn = New Pen(Color.Black, DR)
+                            Case -1
+                                Pn = New Pen(Color.White, DR)
+                            Case Else
+                                Pn = New Pen(Color.Red, DR)
+                        End Select
+                        If PietraEvidenziata = X + Y * DG Then
+                            Pn = New Pen(SystemColors.Highlight, 2 * DR)
+                        End If
+                        Pn.Alignment = PenAlignment.Center
+                        If Partita.Posizione(X, Y, Mossa) = 0 Then
+                            ' Empty points get a short cross whose arms follow the local
+                            ' horizontal and vertical grid angles, so it lines up with the filmed
+                            ' board.
+                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))))
+                            'linea che congiunge bordi opposti
+                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloVerticale))))
+
+                            If VisualizzareSG Then
+                                Goban.DrawEllipse(Pens.Yellow, Me.Goban(X, Y).X + SG(X, Y).Width - 2, Me.Goban(X, Y).Y + SG(X, Y).Height - 2, 4, 4)
+                            End If
+                        Else
+                            ' The ellipse is centred on the intersection shifted by SG, with axes
+                            ' FR times the local spacing on each axis.
+                            Goban.DrawEllipse(Pn, Me.Goban(X, Y).X + SG(X, Y).Width - CInt(FR * DimensionePietra(X, Y, enmDP.AngoloXForzato) / 2), _
+                                                  CInt(Me.Goban(X, Y).Y + SG(X, Y).Height - FR * DimensionePietra(X, Y, enmDP.AngoloYForzato) / 2), _
+                                                  CInt(FR * DimensionePietra(X, Y, enmDP.AngoloXForzato)), _
+                                                  CInt(FR * DimensionePietra(X, Y, enmDP.AngoloYForzato)))
+                        End If
+                    Next
+                Next
+            End If
+        End If
+        If lstMosse.Rows.Count > 1 Then
+            If chkMostraFotogramma.Checked Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+                ' problema: la variabile immagine deve essere globale altrimenti troppe variabili
+                FrameRettRosso.Bitmap = bmpFrame
+                DisegnaQuadrilateroRosso(Mossa)
+            End If
+        Else
+            If Fase = 2 Then
+                picFrame.Image = bmpFrame
+                If picEquazione.Visible Then picEquazione.Visible = False
+                picFrame.Refresh()
+            End If
+        End If
+
+        Goban.Dispose()
+    End Sub
+    Private Sub DisegnaFrecciaKifu(ByRef Kifu As Graphics, ByRef f As Font, X As Single, Y As Single, Spessore As Single, Optional Testo As Boolean = False)
+        ' freccia come contorno di → messa a cavallo di G
+        Dim Ss As Integer, cs As Integer, rs As Integer
+        Ss = CInt(Spessore / 2)
+        If Ss < 1 Then Ss = 1
+        If Not Testo Then
+            ' Unless Testo is set, X,Y is the arrow centre and is moved to the text origin.
+            X = CSng(X - TextRenderer.MeasureText("→", f).Width / 2 + Spessore * 0.65)
+            Y = CSng(Y - TextRenderer.MeasureText("→", f).Height / 2 - Spessore * 0.7)
+        End If
+        ' The arrow is thickened by drawing it at every integer offset inside a disc of diameter
+        ' Spessore. Spessore = 4 gives Ss = 2 and 13 draws.
+        For rs = -Ss To Ss
+            For cs = -Ss To Ss
+                If rs * rs + cs * cs <= Spessore * Spessore / 4 Then Kifu.DrawString("→", f, Brushes.Black, X + rs, Y + cs)
+            Next
+        Next
+    End Sub
+    Private Sub DisegnaGrigliaCalibrazione(Mostra As Boolean, Optional Variazione As Boolean = True)
+        Dim A As Integer, SpessoreRetta As Integer
+        ' The grid is drawn on a clone so FileAttuale stays untouched for later redraws.
+        FrameTemporaneo = FileAttuale.Clone()
+        If Mostra Then
+            ' The yellow button marks a grid that has changed and is not yet confirmed.
+            If Variazione Then cmdConfermaGriglia.BackColor = Color.Yellow
+            For A = 0 To DG1
+                ' Border lines are drawn three pixels thick, inner lines one.
+                If A = 0 Or A = DG1 Then SpessoreRetta = 3 Else SpessoreRetta = 1
+                CvInvoke.Line(FrameTemporaneo, Goban(A, DG1), Goban(A, 0), New Bgr(Color.Red).MCvScalar, SpessoreRetta)
+                CvInvoke.Line(FrameTemporaneo, Goban(0, A), Goban(DG1, A), New Bgr(Color.Red).MCvScalar, SpessoreRetta)
+            Next
+        End If
+        picFrame.Image = FrameTemporaneo.ToBitmap()
+        If picEquazione.Visible Then picEquazione.Visible = False
+        picFrame.Refresh()
+        Application.DoEvents()
+    End Sub
+    Sub DisegnaMiniGoban(n As Integer, Optional Px As Integer = -1, Optional Py As Integer = -1, Optional EvidenziaLista As Boolean = True)
+        Dim W As Integer, X As Integer, Y As Integer, OffsetX As Integer, OffsetY As Integer
+        Dim g As Integer, W0 As Integer, Nc As Integer, W1 As Integer
+        Nc = 0
+        W = 0
+        W0 = 0
+        W1 = 0
+        ' Tag keeps the shown move, never below 0.
+        picStones.Tag = Math.Max(0, n)
+        ' 247 = 13*19, so boards of 19 and 13 fill the width exactly. With DG = 9, W = 27 and the
+        ' 4 leftover pixels are split to centre the grid.
+        W = 247 \ DG
+        OffsetX = 20 + (247 - DG * W) \ 2
+        OffsetY = 20
+        ' Each call starts again from a copy of MG(1), so stones from earlier moves do not pile
+        ' up.
+        MG(2) = MG(1).Clone
+        ' Boards of 9 and 13 shift the markers by one pixel.
+        If DG = 9 Then W0 = 1
+        If DG = 13 Then W1 = 1
+
+        If n >= 0 Then
+            For X = 0 To DG1
+                For Y = 0 To DG1
+                    If Partita.Posizione(X, Y, n) <> 0 Then
+                        ' The ROI limits CopyTo to one cell. It must be cleared before the
+                        ' rectangles below, which use whole-image coordinates.
+                        MG(2).ROI = New Rectangle(OffsetX + X * W, OffsetY + Y * W, W, W)
+                        ' Posizione 1 selects MGPietre(1) and -1 selects MGPietre(0).
+                        MGPietre((Partita.Posizione(X, Y, n) + 1) \ 2 + Nc).CopyTo(MG(2))
+                    End If
+                Next
+            Next
+            MG(2).ROI = Rectangle.Empty
+            For g = 0 To ElencoPietreContemporanee(n, True) 'disegazione coppie pietre contemporanee nel minigoban
+                CvInvoke.Rectangle(MG(2), New Rectangle(OffsetX + W0 + W1 + ELP(g).X * W + W \ 4, OffsetY + ELP(g).Y * W + W \ 3, 2 * (W \ 4), 2 * (W \ 6)), New Bgr(Color.Red).MCvScalar, -1)
+            Next
+
+            If EvidenziaLista Then
+                If n >= 0 Then
+                    MostraCella(n)
+                End If
+            End If
+        End If
+        ' The highlight circle is drawn only when Py is given.
+        If Py >= 0 Then
+            CvInvoke.Circle(MG(2), New Point(OffsetX + Px * W + W \ 2, OffsetY + Py * W + W \ 2), W \ 2 - 1, New Bgr(SystemColors.Highlight).MCvScalar, 2)
+        End If
+
+        picStones.Image = MG(2).ToBitmap
+        picStones.Refresh()
+    End Sub
+    Private Sub DisegnaPietra(ByRef Kifu As Graphics, ByRef f As Font, ByRef Penna As Pen, X As Single, Y As Single, R As Single, col As Integer, n As Integer, Spessore As Single)
+        Dim P As String
+        Dim B As Brush
+
+        ' col 0 draws a black stone. Any other value draws a white one, with the label in the
+        ' opposite colour.
+        If col = 0 Then B = Brushes.Black Else B = Brushes.White
+        Kifu.FillEllipse(B, X - R, Y - R, 2 * R, 2 * R)
+        Kifu.DrawEllipse(Penna, X - R, Y - R, 2 * R, 2 * R)
+
+        If n <> 0 Then
+            If n > 0 Then
+                P = Format(n, "")
+            Else
+                ' A negative n encodes a point as x + y*DG. With DG = 19, n = -22 gives column 22
+                ' Mod 19 = 3, letter "D", and row 1 + 22 \ 19 = 2, so the label is "D2".
+                P = Mid(Coordinate, 1 + Val(-n Mod DG), 1) & Format(1 + (-n \ DG), "")
+            End If
+            If col = 0 Then B = Brushes.White Else B = Brushes.Black
+            Kifu.DrawString(P, f, B, CSng(X - TextRenderer.MeasureText(P, f).Width / 2 + Spessore / 2), CSng(Y - TextRenderer.MeasureText(P, f).Height / 2))
+        End If
+    End Sub
+End Class
