@@ -190,7 +190,7 @@ Public Class frmBroadcast
         If frmMain.lstMosse.Rows.Count > 1 Then
             VKTV = Settings : VKTV.FTPEnabled = chkFTP.Checked : VKTV.GameID = VKTVtemp.GameID
 
-            save = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = Stato.Analizza_Manuale_in_streaming), False) & vbNewLine
+            save = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), False) & vbNewLine
             If save = "OK" Then txtWarnings.Text &= D("&OK", -1).Replace("&", "") Else txtWarnings.Text &= save
 
             VKTV = VKTVtemp
@@ -223,7 +223,7 @@ Public Class frmBroadcast
                 If VKTV.FTPDestination = "ftp://ftp.gobroadcast.example/" AndAlso Not FTPAliasold = "" Then save = "{" & FTPAliasold & "} " & save
                 FTPdel(save, Settings)
             End If
-            frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = Stato.Analizza_Manuale_in_streaming), True)
+            frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), True)
         End If
 
         frmMain.OGSTimersManagement()

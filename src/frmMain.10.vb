@@ -4,8 +4,6 @@ Imports System.Numerics
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
-
     Private CannyQ As Emgu.CV.Image(Of Emgu.CV.Structure.Gray, Byte)
     Private FileAttuale As Emgu.CV.Image(Of Emgu.CV.Structure.Bgr, Byte)
     Private FileAttualeAsync As Emgu.CV.Image(Of Emgu.CV.Structure.Bgr, Byte)

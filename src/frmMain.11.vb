@@ -5,7 +5,6 @@ Partial Public Class frmMain
 
 #Region "Dichiarazioni"
 
-    Private Const I_MascheraTotale = 2147483647
 
 #End Region
 

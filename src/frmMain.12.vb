@@ -62,11 +62,11 @@ Partial Public Class frmMain
         ' the version label and every later translated label are compared.
         Select Case Strings.Right(s, 3)
             Case "-EN"
-                If L <> LT.Inglese Then
+                If L <> en Then
                     optEN.Checked = True
                 End If
             Case "-IT"
-                If L <> LT.Italiano Then
+                If L <> it Then
                     optIT.Checked = True
                 End If
             Case Else

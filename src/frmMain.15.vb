@@ -68,7 +68,7 @@ Partial Public Class frmMain
         cmdGriglia.Enabled = False
         cmdArresta.Enabled = False
         Semaforo = 1
-        Status = Stato.Idle
+        Status = S_Start
     End Sub
 
     ''' <summary>

@@ -58,7 +58,7 @@ Partial Public Class frmMain
         ' CreateText replaces the whole file, so every key must be written on each save or it is
         ' lost.
         stream = System.IO.File.CreateText(HomePath & "VideoKifu.ini")
-        stream.WriteLine("[VideoKifu v" & Versione & " by John Doe & Jane Roe]")
+        stream.WriteLine("[VideoKifu v" & Versione & " by Luca Bianchi & Paolo Rossi]")
         If optIT.Checked Then
             stream.WriteLine("Language=IT")
         Else

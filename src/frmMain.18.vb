@@ -432,6 +432,10 @@ Partial Public Class frmMain
         Loop
     End Sub
 
+    Private Function ScoreCompute(ByVal DG1 As Integer, ByVal Territorio As Boolean, ByVal Komi As Double, ByVal Handicap As Integer, ByVal Bianche As Integer, ByVal Nere As Integer) As Double
+        Throw New NotImplementedException()
+    End Function
+
     ''' <summary>
     ''' Sign of the cross product of P2-P1 and P-P1: 0 when P lies on the line, opposite signs on
     ''' the two sides. P1=(0,0), P2=(1,0), P=(0,1) gives 1.

@@ -12,6 +12,25 @@ Partial Public Class frmMain
     Inherits Form
 
     Public Sub New()
+        ' Only (-1, -1) is a pass for XY2Go. SogliaHC holds the covered-board fractions at which
+        ' the grid search moves from the lines (H2) to the stones (HC), and back.
+        Passo = New Point(-1, -1)
+        PiQuarti = {0, Math.PI / 4, Math.PI / 2, 3 * Math.PI / 4, Math.PI}
+        SogliaHC = New PointF(0.3, 0.5)
+        HTTPclient = New System.Net.Http.HttpClient()
+        Catturate = New ArrayList
+        TrovateB = New Collection
+        TrovateN = New Collection
+        TrovateV = New Collection
+        Rnd = New Random
+        Tachimetro = New Image(Of Bgr, Byte)(LatoTachimetroBase, LatoTachimetroBase)
+        Sigmoid = New Matrix(Of Byte)(256, 1)
+        Moltiplicatori = {1, 2, 4, 8}
+        ReDim Cos(360), Sin(360), DR(32), MG(2), MGPietre(1), Incrocio(4), Valori(19), Skip(4)
+        ReDim FormStatus(4), NodoGeometrico(4), VKTVstrings(5), ELP(360), Frammento(3, 1), FrammentoROI(3, 1)
+        ReDim Goban(18, 18), SG(18, 18), GobanAsync(18, 18), GobanAsyncVecchio(18, 18), SGAsync(18, 18), Gruppo(18, 18)
+        ReDim Funzione(12, 380), NumeroAvvisi(1000), TimerAvvisi(1000), Preavvisi(1000)
+        ' The arrays come first, because the designer's sizes already raise SizeChanged.
         InitializeComponent()
     End Sub
 

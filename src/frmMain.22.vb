@@ -20,12 +20,6 @@ Imports System.Web.HttpUtility
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ''' <summary>
-    ''' The H_ constants also serve as plain numbers: row indices 10 to 17, the count threshold 10,
-    ''' the 12-second notice interval and the 15 ms sleep. Changing one value changes all these
-    ''' uses.
-    ''' </summary>
-    Const DQ = 25, H_AreaTroppoGrande = 10, H_GrigliaNonConvessa = 11, H_OrdineVerticiSballato = 12, H_GobanFuoriDalFrame = 13, H_PochiCerchiTrovati = 14, H_PochiCentriTrovati = 15, H_QuadrilateroCasualeNonTrovato = 17, I_PietraDaEliminare = 128
 #Region "Variabili"
 
 #End Region

@@ -266,7 +266,7 @@ Partial Public Class frmMain
 
         ' Create is enabled only after phase 2 with a finished or recorded game, and only when no
         ' row carries a warning above the mask. The last grid row is not checked.
-        Dim Errore As Boolean = Fase > 2 And (Status = VideoKifuStatus.Finished Or Status = VideoKifuStatus.Recorded)
+        Dim Errore As Boolean = Fase > 2 And (Status = S_End Or Status = S_Pause)
         For I = 0 To lstMosse.Rows.Count - 2
             If Partita.Avvisi(I) > I_MascheraBitAvvisi Then Errore = False
         Next
@@ -289,7 +289,7 @@ Partial Public Class frmMain
 
     Private Sub chkVisualizzazione_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkMostraFotogramma.CheckedChanged, chkDecorazioni.CheckedChanged, chkRettifica.CheckedChanged
 
-        If Status = VideoKifuStatus.Finished Or Status = VideoKifuStatus.Recorded Then
+        If Status = S_End Or Status = S_Pause Then
             ' Tag holds the three display settings as one string, for example "TrueFalseTrue".
             ' After the game ends, any difference from it means the view needs a refresh.
             If CStr(fraVisualizzazione.Tag) <> chkMostraFotogramma.Checked.ToString & chkDecorazioni.Checked.ToString & chkRettifica.Checked.ToString Then
@@ -504,11 +504,32 @@ Partial Public Class frmMain
         Else
             MsgBox(CreazioneKifuSGF() & vbCrLf & vbCrLf & Avvisi(1), MsgBoxStyle.Exclamation, "VideoKifu by Luca Bianchi & Paolo Verdi - " & D("Warning!", -1))
         End If
-        If Status <> VideoKifuStatus.Recorded And Not IsNothing(FrameTemporaneo) Then picFrame.Image = FrameTemporaneo.ToBitmap
+        If Status <> S_Pause And Not IsNothing(FrameTemporaneo) Then picFrame.Image = FrameTemporaneo.ToBitmap
         If picEquazione.Visible Then picEquazione.Visible = False
         cmdGriglia.Enabled = A
         lblToolTip.Tag = "Show"
 
     End Sub
+
+    Private Sub cmdElabora_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdElabora.Click
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExit.Click
+        ' FormClosing asks for confirmation, saves and cleans up, as the close box does.
+        Close()
+    End Sub
+
+    Private Sub cmdInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdInfo.Click
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub cmdMiniGoban_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd0.Click, cmdSX.Click, cmdDX.Click
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult
+        Throw New NotImplementedException()
+    End Function
 
 End Class

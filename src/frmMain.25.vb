@@ -348,7 +348,7 @@ Partial Public Class frmMain
     Private Sub optLingua_CheckedChanged(sender As Object, e As EventArgs) Handles optIT.CheckedChanged, optEN.CheckedChanged
 
         Dim Lingua As Integer
-        If optIT.Checked Then Lingua = Linguaggio.Italiano Else Lingua = Linguaggio.InglesePredefinito
+        If optIT.Checked Then Lingua = it Else Lingua = en
 
         ' Traduzione gets the new language and the previous one, still held in L, so L is updated
         ' only afterwards.

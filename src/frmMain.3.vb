@@ -14,7 +14,6 @@ Partial Public Class frmMain
 #End Region
 #Region "Declarations.Dichiarazioni"
 
-	Private Const DQ As Integer = 25, H_AreaTroppoGrande As Integer = 10
 
 #End Region
 #End Region

@@ -45,6 +45,7 @@ Partial Class frmMain
     Friend WithEvents trbFattore As System.Windows.Forms.TrackBar
     Friend WithEvents txtFattore As System.Windows.Forms.TextBox
     Friend WithEvents lblFattore As System.Windows.Forms.Label
+    Friend lblUSM As New System.Windows.Forms.Label
     Friend WithEvents trbRaggio As System.Windows.Forms.TrackBar
     Friend WithEvents txtRaggio As System.Windows.Forms.TextBox
     Friend WithEvents lblRaggio As System.Windows.Forms.Label

@@ -20,7 +20,121 @@ Imports Emgu.CV.CvEnum
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Const DQ = 25
+    Private Function CercaDecentrata(ByVal x As Integer, ByVal y As Integer, ByVal Colore As Integer) As Integer
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckCatture(ByVal x As Integer, ByVal y As Integer, ByVal n As Integer) As Integer
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub CheckDimensioneKifu()
+        ' The inverse of DimensioniKifu: the width typed in cm, inches or pixels becomes the pixel
+        ' width in Tag. A width that gives no pixel keeps the old one, and the fields are then
+        ' shown again from Tag.
+        If Val(txtDPI.Text) = 0 Then txtDPI.Text = "300"
+        Dim Pixel As Integer
+        Select Case cboLarghezza.SelectedIndex
+            Case 0
+                Pixel = CInt(Val(txtLarghezza.Text) * Val(txtDPI.Text) / 2.54)
+            Case 1
+                Pixel = CInt(Val(txtLarghezza.Text) * Val(txtDPI.Text))
+            Case Else
+                Pixel = CInt(Val(txtLarghezza.Text))
+        End Select
+        If Pixel > 0 Then cboLarghezza.Tag = Pixel
+        DimensioniKifu()
+    End Sub
+
+    Private Function CheckDistribuzione() As String
+        ' The user manuals are the files of a distribution that the program opens by name.
+        Dim Mancanti As String = ""
+        For Each Nome As String In {"ReadMe.EN.pdf", "ReadMe.IT.pdf"}
+            If Not File.Exists(HomePath & Nome) Then Mancanti &= Nome & vbCrLf
+        Next
+        If String.IsNullOrEmpty(Mancanti) Then Return "OK"
+        Return Mancanti
+    End Function
+
+    Private Function CheckKo(ByVal n As Integer) As Integer
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckPresenzaPietre(ByVal Caratt(,,) As Double, ByVal Spostamento As Point, ByVal n As Integer) As Double
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckSintassiLista() As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal Flag As Boolean) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckVuoto(ByVal p As Point) As Boolean
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CheckVuotoGlobale(ByVal n As Integer) As Integer
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub ColoreMedioGoban()
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function ColoreMossa(ByVal n As Integer) As String
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function ColoriCella(ByVal Riga As Integer, ByVal IgnoraSelezione As Boolean) As StileCella
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub CompletaRitaglio(ByRef Img As Image(Of Bgr, Byte), ByVal Lato As Integer, ByVal E As PointF)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function CoordinateHoshi() As String
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub CopiaGoban(ByVal Da(,) As Point, ByRef A(,) As Point)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub CopiaPartitaSenzaPosizione(ByVal Da As Integer, ByVal A As Integer)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub CopiaPosizione(ByVal Da As Integer, ByVal A As Integer)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function CreazioneElencoAvvisi(ByVal Prefisso As String) As String()
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function CreazioneKifuSGF() As String
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub CreazionePopupGoban(ByVal p As Point)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub CV_Autogamma(ByRef Img As Image(Of Bgr, Byte))
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function CV_DifferenceOfGaussians(ByVal Img As Image(Of Bgr, Byte)) As Image(Of Gray, Byte)
+        Throw New NotImplementedException()
+    End Function
+
+    Private Sub CV_UnSharpMasking(ByRef Img As Image(Of Bgr, Byte), ByVal Fattore As Double, ByVal Raggio As Double, ByVal Soglia As Integer)
+        Throw New NotImplementedException()
+    End Sub
 
     Public Function Decrypt(ByVal inputInString As String, Optional ByVal Password As String = "") As String
         ' TripleDES takes a 24-byte key and an 8-byte IV, one 64-bit block.
@@ -67,7 +181,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Function DimensionePietra(ByVal x As Integer, ByVal y As Integer, Optional ByVal Tipo As Integer = enmDP.AngoloXForzato) As Double
+    Private Function DimensionePietra(ByVal x As Integer, ByVal y As Integer, Optional ByVal Tipo As Integer = D_LarghezzaEllittica) As Double
         'x e y in notazione SGF
         'restituisce la dimensione orizzontale oppure verticale di una pietra oppure dell'angolo tra due linee del goban
         Dim D1 As Double, D2 As Double
@@ -84,19 +198,19 @@ Partial Public Class frmMain
         If (Not PuntoInterno(Goban(x, y))) Or (Not PuntoInterno(Goban(x + x1, y))) Or (Not PuntoInterno(Goban(x, y + y1))) Then Return -1
 
         Select Case Tipo
-            Case enmDP.Maggiore
+            Case D_DimensioneMaxSuGriglia
                 D1 = Modulo(Goban(x, y), Goban(x + x1, y))
                 D2 = Modulo(Goban(x, y), Goban(x, y + y1))
                 If D1 > D2 Then Return D1 Else Return D2
-            Case enmDP.Minore
+            Case D_DimensioneMinSuGriglia
                 D1 = Modulo(Goban(x, y), Goban(x + x1, y))
                 D2 = Modulo(Goban(x, y), Goban(x, y + y1))
                 If D1 < D2 Then Return D1 Else Return D2
-            Case enmDP.Orizzontale
+            Case D_LarghezzaSuGriglia
                 Return Modulo(Goban(x, y), Goban(x + x1, y))
-            Case enmDP.Verticale
+            Case D_AltezzaSuGriglia
                 Return Modulo(Goban(x, y), Goban(x, y + y1))
-            Case enmDP.AngoloXForzato
+            Case D_LarghezzaEllittica
                 Dim DL As Double, DA As Double
                 DL = Math.Abs(Goban(x, y + y1).X - Goban(x, y).X)
                 DA = Math.Abs(Goban(x, y + y1).Y - Goban(x, y).Y)
@@ -114,7 +228,7 @@ Partial Public Class frmMain
                     ' are combined instead.
                     Return (D1 + DL) / Math.Sqrt(2)
                 End If
-            Case enmDP.AngoloYForzato
+            Case D_AltezzaEllittica
                 Dim DL As Double, DA As Double
                 DL = Math.Abs(Goban(x, y + y1).X - Goban(x, y).X)
                 DA = Math.Abs(Goban(x, y + y1).Y - Goban(x, y).Y)
@@ -127,7 +241,7 @@ Partial Public Class frmMain
                 Else
                     Return (D2 + DA) / Math.Sqrt(2)
                 End If
-            Case enmDP.AngoloOrizzontale
+            Case D_AngoloAscissaGriglia
                 If Not (PuntoInterno(Goban(0, y))) Or (Not PuntoInterno(Goban(DG1, y))) Then Return -1
                 D1 = Goban(DG1, y).X - Goban(0, y).X
                 D2 = Goban(DG1, y).Y - Goban(0, y).Y
@@ -138,7 +252,7 @@ Partial Public Class frmMain
                     ' vertical line returns PiQuarti(2) instead of dividing by zero.
                     Return Math.Atan(-D2 / D1)
                 End If
-            Case enmDP.AngoloVerticale
+            Case D_AngoloOrdinataGriglia
                 If Not (PuntoInterno(Goban(x, 0))) Or (Not PuntoInterno(Goban(x, DG1))) Then Return -1
                 D1 = Goban(x, 0).X - Goban(x, DG1).X
                 D2 = Goban(x, 0).Y - Goban(x, DG1).Y
@@ -150,9 +264,9 @@ Partial Public Class frmMain
                 ' Atan gives a value in (−π/2, π/2). Negative results are moved up by π, so this
                 ' angle always lies in [0, π).
                 If D1 < 0 Then Return D1 + Math.PI Else Return D1
-            Case enmDP.dX
+            Case D_LarghezzaSuAsseX
                 Return Math.Abs(Goban(x, y).X - Goban(x + x1, y).X)
-            Case enmDP.dY
+            Case D_AltezzaSuAsseY
                 Return Math.Abs(Goban(x, y).Y - Goban(x, y + y1).Y)
             Case Else
                 Return -1
@@ -224,7 +338,7 @@ Partial Public Class frmMain
     End Function
 
     Private Sub DisegnaCoordinate(ByVal PN As String, ByVal FStyle As FontStyle, ByRef gr As Graphics)
-        Dim CoordinateTesto As PointF
+        Dim CoordinateTesto As Point
         Dim F As Font, X As Integer, C As String
         Dim FD As Double
         ' With DG1 = 18 this gives 1.25, and with DG1 = 8 it gives 1.05.
@@ -324,19 +438,19 @@ Partial Public Class frmMain
         End Try
         ' In replay or review, when not analysing, the position after move Numero is shown.
         ' Otherwise the previous one is shown, never below 0.
-        If ((Status = enmStato.Replay) Or (Status = enmStato.Revisione)) And (Analisi = 0) Then
+        If ((Status = S_End) Or (Status = S_Pause)) And (Analisi = 0) Then
             Mossa = Numero
         Else
             Mossa = Math.Max(Numero - 1, 0)
         End If
         Goban = Graphics.FromImage(bmpFrame)
 
-        If chkDecorazioni.Checked Or Coordinate Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+        If chkDecorazioni.Checked Or Coordinate Or (Status = S_End) Or (Status = S_Pause) Then
             DisegnaCoordinate("S", FStyle, Goban)
         End If
 
         'disegno pietre
-        If chkDecorazioni.Checked Or Interno Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+        If chkDecorazioni.Checked Or Interno Or (Status = S_End) Or (Status = S_Pause) Then
             If chkRettifica.Checked Then
                 ' The Integer assignment rounds 10/3 to 3, and DR becomes 2. Stones here sit on a
                 ' fixed DQ = 25 pixel lattice offset by one square, and their diameter is FR*25 =
@@ -373,7 +487,7 @@ Partial Public Class frmMain
 
                 '4-5 diametro pietre
                 '6-7 pendenza retta goban
-                IlRaggio = Math.Max((DimensionePietra(DG1 \ 2, DG1 \ 2, enmDP.AngoloXForzato) + DimensionePietra(DG1 \ 2, DG1 \ 2, enmDP.AngoloYForzato)) / 15, 5)
+                IlRaggio = Math.Max((DimensionePietra(DG1 \ 2, DG1 \ 2, D_LarghezzaEllittica) + DimensionePietra(DG1 \ 2, DG1 \ 2, D_AltezzaEllittica)) / 15, 5)
                 DR = Math.Max(2 * IlRaggio / 5, 2) 'raggio evidenziazione pietre ultima mossa
                 For X = 0 To DG1
                     For Y = 0 To DG1
@@ -393,9 +507,9 @@ Partial Public Class frmMain
                             ' Empty points get a short cross whose arms follow the local
                             ' horizontal and vertical grid angles, so it lines up with the filmed
                             ' board.
-                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloOrizzontale))))
+                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))))
                             'linea che congiunge bordi opposti
-                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, enmDP.AngoloVerticale))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, enmDP.AngoloVerticale))))
+                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))))
 
                             If VisualizzareSG Then
                                 Goban.DrawEllipse(Pens.Yellow, Me.Goban(X, Y).X + SG(X, Y).Width - 2, Me.Goban(X, Y).Y + SG(X, Y).Height - 2, 4, 4)
@@ -403,17 +517,17 @@ Partial Public Class frmMain
                         Else
                             ' The ellipse is centred on the intersection shifted by SG, with axes
                             ' FR times the local spacing on each axis.
-                            Goban.DrawEllipse(Pn, Me.Goban(X, Y).X + SG(X, Y).Width - CInt(FR * DimensionePietra(X, Y, enmDP.AngoloXForzato) / 2), _
-                                                  CInt(Me.Goban(X, Y).Y + SG(X, Y).Height - FR * DimensionePietra(X, Y, enmDP.AngoloYForzato) / 2), _
-                                                  CInt(FR * DimensionePietra(X, Y, enmDP.AngoloXForzato)), _
-                                                  CInt(FR * DimensionePietra(X, Y, enmDP.AngoloYForzato)))
+                            Goban.DrawEllipse(Pn, Me.Goban(X, Y).X + SG(X, Y).Width - CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica) / 2), _
+                                                  CInt(Me.Goban(X, Y).Y + SG(X, Y).Height - FR * DimensionePietra(X, Y, D_AltezzaEllittica) / 2), _
+                                                  CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica)), _
+                                                  CInt(FR * DimensionePietra(X, Y, D_AltezzaEllittica)))
                         End If
                     Next
                 Next
             End If
         End If
         If lstMosse.Rows.Count > 1 Then
-            If chkMostraFotogramma.Checked Or (Status = enmStato.Replay) Or (Status = enmStato.Revisione) Then
+            If chkMostraFotogramma.Checked Or (Status = S_End) Or (Status = S_Pause) Then
                 ' problema: la variabile immagine deve essere globale altrimenti troppe variabili
                 FrameRettRosso.Bitmap = bmpFrame
                 DisegnaQuadrilateroRosso(Mossa)

@@ -10,7 +10,6 @@ Partial Public Class frmMain
 
     Private Const Coordinate As String = "ABCDEFGHJKLMNOPQRST"
     Private Const I_PietraDaEliminare As Integer = 128
-    Private Const I_MascheraTotale As Integer = &H7FFFFFFF
 
     ''' <summary>
     ''' Marks side PosN with a dark red closed curve. It runs from one grid step outside that edge's
@@ -458,6 +457,86 @@ Partial Public Class frmMain
         Next
 
         Return k - 1
+    End Function
+
+    Private Sub EliminaAvvisi(ByVal sender As Object, ByVal e As EventArgs)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub EliminaToolTip()
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub Enabler(ByVal A As Boolean, ByVal B As Boolean, ByVal C As Boolean)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Sub EnablerAddDel()
+        ' Rows are inserted and removed while the analysis is paused or over. The last row is the
+        ' new-row line, which can take an insertion but not a removal.
+        Dim Riga As Integer = If(lstMosse.CurrentCell Is Nothing, -1, lstMosse.CurrentCell.RowIndex)
+        Dim Modifica As Boolean = (Status = 2 Or Status = 4) And Riga >= 0
+        cmdAggiungi.Enabled = Modifica
+        cmdTogli.Enabled = Modifica And Riga <= lstMosse.Rows.Count - 2
+    End Sub
+
+    Private Sub EnablerPostBianca()
+        ' The score and the saved analysis need a game, so they wait for White's first move.
+        Dim Bianca As Boolean = IndicePrimaBianca() >= 0
+        cmdPunteggio.Enabled = Bianca
+        cmdSaveVK.Enabled = Bianca
+    End Sub
+
+    Public Function Encrypt(ByVal inputInString As String, Optional ByVal Password As String = "") As String
+        ' The counterpart of Decrypt: the same key and IV, UTF-8 text in, Base64 out.
+        Dim key() As Byte = New Byte(23) {}
+        Dim iv() As Byte = New Byte(7) {}
+        InizializzaTDES(Password, key, iv)
+        Dim transform As ICryptoTransform = New TripleDESCryptoServiceProvider().CreateEncryptor(key, iv)
+        Dim bytes As Byte() = New UTF8Encoding().GetBytes(inputInString)
+        Return Convert.ToBase64String(transform.TransformFinalBlock(bytes, 0, bytes.Length))
+    End Function
+
+    Private Sub EvidenziaCella(ByVal Riga As Integer, ByVal Attiva As Boolean)
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function FillActiveWindowsList(ByVal hWnd As Integer, ByVal lParam As Integer) As Boolean
+        ' EnumWindows callback: lists the title of each window that ProcessIsActiveWindow accepts.
+        If ProcessIsActiveWindow(hWnd) Then
+            Dim sb As New StringBuilder(255)
+            GetWindowText(hWnd, sb, 255)
+            cboFinestre.Items.Add(sb.ToString)
+        End If
+        Return True
+    End Function
+
+    Private Sub FineElaborazione()
+        Throw New NotImplementedException()
+    End Sub
+
+    Private Function FormattaPunti(ByVal Punti As Double) As String
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function FormattaTempo(ByVal Secondi As Double, ByVal Lungo As Boolean, ByVal ISO As Boolean) As String
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function FormCapture(ByVal hWnd As IntPtr) As Bitmap
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function FrameDaQ(ByVal p As Point) As PointF
+        Throw New NotImplementedException()
+    End Function
+
+    Private Function FrazioneGobanCoperto(ByVal n As Integer) As Double
+        Throw New NotImplementedException()
+    End Function
+
+    Public Function Go2XY(ByVal s As String) As Point
+        Throw New NotImplementedException()
     End Function
 
 End Class

@@ -8,6 +8,11 @@ Partial Public Class frmMain
     ' Logica di analisi delle immagini per il riconoscimento della griglia del goban
 
     Private Const RadToDeg As Double = 180 / Math.PI
+    ''' <summary>
+    ''' The H_ constants also serve as plain numbers: row indices 10 to 17, the count threshold 10,
+    ''' the 12-second notice interval and the 15 ms sleep. Changing one value changes all these
+    ''' uses.
+    ''' </summary>
     Private Const H_AreaTroppoGrande As Integer = 10
     Private Const H_GrigliaNonConvessa As Integer = 11
     Private Const H_OrdineVerticiSballato As Integer = 12

@@ -11,7 +11,6 @@ Imports Emgu.CV.Structure
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Const RadToDeg As Double = 57.29577951308232
 
 #Region " HS1 = ( retta = a + b*x; m = -1/b; [m<0: a = y/x - m*Xmax;  m >= 0: a = y/x - m*Xmin] ) "
 

@@ -6,7 +6,6 @@ Imports Emgu.CV.Structure
 Partial Public Class frmMain
 
     Inherits Form
-    Private Const DQ As Integer = 25
 
 #Region "Segnalazioni"
     Private Const H_PochiCerchiTrovati As Integer = 14

@@ -100,7 +100,6 @@ Partial Public Class frmMain
     ''' I_ values are bit flags, and I_OK means no bit is set.
     ''' </summary>
     Private Const I_OK = 0
-    Private Const I_PietraInserita = 256
     ''' <summary>
     ''' 896 = 128 + 256 + 512, which are the bits I_PietraDaEliminare, I_PietraInserita and
     ''' I_MossaAffidabile.
@@ -154,6 +153,10 @@ Partial Public Class frmMain
     Private BirapportoVertici As System.Numerics.Complex
     Private BirapportoVerticiConfermato As System.Numerics.Complex
     Private bmpFrame As Bitmap
+    ''' <summary>
+    ''' The position that ScoreCompute counts, filled by CalcolaEsito.
+    ''' </summary>
+    Private board(18, 18) As Integer
     Private BVToll As Double
     Private CannyQSuper As Image(Of Gray, Byte)
     Public CaricatoVK As Boolean

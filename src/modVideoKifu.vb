@@ -22,6 +22,11 @@ Module modVideoKifu
         Public Nome As String
         Public SuicidioAmmesso As Boolean
     End Structure
+    Public Structure UnSharpMasking
+        Public Fattore As Integer
+        Public Raggio As Double
+        Public Soglia As Integer
+    End Structure
     ''' <summary>
     ''' This is a structure, so assigning VKTV to a variable, or passing it ByVal as the FTP
     ''' functions do, works on a copy. Changes made to that copy, including to the nested OGSChat,
@@ -93,6 +98,7 @@ Module modVideoKifu
     Public UserAddress As String = ""
     Public UserName As String = ""
     Public UserPassword As String = ""
+    Public USM As UnSharpMasking
     ''' <summary>
     ''' Module-level settings, also read by Dizionario when it builds the OGS texts.
     ''' </summary>
