@@ -433,7 +433,53 @@ Partial Public Class frmMain
     End Sub
 
     Private Function ScoreCompute(ByVal DG1 As Integer, ByVal Territorio As Boolean, ByVal Komi As Double, ByVal Handicap As Integer, ByVal Bianche As Integer, ByVal Nere As Integer) As Double
-        Throw New NotImplementedException()
+        ' Each empty region of board(,) (1 Black, -1 White) bordered by one colour only is that
+        ' colour's territory; one touching both colours, or none, is neutral. Index 0 is White, 1 Black.
+        Dim Visto(DG1, DG1) As Boolean, Pila As New Stack(Of Point)
+        Dim Pietre(1), Territori(1), Neutri, Area, Confini As Integer
+        Dim Punti As Double
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                If board(x, y) <> 0 Then
+                    Pietre((board(x, y) + 1) \ 2) += 1
+                ElseIf Not Visto(x, y) Then
+                    Area = 0 : Confini = 0
+                    Visto(x, y) = True : Pila.Push(New Point(x, y))
+                    Do While Pila.Count > 0
+                        Dim p As Point = Pila.Pop()
+                        Area += 1
+                        For Each v As Point In {New Point(p.X - 1, p.Y), New Point(p.X + 1, p.Y), New Point(p.X, p.Y - 1), New Point(p.X, p.Y + 1)}
+                            If v.X < 0 Or v.Y < 0 Or v.X > DG1 Or v.Y > DG1 Then Continue For
+                            If board(v.X, v.Y) <> 0 Then
+                                ' 2 marks a black border, 1 a white one.
+                                Confini = Confini Or (3 + board(v.X, v.Y)) \ 2
+                            ElseIf Not Visto(v.X, v.Y) Then
+                                Visto(v.X, v.Y) = True : Pila.Push(v)
+                            End If
+                        Next
+                    Loop
+                    Select Case Confini
+                        Case 2 : Territori(1) += Area
+                        Case 1 : Territori(0) += Area
+                        Case Else : Neutri += Area
+                    End Select
+                End If
+            Next
+        Next
+        If Territorio Then
+            ' Prisoners are the stones each side played less those still on the board; handicap
+            ' stones set on hoshi are not among Black's moves.
+            If Regole.HandicapInHoshi And H.InHoshi Then Nere += Handicap
+            Punti = Territori(1) - Territori(0) + (Bianche - Pietre(0)) - (Nere - Pietre(1))
+        Else
+            ' Area scoring gives White a point for each handicap stone.
+            Punti = Pietre(1) + Territori(1) - Pietre(0) - Territori(0) - Handicap
+        End If
+        Punti -= Komi
+        ' More neutral points than one line of the board means an unfinished game, which the side
+        ' ahead has likely won by resignation.
+        If Neutri > DG1 + 1 And Punti <> 0 Then Return 1000 * Math.Sign(Punti)
+        Return Punti
     End Function
 
     ''' <summary>

@@ -528,8 +528,24 @@ Partial Public Class frmMain
         Throw New NotImplementedException()
     End Sub
 
+    Private Sub cmdPunteggio_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPunteggio.Click
+        ' Before two walls can cross the board no game is finished enough to be counted.
+        If NumeroMossa() < 2 * DG Then
+            MsgBox(D("Warning: function available after ### moves.", -1).Replace("###", Format(2 * DG)), vbExclamation, "VideoKifu by Luca Bianchi & Paolo Verdi - " & D("Warning!", -1))
+            Exit Sub
+        End If
+        ' During the analysis the count holds up the UI thread, and the players may see it.
+        If Status = S_Run AndAlso MsgBox(D("Warning: pressing this button will interrupt the analysis for a few seconds. Besides, it would not be wise to use this feature if players are able to read its outcome.", -1),
+                                         vbOKCancel + vbExclamation + vbDefaultButton2, "VideoKifu by Luca Bianchi & Paolo Verdi - " & D("Warning!", -1)) <> MsgBoxResult.OK Then Exit Sub
+        MostraRisultati()
+    End Sub
+
     Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult
         Throw New NotImplementedException()
     End Function
+
+    Private Sub cmdScoreOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdScoreOK.Click
+        MostraRisultati()
+    End Sub
 
 End Class

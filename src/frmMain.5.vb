@@ -516,7 +516,8 @@ Partial Public Class frmMain
     End Sub
 
     Private Function FormattaPunti(ByVal Punti As Double) As String
-        Throw New NotImplementedException()
+        ' A dot whatever the locale, as in cboKomi and the SGF result: 6.5, 0.5, 7.
+        Return Format(Punti, "0.#").Replace(",", ".")
     End Function
 
     Private Function FormattaTempo(ByVal Secondi As Double, ByVal Lungo As Boolean, ByVal ISO As Boolean) As String
