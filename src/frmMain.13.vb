@@ -91,7 +91,7 @@ Partial Public Class frmMain
                 Partita.Posizione(mossa.X, mossa.Y, Numero) = Colore
             End If
             If Not CaricatoVK Then
-                If Catturate.Contains(mossa) Then Catturate.Remove(mossa)
+                If Catturate.Contains(New Point3D With {.P = mossa, .N = Numero}) Then Catturate.Remove(New Point3D With {.P = mossa, .N = Numero})
                 k = CheckCatture(mossa.X, mossa.Y, Numero)
             Else
                 k = CheckCatture(mossa.X, mossa.Y, Numero)

@@ -525,7 +525,22 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub cmdMiniGoban_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd0.Click, cmdSX.Click, cmdDX.Click
-        Throw New NotImplementedException()
+        ' cmd0 goes back to the latest analysed frame (a paused or ended video file seeks it
+        ' through the slider) and to the slot the analysis goes on from, showing the last move.
+        ' cmdSX and cmdDX step the mini-board one move back or on, which opens the way back.
+        If sender Is cmd0 Then
+            If Analisi = 0 And (Status = S_Pause Or Status = S_End) Then
+                trbMosse.Value = Math.Min(Math.Max(OldFrame, trbMosse.Minimum), trbMosse.Maximum)
+                trbMosse_Scroll(trbMosse, EventArgs.Empty)
+            End If
+            Numero = Math.Max(lstMosse.Rows.Count - 1, 0)
+            DisegnaMiniGoban(Math.Max(Numero - 1, 0), -1, -1, True)
+            cmd0.Enabled = False
+        Else
+            Dim n As Integer = CInt(Val(picStones.Tag)) + If(sender Is cmdSX, -1, 1)
+            DisegnaMiniGoban(Math.Max(0, Math.Min(n, lstMosse.Rows.Count - 2)), -1, -1, True)
+            cmd0.Enabled = True
+        End If
     End Sub
 
     Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult

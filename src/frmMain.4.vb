@@ -25,7 +25,33 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckCatture(ByVal x As Integer, ByVal y As Integer, ByVal n As Integer) As Integer
-        Throw New NotImplementedException()
+        ' Each neighbouring enemy group left without liberties comes off, and its stones go into
+        ' Catturate with the position n they were taken in. A move that captures nothing and has
+        ' no liberty is suicide: its own group comes off where the rules allow it, and is kept
+        ' and flagged where they do not.
+        Dim Colore As Integer = Partita.Posizione(x, y, n)
+        Dim Prese As Boolean = False
+        Dim Togli = Sub()
+                        For i As Integer = 0 To DG1
+                            For j As Integer = 0 To DG1
+                                If Gruppo(i, j) = 1 Then
+                                    Partita.Posizione(i, j, n) = 0
+                                    Catturate.Add(New Point3D With {.P = New Point(i, j), .N = n})
+                                End If
+                            Next j
+                        Next i
+                    End Sub
+        For Each V As Point In {New Point(x - 1, y), New Point(x + 1, y), New Point(x, y - 1), New Point(x, y + 1)}
+            If V.X >= 0 AndAlso V.X <= DG1 AndAlso V.Y >= 0 AndAlso V.Y <= DG1 AndAlso
+               Partita.Posizione(V.X, V.Y, n) = -Colore AndAlso LibGruppo(V.X, V.Y, n) = 0 Then
+                Togli()
+                Prese = True
+            End If
+        Next
+        If Prese OrElse LibGruppo(x, y, n) <> 0 Then Return I_OK
+        If Not Regole.SuicidioAmmesso Then Return I_SuicidioIllecito
+        Togli()
+        Return I_OK
     End Function
 
     Private Sub CheckDimensioneKifu()
@@ -57,7 +83,25 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckKo(ByVal n As Integer) As Integer
-        Throw New NotImplementedException()
+        ' Position n must not repeat the earlier positions that Regole.Ko forbids. The Japanese
+        ' style, short cycle and fixed ko forbid only taking back at once (position n - 2). The
+        ' superko rules, Ing's and the long cycle forbid every earlier position; the situational
+        ' ones only with the same player to move, and the natural one leaves out positions made
+        ' by a pass.
+        Dim Base As Boolean = Regole.Ko = K_Giapponese Or Regole.Ko >= K_CicloCorto
+        Dim Situazionale As Boolean = Regole.Ko = K_SuperSituazionale Or Regole.Ko = K_SuperSituazionaleNaturale
+        For k As Integer = Math.Max(If(Base, n - 2, 0), 0) To If(Base, n - 2, n - 1)
+            If Regole.Ko = K_SuperSituazionaleNaturale AndAlso Partita.Mossa(k) = Passo Then Continue For
+            If Situazionale AndAlso ColoreMossa(NumeroMossa(k)) <> ColoreMossa(NumeroMossa(n)) Then Continue For
+            Dim Uguale As Boolean = True
+            For i As Integer = 0 To DG1
+                For j As Integer = 0 To DG1
+                    If Partita.Posizione(i, j, k) <> Partita.Posizione(i, j, n) Then Uguale = False
+                Next j
+            Next i
+            If Uguale Then Return I_InfrazioneKo
+        Next k
+        Return I_OK
     End Function
 
     Private Function CheckPresenzaPietre(ByVal Caratt(,,) As Double, ByVal Spostamento As Point, ByVal n As Integer) As Double
@@ -85,11 +129,33 @@ Partial Public Class frmMain
     End Sub
 
     Private Function ColoreMossa(ByVal n As Integer) As String
-        Throw New NotImplementedException()
+        ' n counts moves as NumeroMossa does. White moves from its first move on every second
+        ' move, and Black plays the rest: in an even game (or after one stone) White's first move
+        ' is 2, after handicap stones on hoshi (not numbered) it is 1, after free handicap stones
+        ' (numbered 1 to H.Pietre) it is H.Pietre + 1.
+        Dim PrimaBianca As Integer = If(H.Pietre = 0, 2, If(Regole.HandicapInHoshi And H.InHoshi, 1, H.Pietre + 1))
+        Return If(n >= PrimaBianca AndAlso (n - PrimaBianca) Mod 2 = 0, D("W", -1), D("B", -1))
     End Function
 
     Private Function ColoriCella(ByVal Riga As Integer, ByVal IgnoraSelezione As Boolean) As StileCella
-        Throw New NotImplementedException()
+        ' The current row takes the selection colours, unless IgnoraSelezione. Otherwise the
+        ' warnings choose: any bit outside I_MascheraBitAvvisi (illegal move, suicide, ko, bad
+        ' colour or coordinates, occupied point) red, the doubts to verify yellow, a certain move
+        ' green, none the list's own colours.
+        Dim A As Integer = Partita.Avvisi(Riga)
+        Dim C As New StileCella With {.Sfondo = lstMosse.DefaultCellStyle.BackColor, .Testo = SystemColors.ControlText}
+        If Not IgnoraSelezione AndAlso lstMosse.CurrentCell IsNot Nothing AndAlso lstMosse.CurrentCell.RowIndex = Riga Then
+            C.Sfondo = SystemColors.Highlight
+            C.Testo = SystemColors.HighlightText
+        ElseIf (A And Not I_MascheraBitAvvisi) <> 0 Then
+            C.Sfondo = Color.Red
+            C.Testo = Color.Yellow
+        ElseIf (A And I_MascheraBitAvvisi And Not I_MossaAffidabile) <> 0 Then
+            C.Sfondo = Color.Yellow
+        ElseIf A <> 0 Then
+            C.Sfondo = Color.LightGreen
+        End If
+        Return C
     End Function
 
     Private Sub CompletaRitaglio(ByRef Img As Image(Of Bgr, Byte), ByVal Lato As Integer, ByVal E As PointF)
@@ -97,7 +163,16 @@ Partial Public Class frmMain
     End Sub
 
     Private Function CoordinateHoshi() As String
-        Throw New NotImplementedException()
+        ' The points the mini-board marks (InizializzaMiniMediGoban), in SGF as "[dd]": around the
+        ' centre n lines apart, the corners and centre only, or all nine on 19x19.
+        Dim n As Integer = (DG * DG - 12 * DG + 107) \ 40
+        Dim S As String = ""
+        For X0 As Integer = -n To n Step n
+            For Y0 As Integer = -n To n Step n
+                If (X0 = 0) = (Y0 = 0) Or DG = 19 Then S &= "[" & ChrW(97 + DG1 \ 2 + X0) & ChrW(97 + DG1 \ 2 + Y0) & "]"
+            Next Y0
+        Next X0
+        Return S
     End Function
 
     Private Sub CopiaGoban(ByVal Da(,) As Point, ByRef A(,) As Point)
@@ -109,7 +184,11 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub CopiaPosizione(ByVal Da As Integer, ByVal A As Integer)
-        Throw New NotImplementedException()
+        For X As Integer = 0 To UBound(Partita.Posizione, 1)
+            For Y As Integer = 0 To UBound(Partita.Posizione, 2)
+                Partita.Posizione(X, Y, A) = Partita.Posizione(X, Y, Da)
+            Next Y
+        Next X
     End Sub
 
     Private Function CreazioneElencoAvvisi(ByVal Prefisso As String) As String()

@@ -464,11 +464,20 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub EliminaToolTip()
-        Throw New NotImplementedException()
+        ' As the list's mouse leave does: hidden, emptied and centred again.
+        If lblToolTip.Visible Then lblToolTip.Visible = False
+        If Not String.IsNullOrEmpty(lblToolTip.Text) Then lblToolTip.Text = ""
+        If lblToolTip.TextAlign <> ContentAlignment.MiddleCenter Then lblToolTip.TextAlign = ContentAlignment.MiddleCenter
     End Sub
 
     Private Sub Enabler(ByVal A As Boolean, ByVal B As Boolean, ByVal C As Boolean)
-        Throw New NotImplementedException()
+        ' A: the frame slider of a video file, with the move steps. B: the return to the latest
+        ' analysed frame, which the slider turns on once it leaves that frame. C: the move steps
+        ' alone, for a live source that cannot be rewound.
+        trbMosse.Enabled = A
+        cmd0.Enabled = B
+        cmdSX.Enabled = A Or C
+        cmdDX.Enabled = A Or C
     End Sub
 
     Private Sub EnablerAddDel()
@@ -498,7 +507,12 @@ Partial Public Class frmMain
     End Function
 
     Private Sub EvidenziaCella(ByVal Riga As Integer, ByVal Attiva As Boolean)
-        Throw New NotImplementedException()
+        ' The row's move is ringed on the frame and on the mini-board, over the position shown.
+        ' A pass, the new-row line or Attiva False leave Passo, which matches no point.
+        Dim P As Point = Passo
+        If Attiva And Riga >= 0 And Riga < lstMosse.Rows.Count - 1 Then P = Go2XY(lstMosse.Item(1, Riga).Value)
+        DisegnaDecorazioniGoban(True, True, FontStyle.Bold, If(P = Passo, -1, P.X + P.Y * DG), False)
+        DisegnaMiniGoban(CInt(Val(picStones.Tag)), P.X, P.Y, False)
     End Sub
 
     Private Function FillActiveWindowsList(ByVal hWnd As Integer, ByVal lParam As Integer) As Boolean
@@ -520,7 +534,12 @@ Partial Public Class frmMain
     End Function
 
     Private Function FormattaTempo(ByVal Secondi As Double, ByVal Lungo As Boolean, ByVal ISO As Boolean) As String
-        Throw New NotImplementedException()
+        ' Whole seconds. ISO gives the part after "PT" of a duration, as "1H2M3S". On screen the
+        ' hours show when there are some or Lungo asks for them ("1:02:03"), else "2:03".
+        Dim T As Integer = CInt(Math.Floor(Math.Max(Secondi, 0)))
+        If ISO Then Return Format(T \ 3600) & "H" & Format(T \ 60 Mod 60) & "M" & Format(T Mod 60) & "S"
+        If Lungo Or T >= 3600 Then Return Format(T \ 3600) & ":" & Format(T \ 60 Mod 60, "00") & ":" & Format(T Mod 60, "00")
+        Return Format(T \ 60) & ":" & Format(T Mod 60, "00")
     End Function
 
     Private Function FormCapture(ByVal hWnd As IntPtr) As Bitmap
@@ -536,7 +555,13 @@ Partial Public Class frmMain
     End Function
 
     Public Function Go2XY(ByVal s As String) As Point
-        Throw New NotImplementedException()
+        ' The inverse of XY2Go. A colour prefix ends at the colon; the letters skip I and row DG
+        ' is the top line, Y = 0. The localised "Pass", or any text that names no point of the
+        ' board, gives Passo.
+        s = UCase(Trim(Mid(s & "", InStr(s & "", ":") + 1)))
+        Dim P As New Point(InStr(Coordinate, Strings.Left(s, 1)) - 1, DG - CInt(Val(Mid(s, 2))))
+        If s = "" Or s = UCase(D("Pass", -1)) Or P.X < 0 Or P.X > DG1 Or P.Y < 0 Or P.Y > DG1 Then Return Passo
+        Return P
     End Function
 
 End Class
