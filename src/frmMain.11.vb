@@ -120,7 +120,17 @@ Partial Public Class frmMain
             If VersioneStringToInteger(VerS) > 1005004 Then
                 txtTempo.Text = VRead(.ReadLine, "LastMainTime=", "", LoadGood, Integer.MinValue, Integer.MinValue)
                 txtLuogo.Text = VRead(.ReadLine, "LastPlace=", "", LoadGood, Integer.MinValue, Integer.MinValue)
-                cboRegoleV.SelectedIndex = VRead(.ReadLine, "LastRules=", 2, LoadGood, 0, 4)
+                ' The custom rule set is read before LastRules may select it.
+                s = VRead(.ReadLine, "LastRuleDetails=", "", LoadGood)
+                If Len(s) > 6 Then
+                    RegolePersonalizzate.ConteggioTerritorio = (Mid(s, 1, 1) = "1")
+                    RegolePersonalizzate.SuicidioAmmesso = (Mid(s, 2, 1) = "1")
+                    RegolePersonalizzate.Ko = Val(Mid(s, 3, 2))
+                    RegolePersonalizzate.HandicapInHoshi = (Mid(s, 5, 1) = "1")
+                    RegolePersonalizzate.IllecitoSconfitta = (Mid(s, 6, 1) = "1")
+                    RegolePersonalizzate.Nome = Mid(s, 7)
+                End If
+                cboRegoleV.SelectedIndex = VRead(.ReadLine, "LastRules=", 2, LoadGood, 0, 5)
             End If
             chkMassimizza.Checked = VRead(.ReadLine, "Maximise=", False, LoadGood, Integer.MinValue, Integer.MinValue)
             chkBeep.Checked = VRead(.ReadLine, "PlayBeep=", False, LoadGood, Integer.MinValue, Integer.MinValue)

@@ -76,6 +76,10 @@ Partial Public Class frmMain
         stream.WriteLine("LastLiveFormWidth=" & Format$(WCD.Clipping.Width))
         stream.WriteLine("LastMainTime=" & txtTempo.Text)
         stream.WriteLine("LastPlace=" & txtLuogo.Text)
+        ' The custom rule set, laid out as the .vk Details line and followed by its name.
+        With RegolePersonalizzate
+            stream.WriteLine("LastRuleDetails=" & Bool01(.ConteggioTerritorio) & Bool01(.SuicidioAmmesso) & Format(.Ko, "00") & Bool01(.HandicapInHoshi) & Bool01(.IllecitoSconfitta) & .Nome)
+        End With
         stream.WriteLine("LastRules=" & Format$(cboRegoleV.SelectedIndex))
         stream.WriteLine("Maximise=" & Format$(chkMassimizza.Checked))
         stream.WriteLine("PlayBeep=" & Format$(chkBeep.Checked))

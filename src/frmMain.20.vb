@@ -151,8 +151,6 @@ Partial Public Class frmMain
         lblRegole.Text = D("&Rules:", Lingua).Replace("&", "")
         lblRegoleV.Text = D("&Rules:", Lingua)
         Rotazione = cboRegoleV.SelectedIndex
-        ' A saved index of 0 is restored as 5.
-        If Rotazione = 0 Then Rotazione = 5
         InizializzaRegoleV(Lingua)
         cboRegoleV.SelectedIndex = Rotazione
         cmdRegoleV.Text = D("Details...", Lingua)

@@ -157,39 +157,39 @@ Partial Public Class frmMain
 
     Private Sub cboRegoleV_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboRegoleV.SelectedIndexChanged
 
-        ' Each index sets a complete rule set. Any index past the fixed ones takes the custom
-        ' rules.
+        ' Each index sets a complete rule set, named as the combo lists it: a language switch
+        ' refills the combo before L changes. Any index past the fixed ones takes the custom rules.
         Select Case cboRegoleV.SelectedIndex
             Case 0
-                Regole.Nome = D("AGA", -1)
+                Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = False
                 Regole.Ko = 2
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = False
             Case 1
-                Regole.Nome = D("Chinese", -1)
+                Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = False
                 Regole.Ko = 1
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = False
             Case 2
-                Regole.Nome = D("Japanese", -1)
+                Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = True
                 Regole.SuicidioAmmesso = False
                 Regole.Ko = 0
                 Regole.HandicapInHoshi = True
                 Regole.IllecitoSconfitta = True
             Case 3
-                Regole.Nome = D("GOE", -1)
+                Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = True
                 Regole.Ko = 4
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = True
             Case 4
-                Regole.Nome = D("NZ", -1)
+                Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = True
                 Regole.Ko = 2
@@ -526,6 +526,30 @@ Partial Public Class frmMain
 
     Private Sub cmdMiniGoban_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd0.Click, cmdSX.Click, cmdDX.Click
         Throw New NotImplementedException()
+    End Sub
+
+    Private Sub cmdRegole_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdRegole.Click
+
+        ' An open modeless dialog is only brought forward: ShowDialog would throw, and reloading
+        ' would drop the user's edits.
+        If frmRules.Visible Then frmRules.Activate() : Exit Sub
+        ' The dialog opens under the button that called it, within the screen; a True Tag makes
+        ' it load the current rules.
+        Dim P As Point = sender.PointToScreen(New Point(0, sender.Height))
+        frmRules.Location = New Point(Math.Min(P.X, My.Computer.Screen.Bounds.Width - frmRules.Width), Math.Min(P.Y, My.Computer.Screen.Bounds.Height - frmRules.Height))
+        frmRules.Tag = True
+        ' From the Video tab during an analysis the dialog is modeless, so the analysis goes on
+        ' and its OK rebuilds the list; elsewhere it is modal and the list is rebuilt here.
+        If sender Is cmdRegoleV And Status <> S_Start Then
+            frmRules.Show(Me)
+        ElseIf frmRules.ShowDialog(Me) = DialogResult.OK Then
+            RicostruzioneLista()
+        End If
+
+    End Sub
+
+    Private Sub cmdRegoleV_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdRegoleV.Click
+        cmdRegole_Click(sender, e)
     End Sub
 
     Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult

@@ -615,6 +615,16 @@ Partial Public Class frmMain
         ' Applies the default sharpening values before LoadINI, so saved settings override them.
         txtUSM_TextChanged(Me, Nothing)
 
+        ' The default rules come before LoadINI, which may then select the saved preset or custom set.
+        Regole.Nome = D("Japanese", -1)
+        Regole.ConteggioTerritorio = True
+        Regole.SuicidioAmmesso = False
+        Regole.Ko = 0
+        Regole.HandicapInHoshi = True
+        Regole.IllecitoSconfitta = True
+        RegolePersonalizzate = Regole
+        RegolePersonalizzate.Nome = D("Customised", -1)
+
         LoadINI()
 
         If String.IsNullOrEmpty(Traduzione) And (String.IsNullOrEmpty(UserName) Or String.IsNullOrEmpty(UserAddress)) Then
@@ -638,15 +648,6 @@ Partial Public Class frmMain
         PuliziaFile(True)
 
         H = HandicapNew()
-
-        Regole.Nome = D("Japanese", -1)
-        Regole.ConteggioTerritorio = True
-        Regole.SuicidioAmmesso = False
-        Regole.Ko = 0
-        Regole.HandicapInHoshi = True
-        Regole.IllecitoSconfitta = True
-        RegolePersonalizzate = Regole
-        RegolePersonalizzate.Nome = D("Customised", -1)
 
         fraVisualizzazione.Text = D("&Display (these options may slow down VideoKifu)", -1)
 

@@ -405,6 +405,7 @@ Partial Public Class frmMain
                     Aggiorna = Aggiorna Or 1
                     Regole.HandicapInHoshi = False
                     Regole.Nome = D("Customised", -1)
+                    RegolePersonalizzate = Regole
                     ' Setting SelectedIndex to the value it already has raises no
                     ' SelectedIndexChanged, so the handler is called directly to apply the custom
                     ' rules.

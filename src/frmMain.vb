@@ -272,7 +272,7 @@ Partial Public Class frmMain
     Private PrimoTime(,) As Integer
     Private QOld As Image(Of Gray, Byte)
     Private RaiseFlag As Boolean
-    Private RegolePersonalizzate As Regolamento
+    Friend RegolePersonalizzate As Regolamento
     ''' <summary>
     ''' Inside this class this field hides the Visual Basic Rnd function.
     ''' </summary>

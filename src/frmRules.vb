@@ -105,6 +105,11 @@ Public Class frmRules
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         Regole = Nuove
+        ' A set that matches no preset becomes the custom one, and the combo shows the matching
+        ' preset; passing through -1 makes the combo apply it even when its index stays the same.
+        If TipoRegole(Nuove) = R_Personalizzato Then My.Forms.frmMain.RegolePersonalizzate = Nuove
+        My.Forms.frmMain.cboRegoleV.SelectedIndex = -1
+        My.Forms.frmMain.cboRegoleV.SelectedIndex = TipoRegole(Nuove)
         ' A modal caller reads DialogResult instead; only a modeless dialog refreshes the main
         ' list here.
         If Not Modal Then
