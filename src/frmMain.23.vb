@@ -543,6 +543,11 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    Private Sub cmdPosizioneNero_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPosizioneNero.Click
+        ' Hiding the button confirms the side and ends the wait in SceltaPosizioneNero.
+        cmdPosizioneNero.Visible = False
+    End Sub
+
     Private Sub cmdPunteggio_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPunteggio.Click
         ' Before two walls can cross the board no game is finished enough to be counted.
         If NumeroMossa() < 2 * DG Then

@@ -192,11 +192,39 @@ Partial Public Class frmMain
     End Sub
 
     Private Function CreazioneElencoAvvisi(ByVal Prefisso As String) As String()
-        Throw New NotImplementedException()
+        ' One line per move left with a warning, as the list shows it, e.g. "  005. W: A9 (suicide
+        ' move)"; a certain move is no warning. Element 0 holds them all for the SGF comment,
+        ' element 1 the first ten for the message box.
+        Dim Elenco As String = "", Breve As String = "", n As Integer = 0
+        For i As Integer = 0 To lstMosse.Rows.Count - 2
+            Dim A As Integer = Partita.Avvisi(i) And Not I_MossaAffidabile
+            If A <> 0 Then
+                Dim Riga As String = vbCrLf & Prefisso & CStr(lstMosse(0, i).Value) & CStr(lstMosse(1, i).Value) & AvvisiTestuali(A, " (", ")")
+                Elenco &= Riga
+                n += 1
+                If n <= 10 Then
+                    Breve &= Riga
+                ElseIf n = 11 Then
+                    Breve &= vbCrLf & D("  [...] Look the complete list up in the SGF file.", -1)
+                End If
+            End If
+        Next
+        If n = 0 Then Return {"", ""}
+        Return {D("Warning list:", -1) & Elenco, D("Warning list:", -1) & Breve}
     End Function
 
     Private Function CreazioneKifuSGF() As String
-        Throw New NotImplementedException()
+        ' Both outputs are rotated to Black's side, so it is chosen first. The writers ignore
+        ' errors, so the report looks for the files they name.
+        BarraDiStato(D("Selecting point of view for SGF file and/or kifu.", -1), False, False)
+        SceltaPosizioneNero()
+        Dim Nome As String = CalcolaFileSGF(False)(0)
+        Dim Esito As String = If(File.Exists(Nome), D("SGF file saved at the address:", -1) & vbCrLf & Nome, D("The SGF file can not be saved.", -1))
+        If chkKifu.Checked Then
+            Nome = SaveKifu()
+            Esito &= vbCrLf & vbCrLf & If(File.Exists(Nome), D("Kifu saved at the address:", -1) & vbCrLf & Nome, D("The kifu can not be saved.", -1))
+        End If
+        Return Esito
     End Function
 
     Private Sub CreazionePopupGoban(ByVal p As Point)
