@@ -8,21 +8,21 @@ Public Class frmAbout
     Private Sub BrowserEClipboard(ByVal Indirizzo As String, Optional ByVal eMail As String = "",
                                   Optional ByVal SoloClipboard As Boolean = False)
 
-        If SoloClipboard = False Then
-
-            If String.IsNullOrEmpty(eMail) = False Then
-                ' Opens a mail to the clicked address with the other author in CC.
-                Shell(DefaultBrowser & " mailto://" & Indirizzo & "?subject=VideoKifu-v" & Versione & "&CC=" & eMail, AppWinStyle.Hide)
-            Else
-                Shell(DefaultBrowser & " " & Indirizzo, AppWinStyle.NormalFocus)
-            End If
-
-        End If
-
         Try
             ' The address is copied even when the browser is also opened. Clipboard errors are
-            ' ignored.
+            ' ignored, and so is a browser that cannot start (none in the registry, as under Mono).
             Clipboard.SetText(Indirizzo)
+
+            If SoloClipboard = False Then
+
+                If String.IsNullOrEmpty(eMail) = False Then
+                    ' Opens a mail to the clicked address with the other author in CC.
+                    Shell(DefaultBrowser & " mailto://" & Indirizzo & "?subject=VideoKifu-v" & Versione & "&CC=" & eMail, AppWinStyle.Hide)
+                Else
+                    Shell(DefaultBrowser & " " & Indirizzo, AppWinStyle.NormalFocus)
+                End If
+
+            End If
         Catch ex As Exception
             'Posso ignorare l'errore perchè ci ho provato
         End Try

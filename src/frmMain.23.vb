@@ -521,7 +521,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub cmdInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdInfo.Click
-        Throw New NotImplementedException()
+        frmAbout.ShowDialog()
     End Sub
 
     Private Sub cmdMiniGoban_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd0.Click, cmdSX.Click, cmdDX.Click
