@@ -118,9 +118,9 @@ Partial Public Class frmMain
         cboFPS.SelectedIndex = Math.Max(0, Math.Min(VFPindex, cboFPS.Items.Count - 1))
         chkDisableTracking.Text = D("&Disable automatic grid tracking", Lingua)
         chkUSM.Text = D("&Unsharp mask", Lingua)
-        lblFattore.Text = D("Amount (%):", -1)
-        lblRaggio.Text = D("Radius (pixels):", -1)
-        lblSoglia.Text = D("Threshold (levels):", -1)
+        lblFattore.Text = D("Amount (%):", Lingua)
+        lblRaggio.Text = D("Radius (pixels):", Lingua)
+        lblSoglia.Text = D("Threshold (levels):", Lingua)
 
         tipInfo.SetToolTip(cmdElabora, D("Start/pause processing", Lingua))
         tipInfo.SetToolTip(cmdGriglia, D("Manually realign the grid", Lingua))
