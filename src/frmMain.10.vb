@@ -177,10 +177,9 @@ Partial Public Class frmMain
         CV_Autogamma(FileAttuale)
         Emgu.CV.CvInvoke.LUT(FileAttuale, Sigmoid, FileAttuale)
         If chkUSM.Checked Then
-            ' Typed values are clamped: factor 1–1000 becomes 0.01–10, and threshold is 0–255. The
-            ' radius accepts a comma as the decimal mark and is scaled ×10, clamped to 1–100, then
-            ' divided by 10, so "2,5" gives 2.5. Non-numeric text falls to the minimum.
-            CV_UnSharpMasking(FileAttuale, Math.Max(1, Math.Min(CInt(Val(txtFattore.Text)), 1000)) / 100, Math.Max(1, Math.Min(CInt(10 * Val(txtRaggio.Text.Replace(",", "."))), 100)) / 10, Math.Max(0, Math.Min(CInt(Val(txtSoglia.Text)), 255)))
+            ' USM holds the panel's clamped values (txtUSM_TextChanged); the factor 1–1000 %
+            ' becomes 0.01–10.
+            CV_UnSharpMasking(FileAttuale, USM.Fattore / 100, USM.Raggio, USM.Soglia)
         End If
         If Not IsNothing(FrameBN) Then
             FrameBNOld = FrameBN.Clone()

@@ -518,6 +518,11 @@ Partial Public Class frmMain
             Valore = Max(trbSoglia.Minimum, Min(CInt((Sqrt(bB * bB - 4 * aB * (cB - Fattore)) - bB) / (2 * aB)), trbSoglia.Maximum))
             If trbSoglia.Value <> Valore Then trbSoglia.Value = Valore
         End If
+        ' USM is the one setting that LoadFrame and frmUSM use: typed values are clamped, the radius
+        ' takes a comma as decimal mark ("2,5" gives 2.5), and non-numeric text falls to the minimum.
+        USM.Fattore = Max(1, Min(CInt(Val(txtFattore.Text)), 1000))
+        USM.Raggio = Max(1, Min(CInt(10 * Val(txtRaggio.Text.Replace(",", "."))), 100)) / 10
+        USM.Soglia = Max(0, Min(CInt(Val(txtSoglia.Text)), 255))
     End Sub
 
     Private Sub txtWebcam_KeyPress(sender As Object, e As KeyPressEventArgs) Handles txtWebcam.KeyPress
