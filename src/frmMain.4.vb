@@ -21,7 +21,18 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Function CercaDecentrata(ByVal x As Integer, ByVal y As Integer, ByVal Colore As Integer) As Integer
-        Throw New NotImplementedException()
+        ' A stone off its intersection: the disc is looked for a third of a cell away in eight
+        ' directions, against the board colour (black under half its luma, white halfway to 255).
+        ' The direction found, 1 to 8, or 0.
+        Dim Passo As Double = DimensionePietra(x, y, D_DimensioneMinSuGriglia) / 3
+        Dim Luma As Double = 0.299 * GobanRGB.R + 0.587 * GobanRGB.G + 0.114 * GobanRGB.B
+        If Passo <= 0 Then Return 0
+        For k As Integer = 1 To 8
+            Dim Punto As New Point(CInt(Goban(x, y).X + Passo * Math.Cos(k * Math.PI / 4)), CInt(Goban(x, y).Y - Passo * Math.Sin(k * Math.PI / 4)))
+            Dim L As Double = AnalizzaIncrocio(Punto, FileAttuale, FileHLS, 0, x, y)(1)
+            If L > 0 AndAlso (Colore = 1 And L < Luma / 2 Or Colore = -1 And L > (Luma + 255) / 2) Then Return k
+        Next
+        Return 0
     End Function
 
     Private Function CheckCatture(ByVal x As Integer, ByVal y As Integer, ByVal n As Integer) As Integer
@@ -61,7 +72,27 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckPresenzaPietre(ByVal Caratt(,,) As Double, ByVal Spostamento As Point, ByVal n As Integer) As Double
-        Throw New NotImplementedException()
+        ' The stones of position n, read through the grid moved by Spostamento - (1, 1): black ones
+        ' darker and white ones brighter than the mean of the empty points score what they differ.
+        Dim Vuoti As Integer = 0
+        Dim Media As Double = 0
+        Dim Punteggio As Double = 0
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                If Partita.Posizione(x, y, n) = 0 Then
+                    Media += Caratt(1, x + Spostamento.X, y + Spostamento.Y)
+                    Vuoti += 1
+                End If
+            Next
+        Next
+        If Vuoti = 0 Then Return 0
+        Media /= Vuoti
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                Punteggio += Math.Max(0, (Media - Caratt(1, x + Spostamento.X, y + Spostamento.Y)) * Partita.Posizione(x, y, n))
+            Next
+        Next
+        Return Punteggio
     End Function
 
     Private Function CheckSintassiLista() As Boolean
@@ -69,19 +100,68 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal Flag As Boolean) As Boolean
-        Throw New NotImplementedException()
+        ' True when the grid has not moved: the mean shift of the intersections (with Flag, the
+        ' largest one, as the start needs) stays under Soglia cells.
+        If DG1 <= 0 Then Return False
+        Dim Cella As Double = (Modulo(Nuovo(0, 0), Nuovo(DG1, 0)) + Modulo(Nuovo(DG1, 0), Nuovo(DG1, DG1)) +
+                               Modulo(Nuovo(DG1, DG1), Nuovo(0, DG1)) + Modulo(Nuovo(0, DG1), Nuovo(0, 0))) / (4 * DG1)
+        Dim Somma As Double = 0
+        Dim Massimo As Double = 0
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                Dim d As Double = Modulo(Nuovo(x, y), Vecchio(x, y))
+                Somma += d
+                Massimo = Math.Max(Massimo, d)
+            Next
+        Next
+        Return If(Flag, Massimo, Somma / (DG * DG)) < Soglia * Cella
     End Function
 
     Private Function CheckVuoto(ByVal p As Point) As Boolean
-        Throw New NotImplementedException()
+        ' Empty looks like the board: luma and chroma near those of GobanRGB, where a stone of
+        ' either colour has no chroma.
+        If p.X < 0 Or p.Y < 0 Or p.X > DG1 Or p.Y > DG1 Then Return False
+        Dim Dati() As Double = AnalizzaIncrocio(Goban(p.X, p.Y), FileAttuale, FileHLS, 0, p.X, p.Y)
+        Dim Media As Double = (CInt(GobanRGB.R) + GobanRGB.G + GobanRGB.B) / 3
+        Dim Croma As Double = Math.Sqrt((Media - GobanRGB.R) ^ 2 + (Media - GobanRGB.G) ^ 2 + (Media - GobanRGB.B) ^ 2)
+        Dim Luma As Double = 0.299 * GobanRGB.R + 0.587 * GobanRGB.G + 0.114 * GobanRGB.B
+        Return Math.Sqrt((Dati(1) - Luma) ^ 2 + (Dati(2) - Croma) ^ 2) < 50
     End Function
 
     Private Function CheckVuotoGlobale(ByVal n As Integer) As Integer
-        Throw New NotImplementedException()
+        ' The points empty in position n that do not look empty, as a hand over the board makes.
+        Dim Dubbi As Integer = 0
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                If Partita.Posizione(x, y, n) = 0 AndAlso Not CheckVuoto(New Point(x, y)) Then Dubbi += 1
+            Next
+        Next
+        Return Dubbi
     End Function
 
     Private Sub ColoreMedioGoban()
-        Throw New NotImplementedException()
+        ' The median colour of the cell centres, where neither lines nor (mostly) stones lie.
+        Dim Canali(2) As List(Of Byte)
+        For c As Integer = 0 To 2
+            Canali(c) = New List(Of Byte)
+        Next
+        For x As Integer = 0 To DG1 - 1
+            For y As Integer = 0 To DG1 - 1
+                Dim Centro As New Point((Goban(x, y).X + Goban(x + 1, y).X + Goban(x, y + 1).X + Goban(x + 1, y + 1).X) \ 4,
+                                        (Goban(x, y).Y + Goban(x + 1, y).Y + Goban(x, y + 1).Y + Goban(x + 1, y + 1).Y) \ 4)
+                If PuntoInterno(Centro) Then
+                    For c As Integer = 0 To 2
+                        Canali(c).Add(FileAttuale.Data(Centro.Y, Centro.X, c))
+                    Next
+                End If
+            Next
+        Next
+        If Canali(0).Count = 0 Then Exit Sub
+        For c As Integer = 0 To 2
+            Canali(c).Sort()
+        Next
+        Dim m As Integer = Canali(0).Count \ 2
+        GobanRGB = Color.FromArgb(Canali(2)(m), Canali(1)(m), Canali(0)(m))
     End Sub
 
     Private Function ColoreMossa(ByVal n As Integer) As String
@@ -93,7 +173,18 @@ Partial Public Class frmMain
     End Function
 
     Private Sub CompletaRitaglio(ByRef Img As Image(Of Bgr, Byte), ByVal Lato As Integer, ByVal E As PointF)
-        Throw New NotImplementedException()
+        ' Near the frame edge the crop comes out short: it is padded to Lato with black on the sides
+        ' that fell outside, so the zoom stays centred on the pointer.
+        If Img.Width >= Lato And Img.Height >= Lato Then Exit Sub
+        Dim P As Point
+        P.X = E.X * picFrame.Image.Width / picFrame.Width
+        P.Y = E.Y * picFrame.Image.Height / picFrame.Height
+        Dim Raggio As Integer = (Lato \ 5 - 1) \ 2
+        Dim Sinistra As Integer = Math.Min(Lato - Img.Width, 5 * Math.Max(0, Raggio - P.X))
+        Dim Sopra As Integer = Math.Min(Lato - Img.Height, 5 * Math.Max(0, Raggio - P.Y))
+        Dim Bordata As New Image(Of Bgr, Byte)(Lato, Lato)
+        CvInvoke.CopyMakeBorder(Img, Bordata, Sopra, Lato - Img.Height - Sopra, Sinistra, Lato - Img.Width - Sinistra, BorderType.Constant, New MCvScalar())
+        Img = Bordata
     End Sub
 
     Private Function CoordinateHoshi() As String
@@ -101,7 +192,8 @@ Partial Public Class frmMain
     End Function
 
     Private Sub CopiaGoban(ByVal Da(,) As Point, ByRef A(,) As Point)
-        Throw New NotImplementedException()
+        ' A new array each time, since the destination may never have been allocated.
+        A = CType(Da.Clone(), Point(,))
     End Sub
 
     Private Sub CopiaPartitaSenzaPosizione(ByVal Da As Integer, ByVal A As Integer)
@@ -125,15 +217,54 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub CV_Autogamma(ByRef Img As Image(Of Bgr, Byte))
-        Throw New NotImplementedException()
+        ' The gamma that brings the mean grey level to mid-range, applied through a lookup table.
+        Dim Grigio As Image(Of Gray, Byte) = Img.Convert(Of Gray, Byte)()
+        Dim Somma As Double = 0
+        Dim Campioni As Integer = 0
+        For y As Integer = 0 To Grigio.Height - 1 Step 4
+            For x As Integer = 0 To Grigio.Width - 1 Step 4
+                Somma += Grigio.Data(y, x, 0)
+                Campioni += 1
+            Next
+        Next
+        Dim Media As Double = Math.Max(1, Math.Min(254, Somma / Campioni))
+        Dim Gamma As Double = Math.Log(0.5) / Math.Log(Media / 255)
+        Dim Tabella As New Matrix(Of Byte)(256, 1)
+        For i As Integer = 0 To 255
+            Tabella(i, 0) = CByte(255 * (i / 255) ^ Gamma)
+        Next
+        CvInvoke.LUT(Img, Tabella, Img)
     End Sub
 
     Private Function CV_DifferenceOfGaussians(ByVal Img As Image(Of Bgr, Byte)) As Image(Of Gray, Byte)
-        Throw New NotImplementedException()
+        ' Thin dark lines and edges: a wide blur minus a narrow one is positive on them, and the
+        ' difference above a few grey levels becomes white on black.
+        Dim Grigio As Image(Of Gray, Byte) = Img.Convert(Of Gray, Byte)()
+        Dim Stretta As New Image(Of Gray, Byte)(Grigio.Width, Grigio.Height)
+        Dim Larga As New Image(Of Gray, Byte)(Grigio.Width, Grigio.Height)
+        CvInvoke.GaussianBlur(Grigio, Stretta, New Size(0, 0), 1)
+        CvInvoke.GaussianBlur(Grigio, Larga, New Size(0, 0), 3)
+        CvInvoke.AddWeighted(Larga, 1, Stretta, -1, 0, Larga)
+        Return Larga.ThresholdBinary(New Gray(8), New Gray(255))
     End Function
 
     Private Sub CV_UnSharpMasking(ByRef Img As Image(Of Bgr, Byte), ByVal Fattore As Double, ByVal Raggio As Double, ByVal Soglia As Integer)
-        Throw New NotImplementedException()
+        ' Img + Fattore * (Img - blurred Img), with Raggio as the blur's sigma; where the detail is
+        ' under Soglia the pixel is left as it was.
+        Dim Sfocata As New Image(Of Bgr, Byte)(Img.Width, Img.Height)
+        Dim Nitida As New Image(Of Bgr, Byte)(Img.Width, Img.Height)
+        CvInvoke.GaussianBlur(Img, Sfocata, New Size(0, 0), Raggio)
+        CvInvoke.AddWeighted(Img, 1 + Fattore, Sfocata, -Fattore, 0, Nitida)
+        If Soglia > 0 Then
+            For y As Integer = 0 To Img.Height - 1
+                For x As Integer = 0 To Img.Width - 1
+                    For c As Integer = 0 To 2
+                        If Math.Abs(CInt(Img.Data(y, x, c)) - Sfocata.Data(y, x, c)) < Soglia Then Nitida.Data(y, x, c) = Img.Data(y, x, c)
+                    Next
+                Next
+            Next
+        End If
+        Img = Nitida
     End Sub
 
     Public Function Decrypt(ByVal inputInString As String, Optional ByVal Password As String = "") As String

@@ -512,7 +512,40 @@ Partial Public Class frmMain
     End Function
 
     Private Sub FineElaborazione()
-        Throw New NotImplementedException()
+        ' The end of an analysis. Before any start only the preview stops, at the end of the file.
+        tmrVideo.Enabled = False
+        tmrArresta.Enabled = False
+        If Status = S_Start Then Exit Sub
+        TerminaSalvataggioVideo(False)
+        bgwSuperFunzione.CancelAsync()
+        Semaforo = 1
+        ' frmEndgame keeps the candidate ending the user picks and gives back its move count; the
+        ' moves found after it go.
+        If VKTerminali.Count > 0 Then
+            frmEndgame.Tag = True
+            frmEndgame.ShowDialog(Me)
+            Dim Mosse As Integer = CInt(Val(CStr(frmEndgame.Tag)))
+            If Mosse > 0 AndAlso Mosse < lstMosse.Rows.Count - 1 Then
+                While lstMosse.Rows.Count - 1 > Mosse
+                    lstMosse.Rows.RemoveAt(lstMosse.Rows.Count - 2)
+                End While
+                RicostruzionePosizioneELista(False)
+            End If
+            VKTerminali.Clear()
+        End If
+        ' With no game found (White never played) the analysis stays paused and can be resumed.
+        Status = If(Fase > 2, S_End, S_Pause)
+        cmdElabora.ImageKey = "cmdPlay.png"
+        cmdElabora.Enabled = (Status = S_Pause)
+        cmdArresta.Enabled = False
+        cmdCreate.Enabled = (Fase > 2)
+        If Not IsNothing(FileAttuale) Then picFrame.Image = FileAttuale.ToBitmap()
+        picEquazione.Visible = False
+        DisegnaDecorazioniGoban(True, True, FontStyle.Bold, -1, False)
+        BarraDiStato(D("Processing completed.", -1), False, False)
+        DeMassimizzaForm()
+        Enabler(True, False, False)
+        If lstMosse.Rows.Count > 1 Then cmdMiniGoban_Click(cmd0, EventArgs.Empty)
     End Sub
 
     Private Function FormattaPunti(ByVal Punti As Double) As String
@@ -528,11 +561,21 @@ Partial Public Class frmMain
     End Function
 
     Private Function FrameDaQ(ByVal p As Point) As PointF
-        Throw New NotImplementedException()
+        ' The inverse of QDaFrame: a point of the rectified image back into the frame.
+        If IsNothing(MatriceInversa) Then Return p
+        Return CvInvoke.PerspectiveTransform({CType(p, PointF)}, MatriceInversa)(0)
     End Function
 
     Private Function FrazioneGobanCoperto(ByVal n As Integer) As Double
-        Throw New NotImplementedException()
+        ' The share of the intersections that hold a stone in position n; none while no grid is known.
+        If DG <= 0 Then Return 0
+        Dim Pietre As Integer = 0
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                If Partita.Posizione(x, y, n) <> 0 Then Pietre += 1
+            Next
+        Next
+        Return Pietre / (DG * DG)
     End Function
 
     Public Function Go2XY(ByVal s As String) As Point
