@@ -511,13 +511,68 @@ Partial Public Class frmMain
 
     End Sub
 
+    Private Sub cmdDestinazione_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDestinazione.Click
+        ' The folder ends with "\", as the output names are joined to it as they are.
+        dlgFolder.SelectedPath = txtDestinazione.Text.TrimEnd("\"c)
+        If dlgFolder.ShowDialog() = DialogResult.OK Then
+            txtDestinazione.Text = dlgFolder.SelectedPath
+            If Strings.Right(txtDestinazione.Text, 1) <> "\" Then txtDestinazione.Text &= "\"
+        End If
+    End Sub
+
     Private Sub cmdElabora_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdElabora.Click
-        Throw New NotImplementedException()
+        ' Start, pause and resume. A pause is taken by tmrVideo at the end of its tick (Semaforo
+        ' 0), which then sets Status 2 and the Play image.
+        Select Case Status
+            Case S_Start
+                ' A new game: every output file is named after it.
+                VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
+                MassimizzaForm()
+                InizioAnalisi = Now
+                Fase = 1
+                Status = S_Run
+                OGSTimersManagement()
+                If Analisi = 1 AndAlso Not bgwSalvaFrame.IsBusy Then bgwSalvaFrame.RunWorkerAsync()
+                cboRotazione.Enabled = False
+                lblRegole.Enabled = False
+                cboRegoleV.Enabled = False
+            Case S_Run
+                Semaforo = 0
+                Exit Sub
+            Case S_Pause
+                Status = S_Run
+            Case Else
+                Exit Sub
+        End Select
+        Semaforo = 1
+        cmdElabora.ImageKey = "cmdPause.png"
+        tmrVideo.Enabled = True
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExit.Click
         ' FormClosing asks for confirmation, saves and cleans up, as the close box does.
         Close()
+    End Sub
+
+    Private Sub cmdFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdFile.Click
+        ' A video becomes the source and a .vk reloads a saved analysis, as from the command
+        ' line; a game already analysed or loaded is cleared first.
+        With dlgBrowser
+            .Filter = D("VideoKifu files|*.asf;*.avi;*.flv;*.m4v;*.mkv;*.mov;*.mp4;*.mpg;*.mpeg;*.webm;*.wmv;*.vk|All files|*.*", -1)
+            .FilterIndex = 0
+            .FileName = ""
+            If .ShowDialog() <> DialogResult.OK Then Exit Sub
+            If Status <> S_Start Or CaricatoVK Then ResetGlobale()
+            txtFile.Text = .FileName
+        End With
+        NomeSorgenteVideo = txtFile.Text
+        If txtFile.Text.ToLower.EndsWith(".vk") Then
+            LoadVK()
+            Exit Sub
+        End If
+        ' Checking optFile opens the source through its CheckedChanged.
+        If optFile.Checked Then SorgenteVideo(True) Else optFile.Checked = True
+        InizializzaSliderMosse()
     End Sub
 
     Private Sub cmdInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdInfo.Click

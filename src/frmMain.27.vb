@@ -255,6 +255,10 @@ Partial Public Class frmMain
         CheckDimensioneKifu()
     End Sub
 
+    Private Sub txtDestinazione_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDestinazione.DoubleClick
+        cmdDestinazione_Click(sender, e)
+    End Sub
+
     Private Sub txtDestinazione_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDestinazione.Enter
         txtDestinazione.SelectAll()
     End Sub
@@ -283,6 +287,10 @@ Partial Public Class frmMain
             txtEvento.Text = Testo
             txtEvento.SelectAll()
         End If
+    End Sub
+
+    Private Sub txtFile_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFile.DoubleClick
+        cmdFile_Click(sender, e)
     End Sub
 
     Private Sub txtFile_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFile.Enter
