@@ -123,9 +123,9 @@ Public Class frmBroadcast
 
                 ' These placeholder values select the default server, whose page shows games under
                 ' the alias. A blank alias is shown as "anonymous".
-                If txtFTPDestination.Text = "ftp://ftp.gobroadcast.example/" AndAlso txtFTPPassword.Text = "YOUR_FTP_PASSWORD" AndAlso
-                   txtFTPUsername.Text = "YOUR_FTP_USERNAME" Then Me.txtWarnings.Text = D("Games will be streamed and stored in ""$$$"" section of:" + vbNewLine +
-                                                                                          "https://gobroadcast.example/", -1).Replace("$$$", alias_) _
+                If txtFTPDestination.Text = "ftp://ftp.kifu-archive.example/" AndAlso txtFTPPassword.Text = "<FTP_PASSWORD>" AndAlso
+                   txtFTPUsername.Text = "<FTP_USERNAME>" Then Me.txtWarnings.Text = D("Games will be streamed and stored in ""$$$"" section of:" + vbNewLine +
+                                                                                          "https://kifu-archive.example/", -1).Replace("$$$", alias_) _
                 Else Me.txtWarnings.Text = ""
 
                 If Not (txtFTPDestination.Text.StartsWith("ftp://") And txtFTPDestination.Text.EndsWith("/") And Len(txtFTPDestination.Text) >= 11 And Not String.IsNullOrEmpty(txtFTPUsername.Text)) Then
@@ -190,7 +190,7 @@ Public Class frmBroadcast
         If frmMain.lstMosse.Rows.Count > 1 Then
             VKTV = Settings : VKTV.FTPEnabled = chkFTP.Checked : VKTV.GameID = VKTVtemp.GameID
 
-            save = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), False) & vbNewLine
+            save = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), False)
             If save = "OK" Then txtWarnings.Text &= D("&OK", -1).Replace("&", "") Else txtWarnings.Text &= save
 
             VKTV = VKTVtemp
@@ -220,7 +220,7 @@ Public Class frmBroadcast
             ' prefix.
             If VKTV.FTPAlias <> FTPAliasold Then
                 save = System.IO.Path.GetFileName(frmMain.NomeFileCompleto(".sgf", False))
-                If VKTV.FTPDestination = "ftp://ftp.gobroadcast.example/" AndAlso Not FTPAliasold = "" Then save = "{" & FTPAliasold & "} " & save
+                If VKTV.FTPDestination = "ftp://ftp.kifu-archive.example/" AndAlso Not FTPAliasold = "" Then save = "{" & FTPAliasold & "} " & save
                 FTPdel(save, Settings)
             End If
             frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), True)

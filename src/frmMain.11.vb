@@ -55,7 +55,7 @@ Partial Public Class frmMain
             UserName = ""
             UserPassword = ""
             VKTV.FTPAlias = ""
-            VKTV.FTPDestination = "ftp://ftp.videokifu.example/"
+            VKTV.FTPDestination = "ftp://ftp.kifu-archive.example/"
             VKTV.FTPEnabled = False
             VKTV.FTPPassword = "<FTP_PASSWORD>"
             VKTV.FTPUsername = "<FTP_USERNAME>"
@@ -182,7 +182,7 @@ Partial Public Class frmMain
             ' beep or the rewrite below.
             VKTV.FTPAlias = VRead(.ReadLine, "FTPAlias=", "", LoadGoodVKTV, Integer.MinValue, Integer.MinValue)
             If VKTV.FTPAlias = "anonymous" Then VKTV.FTPAlias = "Anonymous"
-            VKTV.FTPDestination = VRead(.ReadLine, "FTPDestination=", "ftp://ftp.videokifu.example/", LoadGoodVKTV, Integer.MinValue, Integer.MinValue)
+            VKTV.FTPDestination = VRead(.ReadLine, "FTPDestination=", "ftp://ftp.kifu-archive.example/", LoadGoodVKTV, Integer.MinValue, Integer.MinValue)
             VKTV.FTPEnabled = VRead(.ReadLine, "FTPEnabled=", False, LoadGoodVKTV, Integer.MinValue, Integer.MinValue)
             VKTV.FTPPassword = Decrypt(VRead(.ReadLine, "FTPPassword=", "<FTP_PASSWORD>", LoadGoodVKTV, Integer.MinValue, Integer.MinValue), "")
             VKTV.FTPUsername = VRead(.ReadLine, "FTPUsername=", "<FTP_USERNAME>", LoadGoodVKTV, Integer.MinValue, Integer.MinValue)
@@ -192,7 +192,7 @@ Partial Public Class frmMain
             ' An empty or scheme-only destination with no credentials is treated as unset and gets
             ' the defaults back.
             If (VKTV.FTPDestination = "" Or VKTV.FTPDestination = "ftp://") And VKTV.FTPUsername = "" And VKTV.FTPPassword = "" Then
-                VKTV.FTPDestination = "ftp://ftp.videokifu.example/"
+                VKTV.FTPDestination = "ftp://ftp.kifu-archive.example/"
                 VKTV.FTPUsername = "<FTP_USERNAME>"
                 VKTV.FTPPassword = "<FTP_PASSWORD>"
             End If
