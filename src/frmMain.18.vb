@@ -30,7 +30,7 @@ Partial Public Class frmMain
         Dim file2 As TextWriter
         Dim FS As TextReader
 
-        It = "[VideoKifu by Paolo Ferri & Luca Rinaldi]" & vbCrLf
+        It = "[VideoKifu by GardeVex & Mario Welnoria]" & vbCrLf
 
         ' At least two rows are needed; positions are rows 0 to Count-2, and Count-1 is also the
         ' tag that opens the state section.

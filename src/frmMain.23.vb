@@ -610,6 +610,17 @@ Partial Public Class frmMain
         MostraRisultati()
     End Sub
 
+    Private Sub cmdSaveVK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSaveVK.Click
+        Dim Esistente As Boolean
+        Dim S As String = SaveVK(Esistente)
+        ' SaveVK returns the file, or a message after a space (a bare space: no game to name it).
+        If S.StartsWith(" ") Then
+            MsgBox(If(S = " ", D("It is impossible to save the analysis of the game.", -1), Mid(S, 2)), vbExclamation, "VideoKifu by Luca Bianchi & Paolo Verdi - " & D("Warning!", -1))
+        Else
+            MsgBox(D("Game analysis saved in the file:", -1) & vbCrLf & S, MsgBoxStyle.Information, "VideoKifu by Luca Bianchi & Paolo Verdi")
+        End If
+    End Sub
+
     Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult
         Throw New NotImplementedException()
     End Function
