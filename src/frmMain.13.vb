@@ -380,7 +380,7 @@ Partial Public Class frmMain
         Return SGF
     End Function
     Private Sub OGSReset(ByVal ResetAll As Boolean)
-        VKTV.OGSBlackID = "OGS_BLACK_ID"
+        VKTV.OGSBlackID = "1000002"
         VKTV.OGSBlackJWT = ""
         VKTV.OGSBlackPassword = "OGS_BLACK_PASSWORD"
         VKTV.OGSBlackToken = ""
@@ -388,7 +388,7 @@ Partial Public Class frmMain
         VKTV.OGSChat.Message = ""
         VKTV.OGSChat.Sent = True
         VKTV.OGSTimeout = 2001
-        VKTV.OGSWhiteID = "OGS_WHITE_ID"
+        VKTV.OGSWhiteID = "1000001"
         VKTV.OGSWhiteJWT = ""
         VKTV.OGSWhitePassword = "OGS_WHITE_PASSWORD"
         VKTV.OGSWhiteToken = ""

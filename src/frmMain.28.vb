@@ -52,7 +52,7 @@ Partial Public Class frmMain
         strPost = strPost & """aga_ranked"":false}"
 
         ' Black's token challenges White's player id, so Black is the challenger.
-        strResult = Await OGSRESTasync("https://online-go.com/api/v1/players/" & VKTV.OGSWhiteID & "/challenge/", "POST", "application/json", strPost, VKTV.OGSBlackToken)
+        strResult = Await OGSRESTasync(OGSServer & "/api/v1/players/" & VKTV.OGSWhiteID & "/challenge/", "POST", "application/json", strPost, VKTV.OGSBlackToken)
         If strResult.Contains(" error: ") Then Return strResult
 
         'OGS ritorna una sfida con il suo id e quello della partita
@@ -62,7 +62,7 @@ Partial Public Class frmMain
         If strJSON.Contains("Error: ") Then Return strJSON
         VKTV.OGSGameID = strJSON
         'Attenzione: La stringa OGSGameID viene estratta due volte, il verso "game_id": non va qui
-        strResult = Await OGSRESTasync("https://online-go.com/api/v1/me/challenges/" & VKTV.OGSChallengeID & "/accept/", "POST", "", "", VKTV.OGSWhiteToken)
+        strResult = Await OGSRESTasync(OGSServer & "/api/v1/me/challenges/" & VKTV.OGSChallengeID & "/accept/", "POST", "", "", VKTV.OGSWhiteToken)
         If strResult.Contains(" error: ") Then
             ' Cleared so later steps do not use a game that never started.
             VKTV.OGSGameID = ""

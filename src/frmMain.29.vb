@@ -24,10 +24,10 @@ Partial Public Class frmMain
         Try
             If IsBlack Then
                 WSClientBlack = New ClientWebSocket()
-                Await WSClientBlack.ConnectAsync(New Uri("wss://online-go.com"), CancelToken.Token)
+                Await WSClientBlack.ConnectAsync(New Uri("ws" & OGSServer.Substring(4)), CancelToken.Token)
             Else
                 WSClientWhite = New ClientWebSocket()
-                Await WSClientWhite.ConnectAsync(New Uri("wss://online-go.com"), CancelToken.Token)
+                Await WSClientWhite.ConnectAsync(New Uri("ws" & OGSServer.Substring(4)), CancelToken.Token)
             End If
         Catch ex As Exception
             Return False
@@ -127,7 +127,7 @@ Partial Public Class frmMain
 
         'Black credentials retrieval.
         '-------------------------------
-        OGSSession = Await OGSRESTasync("https://online-go.com/oauth2/token/", "POST", "application/x-www-form-urlencoded",
+        OGSSession = Await OGSRESTasync(OGSServer & "/oauth2/token/", "POST", "application/x-www-form-urlencoded",
                                         "client_id=YOUR_CLIENT_ID" +
                                         "&client_secret=YOUR_CLIENT_SECRET" +
                                         "&grant_type=password" +
@@ -142,7 +142,7 @@ Partial Public Class frmMain
             VKTV.OGSBlackToken = OGSKey
         End If
 
-        OGSSession = Await OGSRESTasync("https://online-go.com/api/v1/ui/config", "GET", "", "", VKTV.OGSBlackToken)
+        OGSSession = Await OGSRESTasync(OGSServer & "/api/v1/ui/config", "GET", "", "", VKTV.OGSBlackToken)
         OGSKey = OGSGetJsonField("user_jwt", OGSSession, "String")
 
         If OGSKey.StartsWith("Error: ") = True Then
@@ -154,7 +154,7 @@ Partial Public Class frmMain
 
         'White credentials retrieval.
         '-------------------------------
-        OGSSession = Await OGSRESTasync("https://online-go.com/oauth2/token/", "POST", "application/x-www-form-urlencoded",
+        OGSSession = Await OGSRESTasync(OGSServer & "/oauth2/token/", "POST", "application/x-www-form-urlencoded",
                                         "client_id=YOUR_CLIENT_ID" +
                                         "&client_secret=YOUR_CLIENT_SECRET" +
                                         "&grant_type=password" +
@@ -169,7 +169,7 @@ Partial Public Class frmMain
             VKTV.OGSWhiteToken = OGSKey
         End If
 
-        OGSSession = Await OGSRESTasync("https://online-go.com/api/v1/ui/config", "GET", "", "", VKTV.OGSWhiteToken)
+        OGSSession = Await OGSRESTasync(OGSServer & "/api/v1/ui/config", "GET", "", "", VKTV.OGSWhiteToken)
         OGSKey = OGSGetJsonField("user_jwt", OGSSession, "String")
 
         If OGSKey.StartsWith("Error: ") = True Then
@@ -183,7 +183,7 @@ Partial Public Class frmMain
     End Function
 
     Private Async Function OGSGetSGF() As Task(Of String)
-        Dim OGSSession As String = Await OGSRESTasync("http://online-go.com/api/v1/games/" + VKTV.OGSGameID + "/sgf/", "POST", "", "", "")
+        Dim OGSSession As String = Await OGSRESTasync(OGSServer.Replace("https:", "http:") & "/api/v1/games/" + VKTV.OGSGameID + "/sgf/", "POST", "", "", "")
 
         If OGSSession.Contains("PC[OGS: https://online-go.com/game/" + VKTV.OGSGameID + "]") Then
             OGSSession = OGSConvertSGF(OGSSession)

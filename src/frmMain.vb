@@ -245,6 +245,8 @@ Partial Public Class frmMain
     Private NumeroSuper As Integer
     Private OGSBlackResigns As Boolean
     Private OGSIsBusy As Boolean
+    ' The OGS server's address, read once at start; REST and websocket addresses come from it.
+    Private ReadOnly OGSServer As String = If(Environment.GetEnvironmentVariable("VIDEOKIFU_OGS"), "https://online-go.com")
     ''' <summary>
     ''' Callbacks from System.Threading.Timer run on thread-pool threads, so any work on controls
     ''' has to go through Invoke. tmrVideo and the other Windows Forms timers run on the UI thread
