@@ -28,7 +28,7 @@ Partial Public Class frmMain
         Moltiplicatori = {1, 2, 4, 8}
         ReDim Cos(360), Sin(360), DR(32), MG(2), MGPietre(1), Incrocio(4), Valori(19), Skip(4)
         ReDim FormStatus(4), NodoGeometrico(4), VKTVstrings(5), ELP(360), Frammento(3, 1), FrammentoROI(3, 1)
-        ReDim Goban(18, 18), SG(18, 18), GobanAsync(18, 18), GobanAsyncVecchio(18, 18), SGAsync(18, 18), Gruppo(18, 18)
+        ReDim Goban(18, 18), SG(18, 18), GobanAsync(18, 18), GobanAsyncVecchio(18, 18), SGAsync(18, 18), Gruppo(18, 18), GobanEsteso(35, 1), GobanEstesoAsync(35, 1)
         ReDim Funzione(12, 380), NumeroAvvisi(1000), TimerAvvisi(1000), Preavvisi(1000)
         ' The arrays come first, because the designer's sizes already raise SizeChanged.
         InitializeComponent()

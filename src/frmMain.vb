@@ -280,7 +280,10 @@ Partial Public Class frmMain
     Private Salva As Boolean
     Private ScreenshotSize As Size
     Public SelectedWebcam As String
-    Private Semaforo As Integer
+    ''' <summary>
+    ''' What tmrVideo does at the end of its tick: 1 goes on, 0 pauses, -1 ends the analysis.
+    ''' </summary>
+    Private Semaforo As Integer = 1
     Private SemaforoMain As Integer
     Private SemaforoSuper As Integer
     Private SemaforoWarning As Integer
