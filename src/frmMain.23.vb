@@ -528,6 +528,15 @@ Partial Public Class frmMain
                 ' A new game: every output file is named after it.
                 VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
                 MassimizzaForm()
+                ' The grid found is taken as confirmed, as cmdConfermaGriglia does after a
+                ' manual calibration.
+                InizializzaRitagli()
+                CalcolaGrigliaDaVertici(Goban, True, True)
+                CopiaGoban(Goban, GobanAsync)
+                InizializzaBirapporti()
+                BirapportoVerticiConfermato = BirapportoVertici
+                PdV7D = PdV()
+                FileAttualeQ = New Image(Of Bgr, Byte)((DG + 1) * DQ, (DG + 1) * DQ)
                 InizioAnalisi = Now
                 Fase = 1
                 Status = S_Run
