@@ -192,7 +192,7 @@ Namespace Emgu.CV
         End Property
 
         Public Function ToBitmap() As Bitmap
-            ' 32-bit, because Mono's PictureBox shows a 24-bit bitmap made this way as blank.
+            ' 32-bit: Mono's PictureBox draws nothing of a 24-bit bitmap placed unscaled (CenterImage).
             Dim b As New Bitmap(Width, Height, PixelFormat.Format32bppArgb)
             Dim d = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.WriteOnly, b.PixelFormat)
             Using s = Pin(), m = OC.Mat.FromPixelData(b.Height, b.Width, OC.MatType.CV_8UC4, d.Scan0, d.Stride)
