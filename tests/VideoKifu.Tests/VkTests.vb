@@ -16,6 +16,7 @@ Public Class VkTests
     Private ReadOnly Cartella As String = Application.StartupPath & "/vk/"
     Private ReadOnly Video As String = Cartella & "game.avi"
     Private ReadOnly Vecchie As Regolamento = Regole
+    Private ReadOnly VecchioIndice As Integer = Host.Main.cboRegoleV.SelectedIndex
 
     ''' <summary>A 9x9 game of four moves on a 12-frame video whose frame n is grey 20n, moves at
     ''' frames 2, 4, 6, 8, saved by the button; its .vk file is returned.</summary>
@@ -104,6 +105,7 @@ Public Class VkTests
                      Host.Main.txtDestinazione.Text = ""
                      Host.Main.txtBianco.Text = ""
                      Host.Main.txtNero.Text = ""
+                     Host.Main.cboRegoleV.SelectedIndex = VecchioIndice
                  End Sub)
         Regole = Vecchie
         If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
