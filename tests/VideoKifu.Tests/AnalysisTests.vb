@@ -1,0 +1,90 @@
+Imports System.Drawing
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports Emgu.CV
+Imports Emgu.CV.CvEnum
+Imports Emgu.CV.Structure
+Imports Xunit
+
+Public Class AnalysisTests
+
+    ''' <summary>
+    ''' Writes a 9×9 game seen at a slight angle: two seconds of empty board, then one stone every
+    ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later.
+    ''' </summary>
+    Friend Shared Function Video(ByVal Mosse As String()) As String
+        Dim Nome As String = Path.Combine(Path.GetTempPath(), "VideoKifu.Test.avi")
+        Dim Tavola(8, 8) As Integer
+        Dim M As Mat = CvInvoke.GetPerspectiveTransform({New PointF(0, 0), New PointF(420, 0), New PointF(420, 420), New PointF(0, 420)},
+                                                        {New PointF(150, 50), New PointF(490, 50), New PointF(555, 430), New PointF(85, 430)})
+        Dim W As New VideoWriter(Nome, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
+        For f As Integer = 0 To 50 + 20 * Mosse.Length + 40
+            Dim k As Integer = (f - 50) \ 20
+            If f >= 50 And (f - 50) Mod 20 < 11 And k < Mosse.Length Then
+                ' Frame 0 of a move places its stone, frame 10 removes the stone it captures.
+                Dim Punti As String() = Mosse(k).Split("-"c)
+                Dim i As Integer = If((f - 50) Mod 20 = 0, 0, 1)
+                If i < Punti.Length Then Tavola("ABCDEFGHJ".IndexOf(Punti(i)(0)), 9 - CInt(Punti(i).Substring(1))) = If(i = 1, 0, If(k Mod 2 = 0, 1, -1))
+            End If
+            Dim Piana As New Bitmap(420, 420)
+            Using g As Graphics = Graphics.FromImage(Piana), Linea As New Pen(Color.Black, 2)
+                g.Clear(Color.FromArgb(222, 172, 104))
+                For i As Integer = 0 To 8
+                    g.DrawLine(Linea, 30 + 45 * i, 30, 30 + 45 * i, 390)
+                    g.DrawLine(Linea, 30, 30 + 45 * i, 390, 30 + 45 * i)
+                Next
+                For x As Integer = 0 To 8
+                    For y As Integer = 0 To 8
+                        If Tavola(x, y) <> 0 Then g.FillEllipse(If(Tavola(x, y) = 1, Brushes.Black, Brushes.White), 30 + 45 * x - 21, 30 + 45 * y - 21, 42, 42)
+                        If Tavola(x, y) = -1 Then g.DrawEllipse(Pens.Gray, 30 + 45 * x - 21, 30 + 45 * y - 21, 42, 42)
+                    Next
+                Next
+            End Using
+            Dim Fotogramma As New Image(Of Bgr, Byte)(640, 480)
+            CvInvoke.WarpPerspective(New Image(Of Bgr, Byte)(Piana), Fotogramma, M, New Size(640, 480), Inter.Area, Warp.Default, BorderType.Constant, New MCvScalar(70, 100, 70))
+            W.Write(Fotogramma.Mat)
+        Next
+        W.Dispose()
+        Return Nome
+    End Function
+
+    Private Shared Sub Aspetta(ByVal Condizione As Func(Of Boolean), ByVal Secondi As Integer)
+        Dim Fatto As Boolean
+        For i As Integer = 1 To Secondi * 5
+            Host.Run(Sub() Fatto = Condizione())
+            If Fatto Then Exit For
+            Thread.Sleep(200)
+        Next
+        Assert.True(Fatto)
+    End Sub
+
+    <Fact>
+    Public Sub AVideoIsAnalysedIntoItsMoves()
+        ' A game with a capture: C2 takes the white stone at C3.
+        Dim Mosse As String() = {"C4", "C3", "B3", "G7", "D3", "G3", "C2-C3", "E5"}
+        Dim Main As VideoKifu.frmMain = Host.Main
+        Dim Nome As String = Video(Mosse)
+        Host.Run(Sub()
+                     Main.Show()
+                     Main.txtDestinazione.Text = Path.GetTempPath()
+                     Main.txtFile.Text = Nome
+                     Host.Chiama("SorgenteVideo", True)
+                 End Sub)
+        ' The grid is found and stable, then Start; the hold on Stop ends the analysis.
+        Aspetta(Function() Main.cmdElabora.Enabled, 60)
+        Host.Run(Sub() Main.cmdElabora.PerformClick())
+        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 120)
+        Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", Main.cmdArresta, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)))
+        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 30)
+        Dim Lista As New List(Of String)
+        Host.Run(Sub()
+                     For r As Integer = 0 To Main.lstMosse.Rows.Count - 2
+                         Lista.Add(CStr(Main.lstMosse.Rows(r).Cells(1).Value).Trim())
+                     Next
+                     Host.Chiama("ResetGlobale")
+                 End Sub)
+        Assert.Equal(Mosse.Select(Function(m, i) If(i Mod 2 = 0, "B: ", "W: ") & m.Split("-"c)(0)).ToArray(), Lista.ToArray())
+    End Sub
+
+End Class
