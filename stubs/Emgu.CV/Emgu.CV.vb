@@ -192,12 +192,11 @@ Namespace Emgu.CV
         End Property
 
         Public Function ToBitmap() As Bitmap
-            Dim b As New Bitmap(Width, Height, PixelFormat.Format24bppRgb)
-            ' libgdiplus leaves a new bitmap at 0 dpi, which DrawImage at a point draws at no size.
-            b.SetResolution(96, 96)
+            ' 32-bit: Mono's PictureBox draws nothing of a 24-bit bitmap placed unscaled (CenterImage).
+            Dim b As New Bitmap(Width, Height, PixelFormat.Format32bppArgb)
             Dim d = b.LockBits(New Rectangle(0, 0, b.Width, b.Height), ImageLockMode.WriteOnly, b.PixelFormat)
-            Using s = Pin(), m = OC.Mat.FromPixelData(b.Height, b.Width, OC.MatType.CV_8UC3, d.Scan0, d.Stride)
-                If s.M.Channels() = 1 Then OC.Cv2.CvtColor(s.M, m, OC.ColorConversionCodes.GRAY2BGR) Else s.M.CopyTo(m)
+            Using s = Pin(), m = OC.Mat.FromPixelData(b.Height, b.Width, OC.MatType.CV_8UC4, d.Scan0, d.Stride)
+                OC.Cv2.CvtColor(s.M, m, If(s.M.Channels() = 1, OC.ColorConversionCodes.GRAY2BGRA, OC.ColorConversionCodes.BGR2BGRA))
             End Using
             b.UnlockBits(d)
             Return b
