@@ -184,7 +184,8 @@ Partial Public Class frmMain
     End Function
 
     Private Sub ColoreMedioGoban()
-        ' The median colour of the cell centres, where neither lines nor (mostly) stones lie.
+        ' The median colour of the cell centres, where neither lines nor (mostly) stones lie; the
+        ' mini-board is then made in it.
         Dim Canali(2) As List(Of Byte)
         For c As Integer = 0 To 2
             Canali(c) = New List(Of Byte)
@@ -206,6 +207,7 @@ Partial Public Class frmMain
         Next
         Dim m As Integer = Canali(0).Count \ 2
         GobanRGB = Color.FromArgb(Canali(2)(m), Canali(1)(m), Canali(0)(m))
+        InizializzaMiniMediGoban()
     End Sub
 
     Private Function ColoreMossa(ByVal n As Integer) As String
