@@ -610,8 +610,35 @@ Partial Public Class frmMain
         MostraRisultati()
     End Sub
 
-    Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult
-        Throw New NotImplementedException()
+    Private Function cmdScambiaPietre_Click(ByVal sender As Object, ByVal e As System.EventArgs) As DialogResult Handles cmdScambiaPietre.Click
+        ' The colour of a stone follows its row, so a swap exchanges the points of two rows: the
+        ' selected one and the previous or the next, or every pair from the selected or the next
+        ' row to the end. Only a paused or ended game, on a move row, is changed.
+        If Not (Status = S_Pause Or Status = S_End) OrElse lstMosse.CurrentCell Is Nothing OrElse lstMosse.CurrentCell.RowIndex > lstMosse.Rows.Count - 2 Then
+            Beep()
+            Return DialogResult.Cancel
+        End If
+        Dim I As Integer = lstMosse.CurrentCell.RowIndex
+        Dim Da As Integer = -1
+        ' Tag asks frmSwap to set its choices up again for this row.
+        frmSwap.Tag = True
+        frmSwap.Location = New Point(Math.Min(Cursor.Position.X, My.Computer.Screen.Bounds.Width - frmSwap.Width), Math.Min(Cursor.Position.Y, My.Computer.Screen.Bounds.Height - frmSwap.Height))
+        cmdScambiaPietre_Click = frmSwap.ShowDialog(Me)
+        If cmdScambiaPietre_Click <> DialogResult.OK Then Exit Function
+        If frmSwap.optScambiaCoppiaPrecedente.Checked Then Da = I - 1
+        If frmSwap.optScambiaCoppiaSuccessiva.Checked Or frmSwap.optScambiaDaCellaSelezionata.Checked Then Da = I
+        If frmSwap.optScambiaDaCellaSuccessiva.Checked Then Da = I + 1
+        ' "Do not swap any stone" leaves Da at -1.
+        If Da < 0 Then Exit Function
+        For J As Integer = Da To If(frmSwap.optScambiaDaCellaSelezionata.Checked Or frmSwap.optScambiaDaCellaSuccessiva.Checked, lstMosse.Rows.Count - 3, Da) Step 2
+            Dim P As Point = Partita.Mossa(J)
+            Partita.Mossa(J) = Partita.Mossa(J + 1)
+            Partita.Mossa(J + 1) = P
+            ' As PopupAMossa does, the warnings of moved stones are cleared before the rebuild.
+            Partita.Avvisi(J) = 0
+            Partita.Avvisi(J + 1) = 0
+        Next
+        RicostruzionePosizioneELista(True)
     End Function
 
     Private Sub cmdScoreOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdScoreOK.Click

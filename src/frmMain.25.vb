@@ -207,7 +207,8 @@ Partial Public Class frmMain
             Partita.Avvisi(e.RowIndex) = 0
         End If
 
-        If Not CheckSintassiLista() Then Beep()
+        ' A text that fails the syntax check is refused: the row's move is written back.
+        If Not CheckSintassiLista() Then Beep() : lstMosse.Item(1, e.RowIndex).Value = " " & XY2Go(Partita.Mossa(e.RowIndex).X, Partita.Mossa(e.RowIndex).Y, NumeroMossa(e.RowIndex))
 
         Dim ADG As Point = Go2XY(lstMosse.Item(1, e.RowIndex).Value)
         ' The position and list are rebuilt only when the parsed point has actually changed.

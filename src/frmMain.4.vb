@@ -140,7 +140,16 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckSintassiLista() As Boolean
-        Throw New NotImplementedException()
+        ' Every move row must read as XY2Go writes it, a point of the board or a pass, after an
+        ' optional colour prefix: the colour itself comes again from the row's place. "D5x",
+        ' "Z9" or "X: D4" are refused.
+        For I As Integer = 0 To lstMosse.Rows.Count - 2
+            Dim s As String = UCase(Trim(CStr(lstMosse(1, I).Value)))
+            If s Like "[" & D("B", -1) & D("W", -1) & "]:*" Then s = Trim(Mid(s, 3))
+            Dim P As Point = Go2XY(s)
+            If s <> UCase(XY2Go(P.X, P.Y)) Then Return False
+        Next
+        Return True
     End Function
 
     Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal Flag As Boolean) As Boolean
@@ -272,7 +281,20 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub CopiaPartitaSenzaPosizione(ByVal Da As Integer, ByVal A As Integer)
-        Throw New NotImplementedException()
+        ' All that a row carries moves with it; the positions are rebuilt from the moves.
+        Partita.Avvisi(A) = Partita.Avvisi(Da)
+        Partita.Fotogramma(A) = Partita.Fotogramma(Da)
+        Partita.Mossa(A) = Partita.Mossa(Da)
+        For X As Integer = 0 To UBound(Partita.SpaziHT, 1)
+            For Y As Integer = 0 To UBound(Partita.SpaziHT, 2)
+                Partita.SpaziHT(X, Y, A) = Partita.SpaziHT(X, Y, Da)
+            Next Y
+        Next X
+        For X As Integer = 0 To 1
+            For Y As Integer = 0 To 1
+                Partita.Vertici(X, Y, A) = Partita.Vertici(X, Y, Da)
+            Next Y
+        Next X
     End Sub
 
     Private Sub CopiaPosizione(ByVal Da As Integer, ByVal A As Integer)
@@ -292,7 +314,42 @@ Partial Public Class frmMain
     End Function
 
     Private Sub CreazionePopupGoban(ByVal p As Point)
-        Throw New NotImplementedException()
+        ' The board's menu for intersection p, on the position the mini-board shows: an empty
+        ' point takes a stone, a stone can be removed, shifted, swapped or marked. While a shift
+        ' or a swap waits for its second click, only that step is offered. Cancel ends it.
+        cmsPopup.Items.Clear()
+        If p.X < 0 Or p.Y < 0 Or p.X > DG1 Or p.Y > DG1 Or cmdConfermaGriglia.Visible Or Not (Status = S_Run Or Status = S_Pause Or Status = S_End) Then Exit Sub
+        Dim Voce = Sub(Testo As String, Icona As String, Azione As EventHandler, Tag As Object)
+                       cmsPopup.Items.Add(Testo, imlIcone.Images(Icona), Azione).Tag = Tag
+                   End Sub
+        Dim Mossa = Function(R As Integer) Trim(CStr(lstMosse(0, R).Value) & CStr(lstMosse(1, R).Value))
+        ' J is the row that put the stone on p, the latest one up to the position shown; -1 if p
+        ' is empty there.
+        Dim J As Integer = Math.Min(CInt(Val(picStones.Tag)), lstMosse.Rows.Count - 2)
+        If J >= 0 AndAlso Partita.Posizione(p.X, p.Y, J) = 0 Then J = -1
+        Do While J >= 0 AndAlso Partita.Mossa(J) <> p
+            J -= 1
+        Loop
+        Voce(D("&Cancel", -1).Replace("&", ""), "Cancel.png", AddressOf PopupAnnulla, Nothing)
+        cmsPopup.Items.Add(New ToolStripSeparator)
+        If Popup.AttesoSecondoClick Then
+            If Popup.TipoSecondoClick = 0 And J < 0 Then
+                Voce(D("Shift move ""?1?"" here (?2?)", -1).Replace("?1?", Mossa(Popup.IndicePrimaMossa)).Replace("?2?", XY2Go(p.X, p.Y)), "Move.png", AddressOf PopupAMossa, p)
+            ElseIf Popup.TipoSecondoClick <> 0 And J >= 0 And J <> Popup.IndicePrimaMossa Then
+                Voce(D("Swap move ""?1?"" with move ""?2?""", -1).Replace("?1?", Mossa(Popup.IndicePrimaMossa)).Replace("?2?", Mossa(J)), "Swap.png", AddressOf PopupAMossa, J)
+            End If
+        ElseIf J < 0 Then
+            Voce(D("Add stone here (???)...", -1).Replace("???", XY2Go(p.X, p.Y)), "", AddressOf PopupAggiungi, p)
+        Else
+            Voce(D("Remove this move (???)...", -1).Replace("???", Mossa(J)), "Delete.png", AddressOf PopupTogli, J)
+            Voce(D("Shift this move (???) to [right click again to select destination]", -1).Replace("???", Mossa(J)), "Move.png", AddressOf PopupDaMossa, New Point(J, 0))
+            Voce(D("Swap this move (???) with [right click again to select the other move]", -1).Replace("???", Mossa(J)), "Swap.png", AddressOf PopupDaMossa, New Point(J, 1))
+            If (Partita.Avvisi(J) And I_MossaAffidabile) = 0 Then
+                Voce(D("Mark this move (???) as certain", -1).Replace("???", Mossa(J)), "OK.png", AddressOf PopupMossaAffidabile, J)
+            Else
+                Voce(D("Unmark this move (???) as certain", -1).Replace("???", Mossa(J)), "NotOK.png", AddressOf PopupMossaAffidabile, J)
+            End If
+        End If
     End Sub
 
     Private Sub CV_Autogamma(ByRef Img As Image(Of Bgr, Byte))

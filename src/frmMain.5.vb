@@ -460,7 +460,17 @@ Partial Public Class frmMain
     End Function
 
     Private Sub EliminaAvvisi(ByVal sender As Object, ByVal e As EventArgs)
-        Throw New NotImplementedException()
+        ' The row's menu: Tag is the row, and the text names the warning as AvvisiTestuali wrote
+        ' it, so the bit whose text matches goes. "Remove all warnings" clears the certain mark
+        ' too, as it is listed among them.
+        Dim Voce As ToolStripItem = CType(sender, ToolStripItem)
+        Dim Riga As Integer = CInt(Voce.Tag)
+        For b As Integer = 0 To 30
+            If Voce.Text = D("Remove all warnings", -1) OrElse AvvisiTestuali(Partita.Avvisi(Riga) And (1 << b), D("Remove warning: ", -1), "") = Voce.Text Then
+                Partita.Avvisi(Riga) = Partita.Avvisi(Riga) And Not (1 << b)
+            End If
+        Next
+        RicoloraLista(False)
     End Sub
 
     Private Sub EliminaToolTip()

@@ -722,7 +722,7 @@ Partial Class frmMain
         Me.clmMossa.HeaderText = "clmMossa"
         Me.clmMossa.MaxInputLength = 9
         Me.clmMossa.Name = "clmMossa"
-        Me.clmMossa.ReadOnly = True
+        Me.clmMossa.ReadOnly = False
         Me.clmMossa.Resizable = System.Windows.Forms.DataGridViewTriState.[False]
         Me.clmMossa.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
         Me.clmMossa.Width = 73
