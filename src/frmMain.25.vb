@@ -187,6 +187,8 @@ Partial Public Class frmMain
     Private Sub lstMosse_CellContentClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellContentClick
 
         If e.ColumnIndex = 0 Or e.RowIndex < 0 Then Exit Sub
+        ' Mono raises this for the right button too, whose menu must leave the text as it is.
+        If sender Is lstMosse AndAlso Equals(lstMosse.Tag, MouseButtons.Right) Then Exit Sub
 
         ' Column 0 never opens for editing, and BeginEdit(True) selects the whole text.
         If (Status = 2 Or Status = 4) Then
@@ -222,6 +224,9 @@ Partial Public Class frmMain
         H = HandicapDaLista(True)
         HandicapSet(H)
         RicoloraLista(True)
+        ' The rebuild shows the new-row line as current, and Mono, which takes the current cell
+        ' for the edited one, would then commit that line as a move: the edited row comes back.
+        lstMosse.CurrentCell = lstMosse.Item(1, e.RowIndex)
 
         Evidenzia = True
         EvidenziaCella(lstMosse.CurrentCell.RowIndex, True)
@@ -245,6 +250,7 @@ Partial Public Class frmMain
         ' The menu is cleared on every mouse down, so it stays empty unless a right click lands on
         ' a move row. The last row is excluded.
         cmsPopup.Items.Clear()
+        lstMosse.Tag = e.Button
         If e.Button = MouseButtons.Right AndAlso
               Not (e.RowIndex < 0 Or e.RowIndex > lstMosse.Rows.Count - 2) Then
             Dim I As Integer

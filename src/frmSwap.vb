@@ -16,11 +16,12 @@ Public Class frmSwap
     Me.cmdAnnulla.Text = D("&Cancel")
   End Sub
 
-  Private Sub frmSwap_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+  Private Sub frmSwap_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.VisibleChanged
     Dim iNumeroVociVisibili As Integer
     iNumeroVociVisibili = 0
-    ' Activated fires each time the dialog regains focus; the Tag flag, which the caller must set
-    ' to True before showing, makes this setup run once per showing.
+    ' Activated fires each time the dialog regains focus, and where no window manager activates
+    ' it (Mono on a bare X server) only VisibleChanged comes; the Tag flag, which the caller must
+    ' set to True before showing, makes this setup run once per showing.
     If CBool(Me.Tag) Then
       Me.Tag = False
       ' traduzione

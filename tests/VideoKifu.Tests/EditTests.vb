@@ -44,7 +44,8 @@ Public Class EditTests
         Scrivi(4, "c9")
         Dim P As frmMain.Struttura = M.Partita
         Assert.Equal(" B: C9", CStr(M.lstMosse(1, 4).Value))
-        Assert.Equal({0, 0, 1, 0}, {P.Posizione(0, 0, 4), P.Posizione(1, 0, 4), P.Posizione(2, 0, 4), P.Posizione(4, 4, 4)})
+        ' No row is added: the new-row line stays empty.
+        Assert.Equal({0, 0, 1, 0, 6}, {P.Posizione(0, 0, 4), P.Posizione(1, 0, 4), P.Posizione(2, 0, 4), P.Posizione(4, 4, 4), M.lstMosse.Rows.Count})
     End Sub
 
     <Fact>
