@@ -13,8 +13,8 @@ Public Class AnalysisTests
     ''' Writes a 9×9 game seen at a slight angle: two seconds of empty board, then one stone every
     ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later.
     ''' </summary>
-    Friend Shared Function Video(ByVal Mosse As String()) As String
-        Dim Nome As String = Path.Combine(Path.GetTempPath(), "VideoKifu.Test.avi")
+    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String()) As String
+        Dim Nome As String = Path.Combine(Cartella, "Test.avi")
         Dim Tavola(8, 8) As Integer
         Dim M As Mat = CvInvoke.GetPerspectiveTransform({New PointF(0, 0), New PointF(420, 0), New PointF(420, 420), New PointF(0, 420)},
                                                         {New PointF(150, 50), New PointF(490, 50), New PointF(555, 430), New PointF(85, 430)})
@@ -64,10 +64,11 @@ Public Class AnalysisTests
         ' A game with a capture: C2 takes the white stone at C3.
         Dim Mosse As String() = {"C4", "C3", "B3", "G7", "D3", "G3", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
-        Dim Nome As String = Video(Mosse)
+        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "VideoKifu.Analysis")).FullName & "/"
+        Dim Nome As String = Video(Cartella, Mosse)
         Host.Run(Sub()
                      Main.Show()
-                     Main.txtDestinazione.Text = Path.GetTempPath()
+                     Main.txtDestinazione.Text = Cartella
                      Main.txtFile.Text = Nome
                      Host.Chiama("SorgenteVideo", True)
                  End Sub)
@@ -84,6 +85,7 @@ Public Class AnalysisTests
                      Next
                      Host.Chiama("ResetGlobale")
                  End Sub)
+        Directory.Delete(Cartella, True)
         Assert.Equal(Mosse.Select(Function(m, i) If(i Mod 2 = 0, "B: ", "W: ") & m.Split("-"c)(0)).ToArray(), Lista.ToArray())
     End Sub
 
