@@ -556,10 +556,11 @@ Partial Public Class frmMain
         If Not IsNothing(FileAttuale) Then picFrame.Image = FileAttuale.ToBitmap()
         picEquazione.Visible = False
         DisegnaDecorazioniGoban(True, True, FontStyle.Bold, -1, False)
-        BarraDiStato(D("Processing completed.", -1), False, False)
         DeMassimizzaForm()
         Enabler(True, False, False)
         If lstMosse.Rows.Count > 1 Then cmdMiniGoban_Click(cmd0, EventArgs.Empty)
+        ' Last, as the sign that the end is done: the steps above pump messages.
+        BarraDiStato(D("Processing completed.", -1), False, False)
     End Sub
 
     Private Function FormattaPunti(ByVal Punti As Double) As String
