@@ -64,6 +64,7 @@ Partial Public Class frmMain
         lblToolTip.Tag = ""
         Manuale = False
         EvitareAMR = False
+        EffettuataCalibrazioneManuale = False
         cmdElabora.ImageKey = "cmdPlay.png"
         cmdGriglia.Enabled = False
         cmdArresta.Enabled = False

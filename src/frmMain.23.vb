@@ -584,6 +584,53 @@ Partial Public Class frmMain
         InizializzaSliderMosse()
     End Sub
 
+    Private Sub cmdGriglia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdGriglia.Click
+        ' The grid is set by hand on a still frame. A running analysis is only paused, at the end
+        ' of its tick (the click may come within one, which can not be waited for here); the
+        ' preview stops, and tmrVideo does not restart itself while the grid is set.
+        If Status = S_Run Then
+            cmdElabora_Click(cmdElabora, EventArgs.Empty)
+            Exit Sub
+        End If
+        tmrVideo.Enabled = False
+        ' With no grid found, a board in perspective in the middle of the frame is the start.
+        If DG < 0 Then InizializzaGoban()
+        EffettuataCalibrazioneManuale = True
+        ' What cmdConfermaGriglia gives back; a start can follow the confirmation.
+        lstMosse.Enabled = False
+        cmdAggiungi.Enabled = False
+        cmdTogli.Enabled = False
+        cmdScambiaPietre.Enabled = False
+        cmdCreate.Enabled = False
+        fraFlusso.Enabled = False
+        cmdGriglia.Enabled = False
+        If Status = S_Start Then cmdElabora.Enabled = txtDestinazione.BackColor = SystemColors.Control
+        ' Before the analysis <Esc> changes the size and restores the corners of this position,
+        ' which are stored here; afterwards it changes the spacing type.
+        If Fase = 0 Then
+            For x As Integer = 0 To 1
+                For y As Integer = 0 To 1
+                    Partita.Vertici(x, y, Numero) = Goban(x * DG1, y * DG1)
+                Next
+            Next
+            cmdConfermaGriglia.Text = D("Verify &alignment between the red grid and the goban; in case fix it with the mouse and/or the arrow keys." + vbCrLf +
+                                        "<Esc> to restore the grid and change its size (at the moment: ###x###).", -1).Replace("###", Format(DG))
+        Else
+            cmdConfermaGriglia.Text = D("Verify &alignment between the red grid and the goban; in case fix it with the mouse and/or the arrow keys." + vbCrLf +
+                                        "<Esc> to restore the grid and change spacing type (at the moment: " + If(SpaziaturaHT, "computed", "projective") + " spacing).", -1)
+        End If
+        ' The designer's colour: yellow comes back with the first change.
+        cmdConfermaGriglia.BackColor = Color.FromArgb(224, 255, 192)
+        cmdConfermaGriglia.Visible = True
+        DisegnaGrigliaCalibrazione(True, False)
+        ' The top left corner is taken as a click on it would, with the zoom and its help.
+        DisegnaZoom(New PointF(Goban(0, 0).X * picFrame.Width / picFrame.Image.Width, Goban(0, 0).Y * picFrame.Height / picFrame.Image.Height), True, True)
+        lblToolTip.Left = fraPartita.Left + picStones.Left + picStones.Width \ 2 + 8
+        lblToolTip.Top = fraPartita.Top + picStones.Top + picStones.Height \ 2 + 18
+        ToolTipFrame(ToolTipP)
+        cmdConfermaGriglia.Select()
+    End Sub
+
     Private Sub cmdInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdInfo.Click
         frmAbout.ShowDialog()
     End Sub

@@ -781,7 +781,8 @@ Partial Public Class frmMain
         ' analysis.
         Select Case Semaforo
             Case 1 'prosegui
-                If CaricatoVK And Not optWebcam.Checked Then Exit Sub
+                ' It stays off too while the grid is set by hand (cmdGriglia may come within this tick).
+                If CaricatoVK And Not optWebcam.Checked Or cmdConfermaGriglia.Visible Then Exit Sub
                 tmrVideo.Enabled = True
             Case 0 'cmd0
                 tipInfo.SetToolTip(cmd0, D("Latest analysed frame (###)", -1).Replace("###", Format(OldFrame, "")))

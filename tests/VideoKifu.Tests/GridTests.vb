@@ -1,0 +1,66 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports Xunit
+
+Public Class GridTests
+
+    ''' <summary>
+    ''' Opens a board video and takes its first frame with the preview stopped, so that no tick
+    ''' runs meanwhile, then enters the calibration by hand on it (no grid found yet).
+    ''' </summary>
+    Private Shared Sub Calibrazione()
+        Host.Run(Sub() Host.Main.Show())
+        Dim Nome As String = AnalysisTests.Video({})
+        Host.Run(Sub()
+                     Host.Main.txtDestinazione.Text = IO.Path.GetTempPath()
+                     Host.Main.txtFile.Text = Nome
+                     Host.Chiama("SorgenteVideo", True)
+                     Host.Main.tmrVideo.Enabled = False
+                     Host.Chiama("LoadFrame", -1)
+                     Host.Main.cmdGriglia.PerformClick()
+                 End Sub)
+    End Sub
+
+    Private Shared Sub Fine()
+        Host.Run(Sub()
+                     Host.Main.cmdConfermaGriglia.PerformClick()
+                     Host.Chiama("ResetGlobale")
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ACornerMovedByHandIsKeptOnConfirming()
+        Calibrazione()
+        Host.Run(Sub()
+                     Dim M As VideoKifu.frmMain = Host.Main
+                     Assert.True(M.cmdConfermaGriglia.Visible And M.lblToolTip.Visible)
+                     ' A click a few pixels off the top left corner of the frame shown takes it there.
+                     Dim G As Point(,) = CType(Host.Campo("Goban"), Point(,))
+                     Dim c As New Point(G(0, 0).X * M.picFrame.Width \ M.picFrame.Image.Width + 4, G(0, 0).Y * M.picFrame.Height \ M.picFrame.Image.Height + 3)
+                     Dim Atteso As Point = Point.Round(New PointF(c.X * M.picFrame.Image.Width / M.picFrame.Width, c.Y * M.picFrame.Image.Height / M.picFrame.Height))
+                     Host.Chiama("picFrame_MouseDown", M.picFrame, New MouseEventArgs(MouseButtons.Left, 1, c.X, c.Y, 0))
+                     M.cmdConfermaGriglia.PerformClick()
+                     Assert.False(M.cmdConfermaGriglia.Visible)
+                     Assert.Equal(Atteso, CType(Host.Campo("Goban"), Point(,))(0, 0))
+                 End Sub)
+        Fine()
+    End Sub
+
+    <Fact>
+    Public Sub EscCyclesTheGridSizeOnTheSameCorners()
+        Calibrazione()
+        Dim Dimensioni As New List(Of Integer)
+        Host.Run(Sub()
+                     ' InizializzaGoban starts at 19 when no grid was found.
+                     Dim Angolo As Point = CType(Host.Campo("Goban"), Point(,))(18, 18)
+                     For i As Integer = 1 To 3
+                         Host.Chiama("frmMain_KeyPress", Host.Main, New KeyPressEventArgs(ChrW(Keys.Escape)))
+                         Dimensioni.Add(CInt(Host.Campo("DG")))
+                         Assert.Equal(Angolo, CType(Host.Campo("Goban"), Point(,))(CInt(Host.Campo("DG1")), CInt(Host.Campo("DG1"))))
+                     Next
+                 End Sub)
+        Assert.Equal({9, 13, 19}, Dimensioni)
+        Fine()
+    End Sub
+
+End Class
