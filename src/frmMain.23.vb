@@ -525,6 +525,8 @@ Partial Public Class frmMain
         ' 0), which then sets Status 2 and the Play image.
         Select Case Status
             Case S_Start
+                If EffettuataCalibrazioneManuale AndAlso MsgBox(D("If you start the analysis with a manual calibration of the grid, instead of the automatic one, grid's movements will NOT be tracked during the game." & vbNewLine &
+                                                                  "Do you want to continue?", -1), vbYesNo + vbQuestion, "VideoKifu by Anna Verdi & Marco Neri - " + D("Warning!", -1)) = MsgBoxResult.No Then Exit Sub
                 ' A new game: every output file is named after it.
                 VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
                 MassimizzaForm()
