@@ -547,6 +547,8 @@ Partial Public Class frmMain
                 cboRotazione.Enabled = False
                 lblRegole.Enabled = False
                 cboRegoleV.Enabled = False
+                ' The frame can be enlarged while the analysis runs (IngrandimentoFrame).
+                lblIngrandimento.Enabled = True
             Case S_Run
                 Semaforo = 0
                 Exit Sub
@@ -557,6 +559,8 @@ Partial Public Class frmMain
         End Select
         Semaforo = 1
         cmdElabora.ImageKey = "cmdPause.png"
+        ' The hover tips name the points of the grid the analysis runs on, as after a LoadVK.
+        lblToolTip.Tag = "Show"
         tmrVideo.Enabled = True
     End Sub
 
