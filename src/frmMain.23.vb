@@ -525,6 +525,8 @@ Partial Public Class frmMain
         ' 0), which then sets Status 2 and the Play image.
         Select Case Status
             Case S_Start
+                If EffettuataCalibrazioneManuale AndAlso MsgBox(D("If you start the analysis with a manual calibration of the grid, instead of the automatic one, grid's movements will NOT be tracked during the game." & vbNewLine &
+                                                                  "Do you want to continue?", -1), vbYesNo + vbQuestion, "VideoKifu by Anna Verdi & Marco Neri - " + D("Warning!", -1)) = MsgBoxResult.No Then Exit Sub
                 ' A new game: every output file is named after it.
                 VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
                 MassimizzaForm()
@@ -545,6 +547,8 @@ Partial Public Class frmMain
                 cboRotazione.Enabled = False
                 lblRegole.Enabled = False
                 cboRegoleV.Enabled = False
+                ' The frame can be enlarged while the analysis runs (IngrandimentoFrame).
+                lblIngrandimento.Enabled = True
             Case S_Run
                 Semaforo = 0
                 Exit Sub
@@ -555,6 +559,8 @@ Partial Public Class frmMain
         End Select
         Semaforo = 1
         cmdElabora.ImageKey = "cmdPause.png"
+        ' The hover tips name the points of the grid the analysis runs on, as after a LoadVK.
+        lblToolTip.Tag = "Show"
         tmrVideo.Enabled = True
     End Sub
 
@@ -582,6 +588,53 @@ Partial Public Class frmMain
         ' Checking optFile opens the source through its CheckedChanged.
         If optFile.Checked Then SorgenteVideo(True) Else optFile.Checked = True
         InizializzaSliderMosse()
+    End Sub
+
+    Private Sub cmdGriglia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdGriglia.Click
+        ' The grid is set by hand on a still frame. A running analysis is only paused, at the end
+        ' of its tick (the click may come within one, which can not be waited for here); the
+        ' preview stops, and tmrVideo does not restart itself while the grid is set.
+        If Status = S_Run Then
+            cmdElabora_Click(cmdElabora, EventArgs.Empty)
+            Exit Sub
+        End If
+        tmrVideo.Enabled = False
+        ' With no grid found, a board in perspective in the middle of the frame is the start.
+        If DG < 0 Then InizializzaGoban()
+        EffettuataCalibrazioneManuale = True
+        ' What cmdConfermaGriglia gives back; a start can follow the confirmation.
+        lstMosse.Enabled = False
+        cmdAggiungi.Enabled = False
+        cmdTogli.Enabled = False
+        cmdScambiaPietre.Enabled = False
+        cmdCreate.Enabled = False
+        fraFlusso.Enabled = False
+        cmdGriglia.Enabled = False
+        If Status = S_Start Then cmdElabora.Enabled = txtDestinazione.BackColor = SystemColors.Control
+        ' Before the analysis <Esc> changes the size and restores the corners of this position,
+        ' which are stored here; afterwards it changes the spacing type.
+        If Fase = 0 Then
+            For x As Integer = 0 To 1
+                For y As Integer = 0 To 1
+                    Partita.Vertici(x, y, Numero) = Goban(x * DG1, y * DG1)
+                Next
+            Next
+            cmdConfermaGriglia.Text = D("Verify &alignment between the red grid and the goban; in case fix it with the mouse and/or the arrow keys." + vbCrLf +
+                                        "<Esc> to restore the grid and change its size (at the moment: ###x###).", -1).Replace("###", Format(DG))
+        Else
+            cmdConfermaGriglia.Text = D("Verify &alignment between the red grid and the goban; in case fix it with the mouse and/or the arrow keys." + vbCrLf +
+                                        "<Esc> to restore the grid and change spacing type (at the moment: " + If(SpaziaturaHT, "computed", "projective") + " spacing).", -1)
+        End If
+        ' The designer's colour: yellow comes back with the first change.
+        cmdConfermaGriglia.BackColor = Color.FromArgb(224, 255, 192)
+        cmdConfermaGriglia.Visible = True
+        DisegnaGrigliaCalibrazione(True, False)
+        ' The top left corner is taken as a click on it would, with the zoom and its help.
+        DisegnaZoom(New PointF(Goban(0, 0).X * picFrame.Width / picFrame.Image.Width, Goban(0, 0).Y * picFrame.Height / picFrame.Image.Height), True, True)
+        lblToolTip.Left = fraPartita.Left + picStones.Left + picStones.Width \ 2 + 8
+        lblToolTip.Top = fraPartita.Top + picStones.Top + picStones.Height \ 2 + 18
+        ToolTipFrame(ToolTipP)
+        cmdConfermaGriglia.Select()
     End Sub
 
     Private Sub cmdInfo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdInfo.Click
