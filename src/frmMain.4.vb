@@ -24,11 +24,11 @@ Partial Public Class frmMain
         ' A stone off its intersection: the disc is looked for a third of a cell away in eight
         ' directions, against the board colour (black under half its luma, white halfway to 255).
         ' The direction found, 1 to 8, or 0.
-        Dim Passo As Double = DimensionePietra(x, y, D_DimensioneMinSuGriglia) / 3
+        Dim Scarto As Double = DimensionePietra(x, y, D_DimensioneMinSuGriglia) / 3
         Dim Luma As Double = 0.299 * GobanRGB.R + 0.587 * GobanRGB.G + 0.114 * GobanRGB.B
-        If Passo <= 0 Then Return 0
+        If Scarto <= 0 Then Return 0
         For k As Integer = 1 To 8
-            Dim Punto As New Point(CInt(Goban(x, y).X + Passo * Math.Cos(k * Math.PI / 4)), CInt(Goban(x, y).Y - Passo * Math.Sin(k * Math.PI / 4)))
+            Dim Punto As New Point(CInt(Goban(x, y).X + Scarto * Math.Cos(k * Math.PI / 4)), CInt(Goban(x, y).Y - Scarto * Math.Sin(k * Math.PI / 4)))
             Dim L As Double = AnalizzaIncrocio(Punto, FileAttuale, FileHLS, 0, x, y)(1)
             If L > 0 AndAlso (Colore = 1 And L < Luma / 2 Or Colore = -1 And L > (Luma + 255) / 2) Then Return k
         Next

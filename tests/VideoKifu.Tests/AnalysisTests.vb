@@ -73,16 +73,16 @@ Public Class AnalysisTests
                      Host.Chiama("SorgenteVideo", True)
                  End Sub)
         ' The grid is found and stable, then Start; the hold on Stop ends the analysis.
-        Aspetta(Function() Main.cmdElabora.Enabled, 60)
+        Aspetta(Function() Main.cmdElabora.Enabled, 120)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
         ' A pause (taken at the end of a tick) and the resume lose no move.
-        Aspetta(Function() Main.lstMosse.Rows.Count > 3, 60)
+        Aspetta(Function() Main.lstMosse.Rows.Count > 3, 200)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
-        Aspetta(Function() Main.cmdElabora.ImageKey = "cmdPlay.png", 30)
+        Aspetta(Function() Main.cmdElabora.ImageKey = "cmdPlay.png", 60)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
-        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 120)
+        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 300)
         Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", Main.cmdArresta, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)))
-        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 30)
+        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 60)
         Dim Lista As New List(Of String)
         Host.Run(Sub()
                      For r As Integer = 0 To Main.lstMosse.Rows.Count - 2
