@@ -64,7 +64,7 @@ Public Class AnalysisTests
         ' A game with a capture: C2 takes the white stone at C3.
         Dim Mosse As String() = {"C4", "C3", "B3", "G7", "D3", "G3", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
-        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "VideoKifu.Analysis")).FullName & "/"
+        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
         Dim Nome As String = Video(Cartella, Mosse)
         Host.Run(Sub()
                      Main.Show()
