@@ -188,7 +188,8 @@ Public Class frmEndgame
     End Sub
 
     Private Sub dgvVK_SelectionChanged(sender As Object, e As EventArgs) Handles dgvVK.SelectionChanged
-        If Not CBool(Me.Tag) Then
+        ' Mono also raises this while the selection is empty, between the old row and the new.
+        If Not CBool(Me.Tag) AndAlso dgvVK.SelectedRows.Count > 0 Then
             frmMain.LoadFrame(CInt(Val(dgvVK.Rows.Item(dgvVK.SelectedRows(0).Index).Tag)))
             ' The position block is looked up one below the move count, e.g. 120 moves reads
             ' "[119]".
