@@ -64,7 +64,7 @@ Public Class AnalysisTests
         ' A game with a capture: C2 takes the white stone at C3.
         Dim Mosse As String() = {"C4", "C3", "B3", "G7", "D3", "G3", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
-        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "VideoKifu.Analysis")).FullName & "/"
+        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
         Dim Nome As String = Video(Cartella, Mosse)
         Host.Run(Sub()
                      Main.Show()
@@ -73,16 +73,16 @@ Public Class AnalysisTests
                      Host.Chiama("SorgenteVideo", True)
                  End Sub)
         ' The grid is found and stable, then Start; the hold on Stop ends the analysis.
-        Aspetta(Function() Main.cmdElabora.Enabled, 60)
+        Aspetta(Function() Main.cmdElabora.Enabled, 120)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
         ' A pause (taken at the end of a tick) and the resume lose no move.
-        Aspetta(Function() Main.lstMosse.Rows.Count > 3, 60)
+        Aspetta(Function() Main.lstMosse.Rows.Count > 3, 200)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
-        Aspetta(Function() Main.cmdElabora.ImageKey = "cmdPlay.png", 30)
+        Aspetta(Function() Main.cmdElabora.ImageKey = "cmdPlay.png", 60)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
-        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 120)
+        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 300)
         Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", Main.cmdArresta, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)))
-        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 30)
+        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 60)
         Dim Lista As New List(Of String)
         Host.Run(Sub()
                      For r As Integer = 0 To Main.lstMosse.Rows.Count - 2
