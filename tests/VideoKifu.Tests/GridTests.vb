@@ -10,7 +10,7 @@ Public Class GridTests
     ''' </summary>
     Private Shared Sub Calibrazione()
         Host.Run(Sub() Host.Main.Show())
-        Dim Nome As String = AnalysisTests.Video({})
+        Dim Nome As String = AnalysisTests.Video(IO.Path.GetTempPath(), {})
         Host.Run(Sub()
                      Host.Main.txtDestinazione.Text = IO.Path.GetTempPath()
                      Host.Main.txtFile.Text = Nome
