@@ -299,7 +299,7 @@ Namespace Emgu.CV
         ''' <summary>Writes the image; the format follows the extension.</summary>
         Public Sub Save(fileName As String)
             Using s = Pin()
-                OC.Cv2.ImWrite(fileName, s.M)
+                OC.Cv2.ImWrite(fileName.Replace("\"c, "/"c), s.M)
             End Using
         End Sub
     End Class
@@ -439,8 +439,10 @@ Namespace Emgu.CV
         Private ReadOnly C As OC.VideoCapture, Live As Stopwatch, Fps As Double, Props As New Dictionary(Of CapProp, Double)
         Private Last As Integer = -1
 
+        ' The program writes paths with "\", which MONO_IOMAP maps for managed IO only (so also in
+        ' Save and VideoWriter).
         Public Sub New(fileName As String)
-            C = New OC.VideoCapture(fileName, OC.VideoCaptureAPIs.FFMPEG)
+            C = New OC.VideoCapture(fileName.Replace("\"c, "/"c), OC.VideoCaptureAPIs.FFMPEG)
         End Sub
         Public Sub New(camIndex As Integer)
             Dim env = Environment.GetEnvironmentVariable("VIDEOKIFU_CAMERA"), l As New List(Of String)
@@ -500,7 +502,7 @@ Namespace Emgu.CV
         Implements IDisposable
         Private ReadOnly W As OC.VideoWriter
         Public Sub New(fileName As String, compressionCode As Integer, fps As Double, size As Size, isColor As Boolean)
-            W = New OC.VideoWriter(fileName, compressionCode, fps, New OC.Size(size.Width, size.Height), isColor)
+            W = New OC.VideoWriter(fileName.Replace("\"c, "/"c), compressionCode, fps, New OC.Size(size.Width, size.Height), isColor)
         End Sub
         Public Shared Function Fourcc(c1 As Char, c2 As Char, c3 As Char, c4 As Char) As Integer
             Return OC.FourCC.FromFourChars(c1, c2, c3, c4)
