@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports System.IO
-Imports System.Reflection
 Imports System.Threading
 Imports Emgu.CV
 Imports Emgu.CV.CvEnum
@@ -66,8 +65,10 @@ Public Class AnalysisTests
         Dim Main As VideoKifu.frmMain = Host.Main
         Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
         Dim Nome As String = Video(Cartella, Mosse)
+        Dim Destinazione As String = ""
         Host.Run(Sub()
                      Main.Show()
+                     Destinazione = Main.txtDestinazione.Text
                      Main.txtDestinazione.Text = Cartella
                      Main.txtFile.Text = Nome
                      Host.Chiama("SorgenteVideo", True)
@@ -88,7 +89,11 @@ Public Class AnalysisTests
                      For r As Integer = 0 To Main.lstMosse.Rows.Count - 2
                          Lista.Add(CStr(Main.lstMosse.Rows(r).Cells(1).Value).Trim())
                      Next
+                     ' Back to no game and no source.
                      Host.Chiama("ResetGlobale")
+                     Main.txtDestinazione.Text = Destinazione
+                     Main.txtFile.Text = ""
+                     Host.Chiama("SorgenteVideo", True)
                  End Sub)
         Directory.Delete(Cartella, True)
         Assert.Equal(Mosse.Select(Function(m, i) If(i Mod 2 = 0, "B: ", "W: ") & m.Split("-"c)(0)).ToArray(), Lista.ToArray())
