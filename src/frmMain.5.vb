@@ -577,7 +577,18 @@ Partial Public Class frmMain
     End Function
 
     Private Function FormCapture(ByVal hWnd As IntPtr) As Bitmap
-        Throw New NotImplementedException()
+        ' The window as shown on screen, so only its visible part holds its contents; Nothing when
+        ' it is gone or has no size. The bounds come as a RECT in a Rectangle (see the Declare).
+        Dim R As Rectangle
+        If DwmGetWindowAttribute(hWnd, DWMWINDOWATTRIBUTE.DWMWA_EXTENDED_FRAME_BOUNDS, R, 16) <> 0 Then Return Nothing
+        WinRect = New Rect With {.Left = R.X, .Top = R.Y, .Right = R.Width, .Bottom = R.Height}
+        Dim Visibile As Rectangle = Rectangle.Intersect(Rectangle.FromLTRB(R.X, R.Y, R.Width, R.Height), SystemInformation.VirtualScreen)
+        If Visibile.Width <= 0 Or Visibile.Height <= 0 Then Return Nothing
+        Dim Cattura As New Bitmap(R.Width - R.X, R.Height - R.Y)
+        Using g As Graphics = Graphics.FromImage(Cattura)
+            g.CopyFromScreen(Visibile.Location, New Point(Visibile.X - R.X, Visibile.Y - R.Y), Visibile.Size)
+        End Using
+        Return Cattura
     End Function
 
     Private Function FrameDaQ(ByVal p As Point) As PointF

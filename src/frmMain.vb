@@ -366,9 +366,10 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' FindWindowA and the other "A" aliases marshal strings as ANSI. Title characters outside the
-    ''' system code page then fail to match, or come back as "?".
+    ''' system code page then fail to match, or come back as "?". LPStr passes Nothing as a null
+    ''' pointer, where Mono throws on a VB String passed by reference.
     ''' </summary>
-    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
 
     ''' <summary>
     ''' Window handles are passed as Integer here, so an IntPtr handle has to be converted first,
