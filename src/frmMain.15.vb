@@ -19,10 +19,9 @@ Partial Public Class frmMain
         cboRotazione.Enabled = True
         Text = "VideoKifu by Luca Ferrante & Paolo Galli"
         BarraDiStato(D("Data entry and initialisations.", -1), False, False)
-        lstMosse.Rows.Clear()
-        ' The grid is cleared on the line before, so Rows.Count is at most 1 here and the argument
-        ' is always True.
+        ' The game's recording is kept when it holds a move, so the list is cleared after.
         TerminaSalvataggioVideo(lstMosse.Rows.Count < 2)
+        lstMosse.Rows.Clear()
         ResetTimeMachine()
         CaricatoVK = False
         OldFrame = -1

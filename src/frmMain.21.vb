@@ -202,7 +202,8 @@ Partial Public Class frmMain
 
         Try
             Do While Not bgwSalvaFrame.CancellationPending
-                If Salva Then
+                ' FEv is 0 until tmrVideo_Tick has timed six frames; the writer waits for a rate.
+                If Salva AndAlso CInt(FEv * 20) > 0 Then
                     If IsNothing(VW) Then
                         ' The rate is twice FEv rounded to 0.1. For example, 29.97 gives 599 / 10
                         ' = 59.9.
