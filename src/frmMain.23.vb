@@ -335,7 +335,8 @@ Partial Public Class frmMain
             If Not String.IsNullOrEmpty(W) AndAlso W = cboWebcam.Items(I).ToString Then WB = I
         Next
         If WB >= 0 Then
-            If WB < cboWebcam.Items.Count - 1 Then
+            ' Only a device is opened by its index; "IP camera" and "Screenshot" come last.
+            If WB < cboWebcam.Items.Count - 2 Then
                 CaptureZ = New VideoCapture(WB)
             End If
             cboWebcam.SelectedIndex = WB
