@@ -429,17 +429,24 @@ Namespace Emgu.CV
     End Class
 
     ''' <summary>
-    ''' A capture from a file or URL (FFmpeg), or from camera number camIndex of the list
-    ''' [VIDEOKIFU_CAMERA if set] + sorted /dev/video*. The VIDEOKIFU_CAMERA source plays as a
-    ''' live camera: each frame comes at its wall-clock time since opening, at the source's
-    ''' rate, and Focus, Zoom, FrameWidth and FrameHeight are kept as set (frames resized).
+    ''' A capture from a file or URL (FFmpeg; a URL through the ffmpeg program), or from camera
+    ''' number camIndex of the list [VIDEOKIFU_CAMERA if set] + sorted /dev/video*. The
+    ''' VIDEOKIFU_CAMERA source plays as a live camera: each frame comes at its wall-clock time
+    ''' since opening, at the source's rate, the last one stays, and Focus, Zoom, FrameWidth and
+    ''' FrameHeight are kept as set (frames resized).
     ''' </summary>
     Public Class VideoCapture
         Implements IDisposable
         Private ReadOnly C As OC.VideoCapture, Live As Stopwatch, Fps As Double, Props As New Dictionary(Of CapProp, Double)
-        Private Last As Integer = -1
+        Private Last As Integer = -1, Held As OC.Mat, Feed As Process
 
         Public Sub New(fileName As String)
+            If fileName.Contains("://") Then
+                ' OpenCvSharp's FFmpeg is built without network: the ffmpeg program reads the
+                ' stream and hands its frames on through a pipe that OpenCV reads as "pipe:<fd>".
+                Feed = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & fileName & """ -c:v rawvideo -f nut pipe:1") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                fileName = "pipe:" & CType(Feed.StandardOutput.BaseStream, IO.FileStream).SafeFileHandle.DangerousGetHandle().ToString()
+            End If
             C = New OC.VideoCapture(fileName, OC.VideoCaptureAPIs.FFMPEG)
         End Sub
         Public Sub New(camIndex As Integer)
@@ -474,7 +481,13 @@ Namespace Emgu.CV
                 Last += 1
             End If
             Dim m As New OC.Mat
-            If Not C.Read(m) OrElse m.Empty() Then Return Nothing
+            If Not C.Read(m) OrElse m.Empty() Then
+                ' A camera does not run out: past the file's end its last frame stays.
+                If Held Is Nothing Then Return Nothing
+                m = Held.Clone()
+            ElseIf Live IsNot Nothing Then
+                Held = m.Clone()
+            End If
             If Live IsNot Nothing AndAlso (m.Cols <> Props(CapProp.FrameWidth) OrElse m.Rows <> Props(CapProp.FrameHeight)) Then
                 OC.Cv2.Resize(m, m, New OC.Size(Props(CapProp.FrameWidth), Props(CapProp.FrameHeight)))
             End If
@@ -493,14 +506,16 @@ Namespace Emgu.CV
         End Function
         Public Sub Dispose() Implements IDisposable.Dispose
             C.Dispose()
+            If Feed IsNot Nothing AndAlso Not Feed.HasExited Then Feed.Kill()
         End Sub
     End Class
 
     Public Class VideoWriter
         Implements IDisposable
         Private ReadOnly W As OC.VideoWriter
+        ''' <summary>A Windows path's "\" become "/" here: MONO_IOMAP maps them for .NET only, not for OpenCV.</summary>
         Public Sub New(fileName As String, compressionCode As Integer, fps As Double, size As Size, isColor As Boolean)
-            W = New OC.VideoWriter(fileName, compressionCode, fps, New OC.Size(size.Width, size.Height), isColor)
+            W = New OC.VideoWriter(fileName.Replace("\"c, IO.Path.DirectorySeparatorChar), compressionCode, fps, New OC.Size(size.Width, size.Height), isColor)
         End Sub
         Public Shared Function Fourcc(c1 As Char, c2 As Char, c3 As Char, c4 As Char) As Integer
             Return OC.FourCC.FromFourChars(c1, c2, c3, c4)
