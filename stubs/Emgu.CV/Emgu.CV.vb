@@ -429,19 +429,26 @@ Namespace Emgu.CV
     End Class
 
     ''' <summary>
-    ''' A capture from a file or URL (FFmpeg), or from camera number camIndex of the list
-    ''' [VIDEOKIFU_CAMERA if set] + sorted /dev/video*. The VIDEOKIFU_CAMERA source plays as a
-    ''' live camera: each frame comes at its wall-clock time since opening, at the source's
-    ''' rate, and Focus, Zoom, FrameWidth and FrameHeight are kept as set (frames resized).
+    ''' A capture from a file or URL (FFmpeg; a URL through the ffmpeg program), or from camera
+    ''' number camIndex of the list [VIDEOKIFU_CAMERA if set] + sorted /dev/video*. The
+    ''' VIDEOKIFU_CAMERA source plays as a live camera: each frame comes at its wall-clock time
+    ''' since opening, at the source's rate, the last one stays, and Focus, Zoom, FrameWidth and
+    ''' FrameHeight are kept as set (frames resized).
     ''' </summary>
     Public Class VideoCapture
         Implements IDisposable
         Private ReadOnly C As OC.VideoCapture, Live As Stopwatch, Fps As Double, Props As New Dictionary(Of CapProp, Double)
-        Private Last As Integer = -1
+        Private Last As Integer = -1, Held As OC.Mat, Feed As Process
 
         ' The program writes paths with "\", which MONO_IOMAP maps for managed IO only (so also in
         ' Save and VideoWriter).
         Public Sub New(fileName As String)
+            If fileName.Contains("://") Then
+                ' OpenCvSharp's FFmpeg is built without network: the ffmpeg program reads the
+                ' stream and hands its frames on through a pipe that OpenCV reads as "pipe:<fd>".
+                Feed = Process.Start(New ProcessStartInfo("ffmpeg", "-v error -i """ & fileName & """ -c:v rawvideo -f nut pipe:1") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                fileName = "pipe:" & CType(Feed.StandardOutput.BaseStream, IO.FileStream).SafeFileHandle.DangerousGetHandle().ToString()
+            End If
             C = New OC.VideoCapture(fileName.Replace("\"c, "/"c), OC.VideoCaptureAPIs.FFMPEG)
         End Sub
         Public Sub New(camIndex As Integer)
@@ -476,7 +483,13 @@ Namespace Emgu.CV
                 Last += 1
             End If
             Dim m As New OC.Mat
-            If Not C.Read(m) OrElse m.Empty() Then Return Nothing
+            If Not C.Read(m) OrElse m.Empty() Then
+                ' A camera does not run out: past the file's end its last frame stays.
+                If Held Is Nothing Then Return Nothing
+                m = Held.Clone()
+            ElseIf Live IsNot Nothing Then
+                Held = m.Clone()
+            End If
             If Live IsNot Nothing AndAlso (m.Cols <> Props(CapProp.FrameWidth) OrElse m.Rows <> Props(CapProp.FrameHeight)) Then
                 OC.Cv2.Resize(m, m, New OC.Size(Props(CapProp.FrameWidth), Props(CapProp.FrameHeight)))
             End If
@@ -495,6 +508,7 @@ Namespace Emgu.CV
         End Function
         Public Sub Dispose() Implements IDisposable.Dispose
             C.Dispose()
+            If Feed IsNot Nothing AndAlso Not Feed.HasExited Then Feed.Kill()
         End Sub
     End Class
 
