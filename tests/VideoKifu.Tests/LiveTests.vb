@@ -25,7 +25,7 @@ Public Class LiveTests
         ' Each frame of the game lasts five on the stand-in camera: ten seconds of empty board to
         ' find the grid, then a move every four seconds, which a slow analysis still sees.
         Dim Camera As String = Path.Combine(Path.GetTempPath(), "VideoKifu.Live.avi")
-        Using Sorgente As New VideoCapture(AnalysisTests.Video(Mosse)), W As New VideoWriter(Camera, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
+        Using Sorgente As New VideoCapture(AnalysisTests.Video(Path.GetTempPath(), Mosse)), W As New VideoWriter(Camera, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
             Dim F As Mat = Sorgente.QueryFrame()
             Do Until F Is Nothing
                 For i As Integer = 1 To 5
@@ -79,10 +79,14 @@ Public Class LiveTests
                      Finestra = New Form With {.Text = Titolo, .BackColor = Color.Red, .StartPosition = FormStartPosition.Manual, .Bounds = New Rectangle(200, 150, 320, 240)}
                      Finestra.Show()
                  End Sub)
-        Thread.Sleep(1000)
+        ' A busy X server maps the window late: the list is refreshed until it shows.
+        For i As Integer = 1 To 40
+            Thread.Sleep(500)
+            Host.Run(Sub() Host.Main.cmdAggiornaElencoWebcam.PerformClick())
+            If Host.Main.cboFinestre.Items.Contains(Titolo) Then Exit For
+        Next
         Dim Cattura As Bitmap = Nothing
         Host.Run(Sub()
-                     Host.Main.cmdAggiornaElencoWebcam.PerformClick()
                      Assert.Contains(Titolo, Host.Main.cboFinestre.Items.Cast(Of String))
                      Cattura = Host.Chiama("FormCapture", GetType(VideoKifu.frmMain).GetMethod("FindWindow", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {Nothing, Titolo}))
                      Finestra.Close()
