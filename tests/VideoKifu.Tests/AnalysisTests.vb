@@ -48,7 +48,7 @@ Public Class AnalysisTests
         Return Nome
     End Function
 
-    Private Shared Sub Aspetta(ByVal Condizione As Func(Of Boolean), ByVal Secondi As Integer)
+    Friend Shared Sub Aspetta(ByVal Condizione As Func(Of Boolean), ByVal Secondi As Integer)
         Dim Fatto As Boolean
         For i As Integer = 1 To Secondi * 5
             Host.Run(Sub() Fatto = Condizione())

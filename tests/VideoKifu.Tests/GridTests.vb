@@ -25,6 +25,9 @@ Public Class GridTests
         Host.Run(Sub()
                      Host.Main.cmdConfermaGriglia.PerformClick()
                      Host.Chiama("ResetGlobale")
+                     ' Back to no source, so that no preview goes on finding the grid.
+                     Host.Main.txtFile.Text = ""
+                     Host.Chiama("SorgenteVideo", True)
                  End Sub)
     End Sub
 

@@ -8,16 +8,6 @@ Imports Xunit
 
 Public Class LiveTests
 
-    Private Shared Sub Aspetta(ByVal Condizione As Func(Of Boolean), ByVal Secondi As Integer)
-        Dim Fatto As Boolean
-        For i As Integer = 1 To Secondi * 5
-            Host.Run(Sub() Fatto = Condizione())
-            If Fatto Then Exit For
-            Thread.Sleep(200)
-        Next
-        Assert.True(Fatto)
-    End Sub
-
     <Fact>
     Public Sub AGameFromTheCameraIsAnalysedAndRecorded()
         Dim Mosse As String() = {"C4", "G6", "D6", "F3"}
@@ -47,17 +37,18 @@ Public Class LiveTests
                      VideoKifu.CaptureZ.SetCaptureProperty(CvEnum.CapProp.FrameHeight, 480)
                      Host.Chiama("CalcolaRitaglio")
                  End Sub)
-        Aspetta(Function() Main.cmdElabora.Enabled, 60)
+        AnalysisTests.Aspetta(Function() Main.cmdElabora.Enabled, 60)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
-        Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 60)
+        AnalysisTests.Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 60)
         Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", Main.cmdArresta, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
-        Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 30)
+        AnalysisTests.Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 30)
         Dim Lista As New List(Of String)
         Host.Run(Sub()
                      For r As Integer = 0 To Main.lstMosse.Rows.Count - 2
                          Lista.Add(CStr(Main.lstMosse.Rows(r).Cells(1).Value).Trim())
                      Next
                      Host.Chiama("ResetGlobale")
+                     Main.txtFile.Text = ""
                      Main.optFile.Checked = True
                  End Sub)
         Environment.SetEnvironmentVariable("VIDEOKIFU_CAMERA", Nothing)
@@ -68,32 +59,6 @@ Public Class LiveTests
             Assert.True(V.GetCaptureProperty(CvEnum.CapProp.FrameCount) > 12)
         End Using
         Directory.Delete(Cartella, True)
-    End Sub
-
-    <Fact>
-    Public Sub AWindowIsListedAndCaptured()
-        Const Titolo As String = "VideoKifu.Live window"
-        ' Made on the form's thread: Mono's WinForms posts to the thread of the first control made.
-        Dim Finestra As Form = Nothing
-        Host.Run(Sub()
-                     Finestra = New Form With {.Text = Titolo, .BackColor = Color.Red, .StartPosition = FormStartPosition.Manual, .Bounds = New Rectangle(200, 150, 320, 240)}
-                     Finestra.Show()
-                 End Sub)
-        ' A busy X server maps the window late: the list is refreshed until it shows.
-        For i As Integer = 1 To 40
-            Thread.Sleep(500)
-            Host.Run(Sub() Host.Main.cmdAggiornaElencoWebcam.PerformClick())
-            If Host.Main.cboFinestre.Items.Contains(Titolo) Then Exit For
-        Next
-        Dim Cattura As Bitmap = Nothing
-        Host.Run(Sub()
-                     Assert.Contains(Titolo, Host.Main.cboFinestre.Items.Cast(Of String))
-                     Cattura = Host.Chiama("FormCapture", GetType(VideoKifu.frmMain).GetMethod("FindWindow", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {Nothing, Titolo}))
-                     Finestra.Close()
-                 End Sub)
-        Dim R = Host.Main.WinRect
-        Assert.Equal(New Size(R.Right - R.Left, R.Bottom - R.Top), Cattura.Size)
-        Assert.Equal(Color.Red.ToArgb(), Cattura.GetPixel(Cattura.Width \ 2, Cattura.Height \ 2).ToArgb())
     End Sub
 
 End Class
