@@ -563,7 +563,7 @@ Partial Public Class frmMain
         cmdElabora.Enabled = (Status = S_Pause)
         cmdArresta.Enabled = False
         cmdCreate.Enabled = (Fase > 2)
-        If Not IsNothing(FileAttuale) Then picFrame.Image = FileAttuale.ToBitmap()
+        If Not IsNothing(FileAttuale) Then DisegnaGrigliaCalibrazione(False, False)
         picEquazione.Visible = False
         DisegnaDecorazioniGoban(True, True, FontStyle.Bold, -1, False)
         DeMassimizzaForm()

@@ -14,13 +14,13 @@ Public Class SgfTests
     Private Shared ReadOnly Cartella As String = Path.Combine(Path.GetTempPath(), "vk-sgf") & Path.DirectorySeparatorChar
     ''' <summary>Caption and text of the message box that cmdCreate showed.</summary>
     Private Riquadro, Messaggio As String
+    Private Lato As Size
 
-    ''' <summary>Adds the moves through MossaOK, presses cmdCreate, picks Black's side with the arrow key
-    ''' Freccia and the side button, closes the message box, and returns the SGF written.</summary>
+    ''' <summary>Adds the moves through MossaOK to an analysed frame of its own, then presses Create
+    ''' as Premi does.</summary>
     Private Function Crea(ByVal Freccia As Keys, ByVal Prima As Action, ParamArray Mosse() As String) As String
         Dim M As frmMain = Host.Main
-        If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
-        Directory.CreateDirectory(Cartella)
+        Nuova()
         Host.Run(Sub()
                      Host.Chiama("ResetGlobale")
                      M.DG = 9 : M.DG1 = 8
@@ -30,13 +30,29 @@ Public Class SgfTests
                      Next
                      M.txtDestinazione.Text = Cartella
                      Prima?.Invoke()
-                     ' The analysed frame that the side is drawn on; the form must show for the choice.
                      GetType(frmMain).GetField("FileAttuale", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(M, New Emgu.CV.Image(Of Emgu.CV.Structure.Bgr, Byte)(400, 400))
                      Status = 2
+                 End Sub)
+        Return Premi(Freccia)
+    End Function
+
+    ''' <summary>An empty destination folder.</summary>
+    Private Shared Sub Nuova()
+        If Directory.Exists(Cartella) Then Directory.Delete(Cartella, True)
+        Directory.CreateDirectory(Cartella)
+    End Sub
+
+    ''' <summary>Presses cmdCreate, picks Black's side with the arrow key Freccia and the side button on
+    ''' the frame shown (Lato keeps its size), closes the message box, and returns the SGF written.</summary>
+    Private Function Premi(ByVal Freccia As Keys) As String
+        Dim M As frmMain = Host.Main
+        Host.Run(Sub()
+                     ' The form must show for the choice.
                      M.Show()
                      Dim T As New Timer With {.Interval = 200}
                      AddHandler T.Tick, Sub()
                                             If M.cmdPosizioneNero.Visible Then
+                                                Lato = M.picFrame.Image.Size
                                                 Host.Chiama("frmMain_KeyUp", M, New KeyEventArgs(Freccia))
                                                 M.cmdPosizioneNero.PerformClick()
                                             End If
@@ -64,22 +80,36 @@ Public Class SgfTests
                          c.Text = ""
                      Next
                      Host.Chiama("ResetGlobale")
+                     Host.Main.txtFile.Text = ""
+                     Host.Chiama("SorgenteVideo", True)
                  End Sub)
         Regole = Vecchie
     End Sub
 
     <Fact>
     Public Sub CreateWritesTheMovesAndTheGameDetailsAsSgfAndTheKifu()
+        ' A video analysed until the file ends, then Create on the frame that the end left.
         Dim M As frmMain = Host.Main
-        Dim Sgf As String = Crea(Keys.Down, Sub()
-                                                 M.txtNero.Text = "Honinbo" : M.cboRankNero.Text = "9p" : M.txtBianco.Text = "Meijin"
-                                                 M.cboKomi.Text = "6.5" : M.txtEvento.Text = "Cup" : M.txtData.Text = "2024-05-01" : M.cboEsito.Text = "B+R"
-                                                 M.chkKifu.Checked = True
-                                             End Sub, "C7", "G3", "C3", "Pass", "G7")
+        Nuova()
+        Dim Video As String = AnalysisTests.Video(Cartella, {"C7", "G3", "C3", "G7"})
+        Host.Run(Sub()
+                     M.Show()
+                     M.txtNero.Text = "Honinbo" : M.cboRankNero.Text = "9p" : M.txtBianco.Text = "Meijin"
+                     M.cboKomi.Text = "6.5" : M.txtEvento.Text = "Cup" : M.txtData.Text = "2024-05-01" : M.cboEsito.Text = "B+R"
+                     M.chkKifu.Checked = True
+                     M.txtDestinazione.Text = Cartella
+                     M.txtFile.Text = Video
+                     Host.Chiama("SorgenteVideo", True)
+                 End Sub)
+        AnalysisTests.Aspetta(Function() M.cmdElabora.Enabled, 120)
+        Host.Run(Sub() M.cmdElabora.PerformClick())
+        AnalysisTests.Aspetta(Function() M.lblStatus.Text = "Processing completed.", 300)
+        Dim Sgf As String = Premi(Keys.Down)
+        Assert.Equal(New Size(640, 480), Lato)
         For Each p As String In {"SZ[9]", "PW[Meijin]", "PB[Honinbo]BR[9p]", "RU[Japanese]KM[6.5]", "DT[2024-05-01]EV[Cup]", "RE[B+R]"}
             Assert.Contains(p, Sgf)
         Next
-        Assert.Equal(";B[cc];W[gg];B[cg];W[];B[gc])", Regex.Match(Sgf, ";B\[.*", RegexOptions.Singleline).Value.Replace(vbCrLf, "").Trim())
+        Assert.Equal(";B[cc];W[gg];B[cg];W[gc])", Regex.Match(Sgf, ";B\[.*", RegexOptions.Singleline).Value.Replace(vbCrLf, "").Trim())
         ' The box lists both files; the kifu is as wide as the Kifu width says.
         Dim Kifu As String = Path.ChangeExtension(Directory.GetFiles(Cartella, "*.sgf").Single(), "png")
         Assert.Equal({"VideoKifu by Luca Bianchi & Paolo Verdi", "SGF file saved at the address:" & vbCrLf & Path.ChangeExtension(Kifu, "sgf") & vbCrLf & vbCrLf & "Kifu saved at the address:" & vbCrLf & Kifu}, {Riquadro, Messaggio})
@@ -90,12 +120,12 @@ Public Class SgfTests
 
     <Fact>
     Public Sub TheSgfIsSeenFromTheSideBlackWasChosenOn()
-        ' B9 seen from each side in turn: north turns the board round, east and west a quarter.
+        ' B9 seen from each side in turn: north turns the board round, east and west a quarter; a pass stays one.
         Dim Visti As New List(Of String)
         For Each k As Keys In {Keys.Up, Keys.Right, Keys.Down, Keys.Left}
-            Visti.Add(Regex.Match(Crea(k, Sub() Host.Main.chkKifu.Checked = False, "B9"), ";B\[..\]").Value)
+            Visti.Add(Regex.Match(Crea(k, Sub() Host.Main.chkKifu.Checked = False, "B9", "Pass", "E5"), ";B\[..\];W\[\]").Value)
         Next
-        Assert.Equal({";B[hi]", ";B[ib]", ";B[ba]", ";B[ah]"}, Visti.ToArray())
+        Assert.Equal({";B[hi];W[]", ";B[ib];W[]", ";B[ba];W[]", ";B[ah];W[]"}, Visti.ToArray())
     End Sub
 
     <Fact>
