@@ -28,7 +28,7 @@ Partial Public Class frmMain
             RotazioneSGF = ""
         Else
             ' If both values are empty, Case Else returns "".
-            If String.IsNullOrEmpty(Prospettiva) Then Prospettiva = PosN 'N.B.: in caso di chiamate esterne PosN può essere nulla
+            If String.IsNullOrEmpty(Prospettiva) Then Prospettiva = PosN
             Select Case Prospettiva
                 Case "N"
                     RotazioneSGF = ChrW(DG1 - X + 97) & ChrW(DG1 - Y + 97)

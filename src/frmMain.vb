@@ -269,7 +269,7 @@ Partial Public Class frmMain
     Private PdV7D As Point7D
     Private Pframe As PointF
     Private Popup As PopupEdit
-    Private PosN As String
+    Private PosN As String = "S"
     Private Preavvisi() As Integer
     Private PrimoTime(,) As Integer
     Private QOld As Image(Of Gray, Byte)

@@ -36,31 +36,28 @@ Public Class FtpTests
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Host.Chiama("ResetGlobale")
         VKTV = Vecchio
         Host.Run(Sub() Host.Main.txtDestinazione.Text = Cartella)
     End Sub
 
     <Fact>
-    Public Sub TheSgfOnTheServerHoldsTheMoveJustPlayed()
+    Public Sub TheSgfOnTheServerHoldsTheMovesOfTheAnalysis()
+        ' Publish on, then a video analysed from the program's start; tmrVKTV uploads 4 s after each move.
         Dim M As frmMain = Host.Main
+        Dim Video As String = AnalysisTests.Video(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName, {"E5", "E4", "D4"})
         Imposta("vk", "cmdOK")
         Host.Run(Sub()
-                     Host.Chiama("ResetGlobale")
-                     ' A new game is named as cmdElabora_Click names it.
-                     VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
-                     M.DG = 9
-                     M.DG1 = 8
-                     Host.Chiama("InizializzaMiniMediGoban")
-                     Host.Chiama("MossaOK", M.Go2XY(" E5"), 0, False, 0, False, False, True)
+                     M.Show()
+                     M.txtFile.Text = Video
+                     Host.Chiama("SorgenteVideo", True)
                  End Sub)
-        ' tmrVKTV uploads 4 s after the move, on a thread of its own.
+        AnalysisTests.Aspetta(Function() M.cmdElabora.Enabled, 120)
+        Host.Run(Sub() M.cmdElabora.PerformClick())
         Dim Copia As String = Path.Combine(Environment.GetEnvironmentVariable("VKFTP_DIR"), VKTV.GameID & ".sgf")
-        For i As Integer = 1 To 60
-            Thread.Sleep(250)
-            If File.Exists(Copia) AndAlso File.ReadAllText(Copia).Contains(";B[ee]") Then Exit For
-        Next
-        Assert.Contains(";B[ee]", File.ReadAllText(Copia))
+        AnalysisTests.Aspetta(Function() File.Exists(Copia) AndAlso File.ReadAllText(Copia).Contains(";B[ee];W[ef];B[df]"), 300)
+        Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", M.cmdArresta, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)))
+        AnalysisTests.Aspetta(Function() M.lblStatus.Text = "Processing completed.", 60)
+        Directory.Delete(Path.GetDirectoryName(Video), True)
     End Sub
 
     <Fact>
