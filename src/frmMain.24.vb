@@ -443,7 +443,10 @@ Partial Public Class frmMain
                 ' restored either way.
                 If Status <> 3 Then
                     Cursor = Cursors.WaitCursor
-                    picFrame.Image.Save(NomeFileCompleto("." + D("Frame", -1) + Format(IndiceFotogramma()) + ".png", True), ImageFormat.Png)
+                    ' Through a FileStream, whose path Mono maps as the other files' ("\" into "/").
+                    Using F As FileStream = File.Create(NomeFileCompleto("." + D("Frame", -1) + Format(IndiceFotogramma()) + ".png", True))
+                        picFrame.Image.Save(F, ImageFormat.Png)
+                    End Using
                 Else
                     Beep()
                 End If
