@@ -66,4 +66,27 @@ Public Class GridTests
         Fine()
     End Sub
 
+    <Fact>
+    Public Sub PrintScreenSavesTheFrameInTheDestinationFolder()
+        ' A folder as cmdDestinazione_Click leaves it, ending with a backslash.
+        Dim Cartella As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        Host.Run(Sub()
+                     Host.Main.Show()
+                     Host.Main.txtDestinazione.Text = Cartella & "\"
+                     Host.Main.txtFile.Text = AnalysisTests.Video(Cartella, {})
+                     Host.Chiama("SorgenteVideo", True)
+                 End Sub)
+        AnalysisTests.Aspetta(Function() Host.Main.picFrame.Image IsNot Nothing, 30)
+        Dim Mostrato As Size
+        Host.Run(Sub()
+                     Host.Chiama("frmMain_KeyUp", Host.Main, New KeyEventArgs(Keys.Snapshot))
+                     Mostrato = Host.Main.picFrame.Image.Size
+                 End Sub)
+        Using Img As Image = Image.FromFile(IO.Directory.GetFiles(Cartella, ".Frame*.png").Single())
+            Assert.Equal(Mostrato, Img.Size)
+        End Using
+        Fine()
+        IO.Directory.Delete(Cartella, True)
+    End Sub
+
 End Class
