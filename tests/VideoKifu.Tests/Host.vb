@@ -12,6 +12,7 @@ Public Module Host
     Private UI As Thread
     Private Forma As VideoKifu.frmMain
     Private ReadOnly Pronto As New ManualResetEvent(False)
+    Private Declare Sub Termina Lib "libc" Alias "_exit" (ByVal Codice As Integer)
 
     ''' <summary>The running main form; the first call starts it.</summary>
     Public ReadOnly Property Main As VideoKifu.frmMain
@@ -27,6 +28,9 @@ Public Module Host
                 UI.IsBackground = True
                 UI.Start()
                 Pronto.WaitOne(60000)
+                ' When the runner is done the process ends at once: Mono's own shutdown aborts the
+                ' form's thread, which can leave the exit hanging in libgdiplus.
+                AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Termina(Environment.ExitCode)
             End If
             Return Forma
         End Get
