@@ -651,6 +651,9 @@ Partial Public Class frmMain
 
         fraVisualizzazione.Text = D("&Display (these options may slow down VideoKifu)", -1)
 
+        ' Windows draws the rows of a plain combo at its font's height whatever ItemHeight says;
+        ' Mono keeps the designer's 13 for the window list, too short for a line, and shows no titles.
+        cboFinestre.ItemHeight = cboWebcam.ItemHeight
         cmdAggiornaElencoWebcam_Click(Me, EventArgs.Empty)
         If cboWebcam.Items.Count = 3 Then
             cboWebcam.SelectedIndex = 0
