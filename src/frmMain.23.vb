@@ -220,7 +220,9 @@ Partial Public Class frmMain
                 txtWebcam.Select()
             Else
                 lblWebcam.Text = D("Exact name of the window to be captured:", -1)
-                cboFinestre.Text = LiveForm
+                ' The same text set again would select the whole of it under Mono, and the next
+                ' key typed into it would replace it.
+                If cboFinestre.Text <> LiveForm Then cboFinestre.Text = LiveForm
                 cboFinestre.Visible = True
                 txtWebcam.Visible = False
                 cboFinestre.Select()

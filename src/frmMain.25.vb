@@ -73,7 +73,10 @@ Partial Public Class frmMain
                 Ritaglio = WCD.Clipping
                 Offset = WCD.Offset
             End If
-            Me.cboWebcam_SelectedIndexChanged(Me, EventArgs.Empty)
+            ' The source restarts after this text's own handling: run inside it, its DoEvents
+            ' take the next typed key into Mono's completion, which then reads a match list emptied
+            ' meanwhile and ends the program.
+            Me.BeginInvoke(New EventHandler(AddressOf cboWebcam_SelectedIndexChanged), Me, EventArgs.Empty)
         End If
 
         ' This runs even when no window was found.
