@@ -22,7 +22,7 @@ Public Class FtpTests
                      Dim F As frmBroadcast = VideoKifu.My.MyProject.Forms.frmBroadcast
                      F.Tag = "True"
                      F.Show()
-                     ' Xvfb has no window manager to activate the form, so the test does.
+                     ' The window manager may activate the form later than this, so the test does it now.
                      GetType(Form).GetMethod("OnActivated", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(F, {EventArgs.Empty})
                      F.chkFTP.Checked = True
                      F.txtFTPDestination.Text = "ftp://127.0.0.1:" & Environment.GetEnvironmentVariable("VKFTP_PORT") & "/"

@@ -61,4 +61,43 @@ Public Class LiveTests
         Directory.Delete(Cartella, True)
     End Sub
 
+    <Fact>
+    Public Sub AnotherProgramsWindowIsListedAndCapturedByItsTypedTitle()
+        Dim Main As VideoKifu.frmMain = Host.Main
+        ' A window of a colour of its own, beside the main window and kept above it.
+        Dim Finestra As Process = Process.Start("ffplay", "-loglevel quiet -alwaysontop -left 1250 -top 700 -window_title GoGame -f lavfi color=c=0x2050A0:s=320x240")
+        Dim Io As Object = Nothing
+        Host.Run(Sub()
+                     Main.Show()
+                     Main.optWebcam.Checked = True
+                     Main.cboWebcam.SelectedIndex = Main.cboWebcam.Items.Count - 1
+                 End Sub)
+        ' Update lists, until the window manager has mapped the new window.
+        AnalysisTests.Aspetta(Function()
+                                  Main.cmdAggiornaElencoWebcam.PerformClick()
+                                  Return Main.cboFinestre.Items.Contains("GoGame")
+                              End Function, 30)
+        ' The title is typed into the list's text, the program's window having the focus again.
+        Host.Run(Sub() Io = GetType(VideoKifu.frmMain).GetMethod("FindWindow", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, {Nothing, Main.Text}))
+        Process.Start("xdotool", "windowactivate --sync " & Io.ToString()).WaitForExit(30000)
+        Host.Run(Sub() Main.cboFinestre.Select())
+        Process.Start("xdotool", "type GoGame").WaitForExit()
+        ' The middle of the window's bounds, in the frame last captured, is that colour.
+        AnalysisTests.Aspetta(Function()
+                                  Dim R As VideoKifu.frmMain.Rect = Main.WinRect
+                                  Dim F As Mat = Host.Campo("FileOriginale")
+                                  If Main.cboFinestre.Text <> "GoGame" Or F Is Nothing Or R.Right - R.Left < 320 Then Return False
+                                  Dim P As Emgu.CV.Structure.Bgr = F.ToImage(Of Emgu.CV.Structure.Bgr, Byte)()((R.Bottom - R.Top) \ 2, (R.Right - R.Left) \ 2)
+                                  Return Math.Abs(P.Blue - 160) + Math.Abs(P.Green - 80) + Math.Abs(P.Red - 32) < 12
+                              End Function, 30)
+        ' Once the window is gone and the program has let it go, back to no video source.
+        Finestra.Kill()
+        AnalysisTests.Aspetta(Function() Host.Campo("hWnd").Equals(IntPtr.Zero), 30)
+        Host.Run(Sub()
+                     Host.Chiama("ResetGlobale")
+                     Main.txtFile.Text = ""
+                     Main.optFile.Checked = True
+                 End Sub)
+    End Sub
+
 End Class

@@ -24,7 +24,7 @@ Public Class RulesDialogTests
             If R IsNot Nothing Then Exit For
         Next
         Host.Run(Sub()
-                     ' Xvfb has no window manager to activate the dialog, so the test does.
+                     ' The window manager may activate the dialog later than this, so the test does it now.
                      GetType(Form).GetMethod("OnActivated", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(R, {EventArgs.Empty})
                      Mostrate = R.optTerritorio.Checked And R.optGiapponese.Checked And R.optSconfitta.Checked
                      R.optArea.Checked = True
