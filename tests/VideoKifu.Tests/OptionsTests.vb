@@ -73,7 +73,9 @@ Public Class OptionsTests
             If Box <> "" Then Exit For
         Next
         Dim Titolo As String = StartTests.Esegui("xdotool", "getwindowname " & Box)
-        StartTests.Esegui("xdotool", "key --window " & Box & " Return")
+        ' Pressed on the focused box, not sent to it: a release sent after the box had gone was
+        ' lost, and with a window manager Mono then closed the next message boxes at once.
+        StartTests.Esegui("xdotool", "windowactivate --sync " & Box & " key Return")
         Assert.True(Fatto.AsyncWaitHandle.WaitOne(10000))
         Assert.EndsWith("Warning!", Titolo)
         Assert.Equal("", UserName)
