@@ -259,11 +259,11 @@ Namespace Emgu.CV
             Return New Image(Of TOtherColor, TOtherDepth)(r)
         End Function
 
-        ''' <summary>Canny edges; a colour image is made grey first.</summary>
+        ''' <summary>Canny edges; on a colour image OpenCV, so Emgu, takes each pixel's strongest channel.</summary>
         Public Function Canny(thresh As Double, threshLinking As Double) As Image(Of Gray, Byte)
             Dim r As New OC.Mat
-            Using s = Pin(), g = Gray8(s.M)
-                OC.Cv2.Canny(g, r, threshLinking, thresh)
+            Using s = Pin()
+                OC.Cv2.Canny(s.M, r, threshLinking, thresh)
             End Using
             Return New Image(Of Gray, Byte)(r)
         End Function
