@@ -9,12 +9,13 @@ Imports Xunit
 Public Class AnalysisTests
 
     ''' <summary>
-    ''' Writes a 9×9 game seen at a slight angle: two seconds of empty board, then one stone every
-    ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later.
+    ''' Writes a DG×DG game seen at a slight angle: two seconds of empty board, then one stone every
+    ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later. White
+    ''' stones are white discs ringed in grey, or plain discs of the colour Bianca.
     ''' </summary>
-    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String()) As String
+    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String(), Optional ByVal DG As Integer = 9, Optional ByVal Bianca As Brush = Nothing) As String
         Dim Nome As String = Path.Combine(Cartella, "Test.avi")
-        Dim Tavola(8, 8) As Integer
+        Dim Tavola(DG - 1, DG - 1) As Integer, Q As Single = 360 / (DG - 1), R As Single = Q * 7 / 15
         Dim M As Mat = CvInvoke.GetPerspectiveTransform({New PointF(0, 0), New PointF(420, 0), New PointF(420, 420), New PointF(0, 420)},
                                                         {New PointF(150, 50), New PointF(490, 50), New PointF(555, 430), New PointF(85, 430)})
         Dim W As New VideoWriter(Nome, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
@@ -24,19 +25,19 @@ Public Class AnalysisTests
                 ' Frame 0 of a move places its stone, frame 10 removes the stone it captures.
                 Dim Punti As String() = Mosse(k).Split("-"c)
                 Dim i As Integer = If((f - 50) Mod 20 = 0, 0, 1)
-                If i < Punti.Length Then Tavola("ABCDEFGHJ".IndexOf(Punti(i)(0)), 9 - CInt(Punti(i).Substring(1))) = If(i = 1, 0, If(k Mod 2 = 0, 1, -1))
+                If i < Punti.Length Then Tavola("ABCDEFGHJKLMNOPQRST".IndexOf(Punti(i)(0)), DG - CInt(Punti(i).Substring(1))) = If(i = 1, 0, If(k Mod 2 = 0, 1, -1))
             End If
             Dim Piana As New Bitmap(420, 420)
             Using g As Graphics = Graphics.FromImage(Piana), Linea As New Pen(Color.Black, 2)
                 g.Clear(Color.FromArgb(222, 172, 104))
-                For i As Integer = 0 To 8
-                    g.DrawLine(Linea, 30 + 45 * i, 30, 30 + 45 * i, 390)
-                    g.DrawLine(Linea, 30, 30 + 45 * i, 390, 30 + 45 * i)
+                For i As Integer = 0 To DG - 1
+                    g.DrawLine(Linea, 30 + Q * i, 30, 30 + Q * i, 390)
+                    g.DrawLine(Linea, 30, 30 + Q * i, 390, 30 + Q * i)
                 Next
-                For x As Integer = 0 To 8
-                    For y As Integer = 0 To 8
-                        If Tavola(x, y) <> 0 Then g.FillEllipse(If(Tavola(x, y) = 1, Brushes.Black, Brushes.White), 30 + 45 * x - 21, 30 + 45 * y - 21, 42, 42)
-                        If Tavola(x, y) = -1 Then g.DrawEllipse(Pens.Gray, 30 + 45 * x - 21, 30 + 45 * y - 21, 42, 42)
+                For x As Integer = 0 To DG - 1
+                    For y As Integer = 0 To DG - 1
+                        If Tavola(x, y) <> 0 Then g.FillEllipse(If(Tavola(x, y) = 1, Brushes.Black, If(Bianca, Brushes.White)), 30 + Q * x - R, 30 + Q * y - R, 2 * R, 2 * R)
+                        If Tavola(x, y) = -1 And Bianca Is Nothing Then g.DrawEllipse(Pens.Gray, 30 + Q * x - R, 30 + Q * y - R, 2 * R, 2 * R)
                     Next
                 Next
             End Using
@@ -60,11 +61,12 @@ Public Class AnalysisTests
 
     <Fact>
     Public Sub AVideoIsAnalysedIntoItsMoves()
-        ' A game with a capture: C2 takes the white stone at C3.
-        Dim Mosse As String() = {"C4", "C3", "B3", "G7", "D3", "G3", "C2-C3", "E5"}
+        ' A 19×19 game with a capture, C2 takes the white stone at C3, and light grey white stones
+        ' that look small, Q16 in the far half, or lie on the first line, A10.
+        Dim Mosse As String() = {"C4", "C3", "B3", "Q16", "D3", "A10", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
         Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
-        Dim Nome As String = Video(Cartella, Mosse)
+        Dim Nome As String = Video(Cartella, Mosse, 19, Brushes.LightGray)
         Dim Destinazione As String = ""
         Host.Run(Sub()
                      Main.Show()
