@@ -154,8 +154,10 @@ Partial Public Class frmMain
 
     Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal Flag As Boolean) As Boolean
         ' True when the grid has not moved: the mean shift of the intersections (with Flag, the
-        ' largest one, as the start needs) stays under Soglia pixels.
+        ' largest one, as the start needs) stays under Soglia cells.
         If DG1 <= 0 Then Return False
+        Dim Cella As Double = (Modulo(Nuovo(0, 0), Nuovo(DG1, 0)) + Modulo(Nuovo(DG1, 0), Nuovo(DG1, DG1)) +
+                               Modulo(Nuovo(DG1, DG1), Nuovo(0, DG1)) + Modulo(Nuovo(0, DG1), Nuovo(0, 0))) / (4 * DG1)
         Dim Somma As Double = 0
         Dim Massimo As Double = 0
         For x As Integer = 0 To DG1
@@ -165,7 +167,7 @@ Partial Public Class frmMain
                 Massimo = Math.Max(Massimo, d)
             Next
         Next
-        Return If(Flag, Massimo, Somma / (DG * DG)) < Soglia
+        Return If(Flag, Massimo, Somma / (DG * DG)) < Soglia * Cella
     End Function
 
     Private Function CheckVuoto(ByVal p As Point) As Boolean

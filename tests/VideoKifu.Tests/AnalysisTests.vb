@@ -11,13 +11,15 @@ Public Class AnalysisTests
     ''' <summary>
     ''' Writes a DG×DG game seen at a slight angle: two seconds of empty board, then one stone every
     ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later. White
-    ''' stones are white discs ringed in grey, or plain discs of the colour Bianca.
+    ''' stones are white discs ringed in grey, or plain discs of the colour Bianca. Each frame gets
+    ''' noise of its own, up to Rumore levels either way, as a camera's has.
     ''' </summary>
-    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String(), Optional ByVal DG As Integer = 9, Optional ByVal Bianca As Brush = Nothing) As String
+    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String(), Optional ByVal DG As Integer = 9, Optional ByVal Bianca As Brush = Nothing, Optional ByVal Rumore As Integer = 0) As String
         Dim Nome As String = Path.Combine(Cartella, "Test.avi")
         Dim Tavola(DG - 1, DG - 1) As Integer, Q As Single = 360 / (DG - 1), R As Single = Q * 7 / 15
         Dim M As Mat = CvInvoke.GetPerspectiveTransform({New PointF(0, 0), New PointF(420, 0), New PointF(420, 420), New PointF(0, 420)},
                                                         {New PointF(150, 50), New PointF(490, 50), New PointF(555, 430), New PointF(85, 430)})
+        Dim Caso As New Random(1)
         Dim W As New VideoWriter(Nome, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
         For f As Integer = 0 To 50 + 20 * Mosse.Length + 40
             Dim k As Integer = (f - 50) \ 20
@@ -43,6 +45,16 @@ Public Class AnalysisTests
             End Using
             Dim Fotogramma As New Image(Of Bgr, Byte)(640, 480)
             CvInvoke.WarpPerspective(New Image(Of Bgr, Byte)(Piana), Fotogramma, M, New Size(640, 480), Inter.Area, Warp.Default, BorderType.Constant, New MCvScalar(70, 100, 70))
+            Dim Dati As Byte(,,) = Fotogramma.Data
+            If Rumore > 0 Then
+                For y As Integer = 0 To 479
+                    For x As Integer = 0 To 639
+                        For c As Integer = 0 To 2
+                            Dati(y, x, c) = Math.Max(0, Math.Min(255, Dati(y, x, c) + Caso.Next(-Rumore, Rumore + 1)))
+                        Next
+                    Next
+                Next
+            End If
             W.Write(Fotogramma.Mat)
         Next
         W.Dispose()
@@ -62,11 +74,12 @@ Public Class AnalysisTests
     <Fact>
     Public Sub AVideoIsAnalysedIntoItsMoves()
         ' A 19×19 game with a capture, C2 takes the white stone at C3, and light grey white stones
-        ' that look small, Q16 in the far half, or lie on the first line, A10.
+        ' that look small, Q16 in the far half, or lie on the first line, A10; the frames have
+        ' light noise.
         Dim Mosse As String() = {"C4", "C3", "B3", "Q16", "D3", "A10", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
         Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
-        Dim Nome As String = Video(Cartella, Mosse, 19, Brushes.LightGray)
+        Dim Nome As String = Video(Cartella, Mosse, 19, Brushes.LightGray, 8)
         Dim Destinazione As String = ""
         Host.Run(Sub()
                      Main.Show()
