@@ -534,9 +534,15 @@ Partial Public Class frmMain
                 VKTV.GameID = Format(Now, "yyyy-MM-dd HH.mm.ss")
                 MassimizzaForm()
                 ' The grid found is taken as confirmed, as cmdConfermaGriglia does after a
-                ' manual calibration.
+                ' manual calibration. Its corners are the first position's, which the moves carry
+                ' on and tracking, when on, updates; going back to a move restores them.
                 InizializzaRitagli()
                 CalcolaGrigliaDaVertici(Goban, True, True)
+                For x As Integer = 0 To 1
+                    For y As Integer = 0 To 1
+                        Partita.Vertici(x, y, 0) = Goban(x * DG1, y * DG1)
+                    Next
+                Next
                 CopiaGoban(Goban, GobanAsync)
                 InizializzaBirapporti()
                 BirapportoVerticiConfermato = BirapportoVertici

@@ -88,7 +88,8 @@ Public Class SgfTests
 
     <Fact>
     Public Sub CreateWritesTheMovesAndTheGameDetailsAsSgfAndTheKifu()
-        ' A video analysed until the file ends, then Create on the frame that the end left.
+        ' A video analysed until the file ends, with grid tracking off (going back to the first
+        ' move then takes the corners the start kept), then Create on the frame that the end left.
         Dim M As frmMain = Host.Main
         Nuova()
         Dim Video As String = AnalysisTests.Video(Cartella, {"C7", "G3", "C3", "G7"})
@@ -100,6 +101,7 @@ Public Class SgfTests
                      M.txtDestinazione.Text = Cartella
                      M.txtFile.Text = Video
                      Host.Chiama("SorgenteVideo", True)
+                     M.chkDisableTracking.Checked = True
                  End Sub)
         AnalysisTests.Aspetta(Function() M.cmdElabora.Enabled, 120)
         Host.Run(Sub() M.cmdElabora.PerformClick())
