@@ -171,18 +171,33 @@ Partial Public Class frmMain
     End Function
 
     Private Function CheckVuoto(ByVal p As Point) As Boolean
-        ' Empty looks like the board: luma and chroma near those of GobanRGB, where a stone of
-        ' either colour has no chroma.
+        ' Empty looks like the board: luma and chroma near those of GobanRGB, where the ring that
+        ' AnalizzaIncrocio reads misses the lines (on the far edge, shifted with the stone's
+        ' height), or near LetturaVuoto, the empty points that CheckVuotoGlobale reads on this
+        ' frame, where the lines cross it. A stone of either colour has no chroma.
         If p.X < 0 Or p.Y < 0 Or p.X > DG1 Or p.Y > DG1 Then Return False
         Dim Dati() As Double = AnalizzaIncrocio(Goban(p.X, p.Y), FileAttuale, FileHLS, 0, p.X, p.Y)
         Dim Media As Double = (CInt(GobanRGB.R) + GobanRGB.G + GobanRGB.B) / 3
         Dim Croma As Double = Math.Sqrt((Media - GobanRGB.R) ^ 2 + (Media - GobanRGB.G) ^ 2 + (Media - GobanRGB.B) ^ 2)
         Dim Luma As Double = 0.299 * GobanRGB.R + 0.587 * GobanRGB.G + 0.114 * GobanRGB.B
-        Return Math.Sqrt((Dati(1) - Luma) ^ 2 + (Dati(2) - Croma) ^ 2) < 50
+        Return Math.Min(Math.Sqrt((Dati(1) - Luma) ^ 2 + (Dati(2) - Croma) ^ 2),
+                        Math.Sqrt((Dati(1) - LetturaVuoto(1)) ^ 2 + (Dati(2) - LetturaVuoto(2)) ^ 2)) < 50
     End Function
 
     Private Function CheckVuotoGlobale(ByVal n As Integer) As Integer
         ' The points empty in position n that do not look empty, as a hand over the board makes.
+        ' Their median luma and chroma on this frame, LetturaVuoto, is what an empty point
+        ' looks like where the grid lines cross the ring that AnalizzaIncrocio reads.
+        Dim Letture As New List(Of Double())
+        For x As Integer = 0 To DG1
+            For y As Integer = 0 To DG1
+                If Partita.Posizione(x, y, n) = 0 Then Letture.Add(AnalizzaIncrocio(Goban(x, y), FileAttuale, FileHLS, 0, x, y))
+            Next
+        Next
+        For c As Integer = 1 To 2
+            Dim Valori As List(Of Double) = Letture.Select(Function(d) d(c)).OrderBy(Function(v) v).ToList()
+            If Valori.Count > 0 Then LetturaVuoto(c) = Valori(Valori.Count \ 2)
+        Next
         Dim Dubbi As Integer = 0
         For x As Integer = 0 To DG1
             For y As Integer = 0 To DG1

@@ -224,6 +224,7 @@ Partial Public Class frmMain
     Private IndiceSuper As Integer
     Private InizioAnalisi As DateTime
     Private LatoOrtogonale As Double
+    Private LetturaVuoto(2) As Double
     Private LGColore As Integer
     Private LGTotL As Integer
     Private LiveForm As String

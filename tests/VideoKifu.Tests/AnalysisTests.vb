@@ -9,19 +9,20 @@ Imports Xunit
 Public Class AnalysisTests
 
     ''' <summary>
-    ''' Writes a DG×DG game seen at a slight angle: two seconds of empty board, then one stone every
-    ''' 20 frames at 25 fps. "C2-C3" plays C2 and takes C3 off the board ten frames later. White
-    ''' stones are white discs ringed in grey, or plain discs of the colour Bianca. Each frame gets
-    ''' noise of its own, up to Rumore levels either way, as a camera's has.
+    ''' Writes a DG×DG game seen at a slight angle: two seconds of empty board, one stone every 20
+    ''' frames at 25 fps, then Coda frames of the last position. "C2-C3" plays C2 and takes C3 off
+    ''' the board ten frames later. White stones are white discs ringed in grey, or plain discs of
+    ''' the colour Bianca. Each frame gets noise of its own, up to Rumore levels either way, as a
+    ''' camera's has.
     ''' </summary>
-    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String(), Optional ByVal DG As Integer = 9, Optional ByVal Bianca As Brush = Nothing, Optional ByVal Rumore As Integer = 0) As String
+    Friend Shared Function Video(ByVal Cartella As String, ByVal Mosse As String(), Optional ByVal DG As Integer = 9, Optional ByVal Bianca As Brush = Nothing, Optional ByVal Rumore As Integer = 0, Optional ByVal Coda As Integer = 40) As String
         Dim Nome As String = Path.Combine(Cartella, "Test.avi")
         Dim Tavola(DG - 1, DG - 1) As Integer, Q As Single = 360 / (DG - 1), R As Single = Q * 7 / 15
         Dim M As Mat = CvInvoke.GetPerspectiveTransform({New PointF(0, 0), New PointF(420, 0), New PointF(420, 420), New PointF(0, 420)},
                                                         {New PointF(150, 50), New PointF(490, 50), New PointF(555, 430), New PointF(85, 430)})
         Dim Caso As New Random(1)
         Dim W As New VideoWriter(Nome, VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
-        For f As Integer = 0 To 50 + 20 * Mosse.Length + 40
+        For f As Integer = 0 To 50 + 20 * Mosse.Length + Coda
             Dim k As Integer = (f - 50) \ 20
             If f >= 50 And (f - 50) Mod 20 < 11 And k < Mosse.Length Then
                 ' Frame 0 of a move places its stone, frame 10 removes the stone it captures.
@@ -79,7 +80,7 @@ Public Class AnalysisTests
         Dim Mosse As String() = {"C4", "C3", "B3", "Q16", "D3", "A10", "C2-C3", "E5"}
         Dim Main As VideoKifu.frmMain = Host.Main
         Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
-        Dim Nome As String = Video(Cartella, Mosse, 19, Brushes.LightGray, 8)
+        Dim Nome As String = Video(Cartella, Mosse, 19, Brushes.LightGray, 8, 400)
         Dim Destinazione As String = ""
         Host.Run(Sub()
                      Main.Show()
@@ -97,6 +98,10 @@ Public Class AnalysisTests
         Aspetta(Function() Main.cmdElabora.ImageKey = "cmdPlay.png", 60)
         Host.Run(Sub() Main.cmdElabora.PerformClick())
         Aspetta(Function() Main.lstMosse.Rows.Count > Mosse.Length, 300)
+        ' Over 30 seconds of a still board with three stones of each colour: no point looks in
+        ' doubt, so no candidate ending is saved (as a .vk) for the End game dialog.
+        Thread.Sleep(35000)
+        Assert.Empty(Directory.GetFiles(Cartella, "*.vk"))
         Host.Run(Sub() Host.Chiama("cmdArresta_MouseDown", Main.cmdArresta, New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 0, 0, 0)))
         Aspetta(Function() Main.lblStatus.Text = "Processing completed.", 60)
         Dim Lista As New List(Of String)
