@@ -170,13 +170,14 @@ Partial Public Class frmMain
         Return If(Flag, Massimo, Somma / (DG * DG)) < Soglia * Cella
     End Function
 
-    Private Function CheckVuoto(ByVal p As Point) As Boolean
+    Private Function CheckVuoto(ByVal p As Point, Optional ByVal Dati() As Double = Nothing) As Boolean
         ' Empty looks like the board: luma and chroma near those of GobanRGB, where the ring that
         ' AnalizzaIncrocio reads misses the lines (on the far edge, shifted with the stone's
         ' height), or near LetturaVuoto, the empty points that CheckVuotoGlobale reads on this
-        ' frame, where the lines cross it. A stone of either colour has no chroma.
+        ' frame, where the lines cross it. A stone of either colour has no chroma. Dati is the
+        ' point's reading when the caller has it already.
         If p.X < 0 Or p.Y < 0 Or p.X > DG1 Or p.Y > DG1 Then Return False
-        Dim Dati() As Double = AnalizzaIncrocio(Goban(p.X, p.Y), FileAttuale, FileHLS, 0, p.X, p.Y)
+        If Dati Is Nothing Then Dati = AnalizzaIncrocio(Goban(p.X, p.Y), FileAttuale, FileHLS, 0, p.X, p.Y)
         Dim Media As Double = (CInt(GobanRGB.R) + GobanRGB.G + GobanRGB.B) / 3
         Dim Croma As Double = Math.Sqrt((Media - GobanRGB.R) ^ 2 + (Media - GobanRGB.G) ^ 2 + (Media - GobanRGB.B) ^ 2)
         Dim Luma As Double = 0.299 * GobanRGB.R + 0.587 * GobanRGB.G + 0.114 * GobanRGB.B
@@ -188,20 +189,21 @@ Partial Public Class frmMain
         ' The points empty in position n that do not look empty, as a hand over the board makes.
         ' Their median luma and chroma on this frame, LetturaVuoto, is what an empty point
         ' looks like where the grid lines cross the ring that AnalizzaIncrocio reads.
-        Dim Letture As New List(Of Double())
+        ' Each point is read once, for the median and then for its own check.
+        Dim Letture(DG1, DG1)() As Double
         For x As Integer = 0 To DG1
             For y As Integer = 0 To DG1
-                If Partita.Posizione(x, y, n) = 0 Then Letture.Add(AnalizzaIncrocio(Goban(x, y), FileAttuale, FileHLS, 0, x, y))
+                If Partita.Posizione(x, y, n) = 0 Then Letture(x, y) = AnalizzaIncrocio(Goban(x, y), FileAttuale, FileHLS, 0, x, y)
             Next
         Next
         For c As Integer = 1 To 2
-            Dim Valori As List(Of Double) = Letture.Select(Function(d) d(c)).OrderBy(Function(v) v).ToList()
+            Dim Valori As List(Of Double) = Letture.Cast(Of Double()).Where(Function(d) d IsNot Nothing).Select(Function(d) d(c)).OrderBy(Function(v) v).ToList()
             If Valori.Count > 0 Then LetturaVuoto(c) = Valori(Valori.Count \ 2)
         Next
         Dim Dubbi As Integer = 0
         For x As Integer = 0 To DG1
             For y As Integer = 0 To DG1
-                If Partita.Posizione(x, y, n) = 0 AndAlso Not CheckVuoto(New Point(x, y)) Then Dubbi += 1
+                If Letture(x, y) IsNot Nothing AndAlso Not CheckVuoto(New Point(x, y), Letture(x, y)) Then Dubbi += 1
             Next
         Next
         Return Dubbi
