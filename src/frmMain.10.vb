@@ -1,4 +1,4 @@
-Option Explicit On
+﻿Option Explicit On
 Imports System.Numerics
 
 Partial Public Class frmMain
@@ -87,9 +87,12 @@ Partial Public Class frmMain
                 ' frames are read and only the last is kept. With multipliers {1, 2, 4}, VFPindex
                 ' 0 reuses every frame 4 times, 2 reads one frame, and 4 reads four.
                 If VFPindex < Moltiplicatori.Count() - 1 Then
+                    ' The frame read is kept as read, since FileOriginale becomes the cropped and
+                    ' rotated copy below.
                     If DuplicationCounter = 0 Then
-                        FileOriginale = CaptureZ.QueryFrame()
+                        FileLetto = CaptureZ.QueryFrame()
                     End If
+                    FileOriginale = FileLetto
                     DuplicationCounter += 1
                     If DuplicationCounter >= Moltiplicatori(Moltiplicatori.Count() - 1 - VFPindex) Then
                         DuplicationCounter = 0

@@ -190,6 +190,7 @@ Partial Public Class frmMain
     Private FileAttualeSuper As Image(Of Bgr, Byte)
     Private FileHLSAsync As Image(Of Hls, Byte)
     Private FileHLSsuper As Image(Of Hls, Byte)
+    Private FileLetto As Mat
     Private FileOld As Mat
     Private FileOldN As Integer
     Private FileOriginale As Mat

@@ -119,4 +119,30 @@ Public Class AnalysisTests
         Assert.Equal(Mosse.Select(Function(m, i) If(i Mod 2 = 0, "B: ", "W: ") & m.Split("-"c)(0)).ToArray(), Lista.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AFrameShownSeveralTimesIsRotatedOnce()
+        ' At the lowest speed each frame of the file is shown eight times, here turned 90°.
+        Dim Main As VideoKifu.frmMain = Host.Main
+        Dim Cartella As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName & "/"
+        Dim Nome As String = Video(Cartella, {"E5"})
+        Dim Dimensioni As New List(Of Size)
+        Dim Velocità As Integer = Main.cboFPS.SelectedIndex
+        Host.Run(Sub()
+                     Main.cboRotazione.SelectedIndex = 1
+                     Main.cboFPS.SelectedIndex = 0
+                     Main.txtFile.Text = Nome
+                     Host.Chiama("SorgenteVideo", True)
+                     For i As Integer = 1 To 3
+                         Main.LoadFrame()
+                         Dimensioni.Add(CType(Host.Campo("DimensioneFrameElaborato"), Size))
+                     Next
+                     Main.cboRotazione.SelectedIndex = 0
+                     Main.cboFPS.SelectedIndex = Velocità
+                     Main.txtFile.Text = ""
+                     Host.Chiama("SorgenteVideo", True)
+                 End Sub)
+        Directory.Delete(Cartella, True)
+        Assert.Equal({New Size(480, 640), New Size(480, 640), New Size(480, 640)}, Dimensioni.ToArray())
+    End Sub
+
 End Class
