@@ -114,7 +114,7 @@ Partial Public Class frmMain
                 WCD.Clipping.Width = VRead(.ReadLine, "LastLiveFormWidth=", -1, LoadGood, -1, I_MascheraTotale)
             End If
             ' Files from these versions keep LastIPCamera at this position instead.
-            If VersioneStringToInteger(VerS) > 1000000 And VersioneStringToInteger(VerS) < 1006000 Then
+            If VersioneStringToInteger(VerS) > 1000000 And VersioneStringToInteger(VerS) < 1005005 Then
                 LiveIP = VRead(.ReadLine, "LastIPCamera=", "", LoadGood, Integer.MinValue, Integer.MinValue)
             End If
             If VersioneStringToInteger(VerS) > 1005004 Then

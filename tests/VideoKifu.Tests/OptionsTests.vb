@@ -57,6 +57,26 @@ Public Class OptionsTests
     End Sub
 
     <Fact>
+    Public Sub ASettingsFileOfVersion155IsReadLineByLine()
+        ' Version 1.5.5 wrote its settings in the order of today's.
+        Dim M As VideoKifu.frmMain = Host.Main
+        Dim Prima As String = File.ReadAllText(Ini)
+        Dim Salvato As String = "", Letto As String = ""
+        Host.Run(Sub()
+                     Imposta(M, False, 2, "Torneo")
+                     M.SaveINI()
+                     Salvato = Stato(M)
+                     File.WriteAllText(Ini, System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(Ini), "^\[VideoKifu v[^ ]*", "[VideoKifu v1.5.5"))
+                     Imposta(M, False, 1, "x")
+                     Host.Chiama("LoadINI")
+                     Letto = Stato(M)
+                 End Sub)
+        File.WriteAllText(Ini, Prima)
+        Host.Chiama("LoadINI")
+        Assert.Equal(Salvato, Letto)
+    End Sub
+
+    <Fact>
     Public Sub AnInvalidRegistrationIsRefusedAndTheProgramStaysInDemo()
         Dim M As VideoKifu.frmMain = Host.Main
         Dim Fatto As IAsyncResult = M.BeginInvoke(
