@@ -90,9 +90,6 @@ Partial Public Class frmMain
         'quindi scegliamo di norma i WebSocket di Default nell'ordine indicato.
 
         ReDim byDati(1024 * 128)
-        ' The countdown starts here, so time spent in the busy wait below also counts against the
-        ' resign send and the receive loop.
-        cancellationToken = New Threading.CancellationTokenSource(VKTV.OGSTimeout)
         bEXIT = True
         bJSON = New ArraySegment(Of Byte)(byDati)
         blnExitCondition = False
@@ -130,6 +127,9 @@ Partial Public Class frmMain
             Dim message As String = "[""game/resign"",{""game_id"":" & VKTV.OGSGameID & "}]"
 
             byMessaggio = System.Text.Encoding.UTF8.GetBytes(message)
+            ' The countdown starts here, after the busy wait, the connection and the chat, and
+            ' spans the resign send and the receive loop.
+            cancellationToken = New Threading.CancellationTokenSource(VKTV.OGSTimeout)
             ' Any exception, including cancellation, ends the method without a return value.
             Try
                 If OGSBlackResigns Then

@@ -79,6 +79,24 @@ Public Class OgsTests
     End Sub
 
     <Fact>
+    Public Sub TheGameIsResignedWhenTheLastTickEndsLaterThanTheTimeout()
+        Imposta(Server)
+        Trasmetti(" B: D4")
+        ' At the exit a tick of the broadcast timer still runs, for longer than OGSTimeout.
+        Dim Campo = Sub(Nome As String, Valore As Object) GetType(VideoKifu.frmMain).GetField(Nome, BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(Host.Main, Valore)
+        Campo("OGSTimer", New Timer(Sub(o) Return, Nothing, Timeout.Infinite, Timeout.Infinite))
+        Campo("OGSIsBusy", True)
+        ThreadPool.QueueUserWorkItem(Sub(o)
+                                         Thread.Sleep(VKTV.OGSTimeout + 1000)
+                                         Campo("OGSIsBusy", False)
+                                     End Sub)
+        Host.Chiama("OGSExitMessage")
+        Dim Chiusura As Task = CType(Host.Chiama("OGSCloseGame"), Task)
+        Assert.True(Chiusura.Wait(20000))
+        Assert.Contains("RE[W+R]", New WebClient().DownloadString(Server & "/api/v1/games/" & VKTV.OGSGameID & "/sgf/"))
+    End Sub
+
+    <Fact>
     Public Sub AServerThatIsDownIsReportedInTheStatusBar()
         Imposta("http://127.0.0.1:" & Porta())
         Trasmetti(" B: D4")
