@@ -389,8 +389,8 @@ Partial Public Class frmMain
         Me.Cursor = Cursors.WaitCursor
         Application.DoEvents()
 
-        ' From here to On Error GoTo 0 a failing statement is skipped, so a failed conversion or
-        ' save is not reported, and the cursor is still reset.
+        ' From here to On Error GoTo 0 a failing statement is skipped, so the cursor is still
+        ' reset; after a failed conversion or save the name comes back empty.
         On Error Resume Next
         'Caricamento del buffer (immagine di scambio)
         Dim KifuCV As New Emgu.CV.Image(Of Emgu.CV.Structure.Gray, Byte)(KifuBmp)
@@ -400,6 +400,7 @@ Partial Public Class frmMain
         'Salvataggio del buffer
         SaveKifu = NomeFileCompleto("." & D("Move", -1) & Format(NumeroMossa(-1), "000") & ".png", True)
         KifuCV_WithBorder.Save(SaveKifu)
+        If Err.Number <> 0 Then SaveKifu = ""
         On Error GoTo 0
         Me.Cursor = Cursors.Default
 

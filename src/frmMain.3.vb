@@ -264,13 +264,13 @@ Partial Public Class frmMain
 			' Every line break becomes <br> followed by the same indentation as the first line.
 			SGFin = SGFin.Replace(vbCrLf, "<br>" & vbCrLf & Space(VKTVoffset)) & "<br>"
 		Else
-			' Any error while writing is ignored; the name is returned whether or not the file was
-			' written.
+			' An error while writing skips the rest, and the name comes back empty.
 			On Error Resume Next
 			bw = File.CreateText(NomeFile)
 			bw.WriteLine(SGFin)
 			bw.Flush()
 			bw.Close()
+			If Err.Number <> 0 Then NomeFile = ""
 			On Error GoTo 0
 		End If
 		Return {NomeFile, SGFin}

@@ -347,8 +347,8 @@ Partial Public Class frmMain
     End Function
 
     Private Function CreazioneKifuSGF() As String
-        ' Both outputs are rotated to Black's side, so it is chosen first. The writers ignore
-        ' errors, so the report looks for the files they name.
+        ' Both outputs are rotated to Black's side, so it is chosen first. A writer that fails
+        ' names no file, and the report looks for the files they name.
         BarraDiStato(D("Selecting point of view for SGF file and/or kifu.", -1), False, False)
         SceltaPosizioneNero()
         Dim Nome As String = CalcolaFileSGF(False)(0)
