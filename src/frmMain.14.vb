@@ -235,7 +235,7 @@ Partial Public Class frmMain
                     cmdElabora.Enabled = False
                     lstMosse.CurrentCell = lstMosse(1, IntersezioneConEvento)
                     Popup.CoordinatePietra = CType(CType(sender, ToolStripMenuItem).Tag, Point)
-                    If Val(CInt(NumeroMossa)) <= 0 Then
+                    If CInt(Val(NumeroMossa)) <= 0 Then
                         NumeroMossa = "H"
                     Else
                         NumeroMossa = "+"

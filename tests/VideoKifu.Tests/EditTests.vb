@@ -57,6 +57,28 @@ Public Class EditTests
     End Sub
 
     <Fact>
+    Public Sub AStoneAddedWithAMoveNumberThatIsNoNumberIsAHandicapStone()
+        ' The board's menu adds a stone on D5, and "x" is typed as its move number: as 0, the
+        ' stone goes first.
+        Host.Run(Sub()
+                     Dim T As New Windows.Forms.Timer With {.Interval = 300}
+                     AddHandler T.Tick, Sub()
+                                            For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray()
+                                                If f IsNot M AndAlso f.Visible Then
+                                                    f.Controls.OfType(Of Windows.Forms.TextBox)().First().Text = "x"
+                                                    f.AcceptButton.PerformClick()
+                                                End If
+                                            Next
+                                        End Sub
+                     T.Start()
+                     Host.Chiama("PopupAggiungi", New Windows.Forms.ToolStripMenuItem With {.Tag = New Point(3, 4)}, EventArgs.Empty)
+                     T.Dispose()
+                 End Sub)
+        Dim Righe As String = String.Join(",", Enumerable.Range(0, M.lstMosse.Rows.Count - 1).Select(Function(r) CStr(M.lstMosse(0, r).Value) & CStr(M.lstMosse(1, r).Value)))
+        Assert.Equal("  001. B: D5,  002. B: A8,  003. W: A9,  004. B: B8,  005. W: B9,  006. B: E5", Righe)
+    End Sub
+
+    <Fact>
     Public Sub ARowIsInsertedAndRemoved()
         Dim Testi = Function() String.Join(",", Enumerable.Range(0, 6).Select(Function(r) CStr(M.lstMosse(1, r).Value) & M.Partita.Avvisi(r)))
         M.Partita.Avvisi(3) = 512
