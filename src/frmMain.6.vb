@@ -129,6 +129,8 @@ Partial Public Class frmMain
         End If
 
         RetteMax = UBound(RawLines.ToArray())
+        ' With no line there is no vanishing point either (see below).
+        If RetteMax < 0 Then Return 2
 
         ' Estremi degli angoli delle rette trovate
         For I = 0 To Math.Min(127, RetteMax)

@@ -67,6 +67,28 @@ Public Class GridTests
     End Sub
 
     <Fact>
+    Public Sub ABlankFrameShowsNoGrid()
+        ' A video that starts black, as many do: the frame has no line at all.
+        Host.Run(Sub() Host.Main.Show())
+        Dim Nome As String = IO.Path.Combine(IO.Path.GetTempPath(), "Blank.avi")
+        Dim W As New Emgu.CV.VideoWriter(Nome, Emgu.CV.VideoWriter.Fourcc("M"c, "J"c, "P"c, "G"c), 25, New Size(640, 480), True)
+        For f As Integer = 1 To 10
+            W.Write(New Emgu.CV.Image(Of Emgu.CV.Structure.Bgr, Byte)(640, 480).Mat)
+        Next
+        W.Dispose()
+        Host.Run(Sub()
+                     Host.Main.txtFile.Text = Nome
+                     Host.Chiama("SorgenteVideo", True)
+                     Host.Main.tmrVideo.Enabled = False
+                     Host.Chiama("tmrVideo_Tick", Host.Main.tmrVideo, EventArgs.Empty)
+                     Assert.False(CBool(Host.Campo("SpaziaturaHT")))
+                     Host.Main.txtFile.Text = ""
+                     Host.Chiama("SorgenteVideo", True)
+                 End Sub)
+        IO.File.Delete(Nome)
+    End Sub
+
+    <Fact>
     Public Sub PrintScreenSavesTheFrameInTheDestinationFolder()
         ' A folder as cmdDestinazione_Click leaves it, ending with a backslash.
         Dim Cartella As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
