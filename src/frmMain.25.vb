@@ -401,6 +401,7 @@ Partial Public Class frmMain
 
     Private Sub picFrame_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles picFrame.MouseDown
 
+        If Object.Equals(picFrame.Image, Nothing) Then Exit Sub
         ' This maps the mouse to image pixels, assuming the image is stretched over the whole
         ' control. A 1280-pixel-wide frame in a 640-pixel box maps x 100 to 200.
         Pframe.X = e.X * picFrame.Image.Width / picFrame.Width

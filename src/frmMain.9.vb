@@ -195,7 +195,7 @@ Partial Public Class frmMain
                 FrammentoROI(i, 1) = FrameBN.ROI.Location
             End If
         Next i
-        FrameBN.ROI = Nothing
+        If Not IsNothing(FrameBN) Then FrameBN.ROI = Nothing
     End Sub
 
     Private Sub InizializzaSliderMosse()

@@ -96,9 +96,10 @@ Public Class frmWebcam
         '...Aggiorna etichetta Webcam (frmMain)----------------------------------------------
         If frmMain.optWebcam.Checked And Not String.IsNullOrEmpty(frmMain.SelectedWebcam) Then
             ' For a camera, the label shows the crop limited to the real frame size. For example,
-            ' a 1600×1200 crop on a 1280×720 frame shows " (1280×720):". The Tag holds this
-            ' suffix, which replaces the colon in the label.
-            If frmMain.SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)") Then
+            ' a 1600×1200 crop on a 1280×720 frame shows " (1280×720):". With no camera open, and
+            ' for a screenshot, it shows the crop. The Tag holds this suffix, which replaces the
+            ' colon in the label.
+            If frmMain.SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)") AndAlso Not IsNothing(CaptureZ) Then
                 frmMain.optWebcam.Tag = " (" & Format(Min(Ritaglio.Width, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameWidth)))) & "×" & Format(Min(Ritaglio.Height, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameHeight)))) & "):"
             Else
                 frmMain.optWebcam.Tag = " (" & Format(Ritaglio.Width) & "×" & Format(Ritaglio.Height) & "):"

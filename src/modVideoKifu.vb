@@ -146,7 +146,7 @@ Module modVideoKifu
                 End If
             Case it
                 ' Dictionary sulla seguente lingua:
-                Return DictIT(DKey)
+                If DictIT.ContainsKey(DKey) Then Return DictIT(DKey)
         End Select
         Return ""
     End Function
@@ -173,7 +173,7 @@ Module modVideoKifu
         DictIT.Add("?", "?")
         DictIT.Add("### played ", "### ha giocato ")
         ' Entries identical in both languages are still needed. Without them D would return an
-        ' empty string in English and throw in Italian.
+        ' empty string.
         DictIT.Add("0", "0")
         DictIT.Add("372", "466")
         DictIT.Add("A test file was sent to """ & "???" & """ and later it was retrieved, obtaining a different file.", "Un file di prova è stato spedito a """ & "???" & """ e successivamente recuperato, ottenendo un file differente dall'originale.")
@@ -319,7 +319,7 @@ Module modVideoKifu
         DictIT.Add("Left (###):", "Estremo sinistro (###):")
         ' The key embeds the OGS usernames that VKTV holds at the moment Dizionario runs. A later
         ' lookup must rebuild exactly the same text. If the usernames have changed since, the
-        ' English lookup returns an empty string and the Italian one throws.
+        ' lookup returns an empty string.
         DictIT.Add("Live broadcasts will be displayed in the ""Active Games"" list of " & VKTV.OGSWhiteUsername & " and " & VKTV.OGSBlackUsername & " OGS accounts. Completed games are stored in their respective ""Game History"".",
                    "Le dirette saranno visibili nell'elenco delle ""Partite Attive"" degli account " & VKTV.OGSWhiteUsername & " e " & VKTV.OGSBlackUsername & " di OGS. Le partite concluse sono salvate nei rispettivi ""Storico Partite"".")
         DictIT.Add("&Live feed:", "&Diretta:")
