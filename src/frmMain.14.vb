@@ -658,7 +658,7 @@ Partial Public Class frmMain
             End If
             ' The fit needs more than a quarter of one window's area, using Mt and Ord of the last
             ' intersection seen; e.g. Mt = 5, Ord = 2 gives 11·5\4 = 13, so at least 14 pixels.
-            If Mx > 0 AndAlso np > (2 * Mt + 1) * (2 * Ord + 1) \ 4 Then
+            If Mx <> 0 AndAlso np > (2 * Mt + 1) * (2 * Ord + 1) \ 4 Then
                 Intercetta = (ytot * x2tot - xtot * xytot) / (np * x2tot - xtot * xtot)
                 Pendenza = (np * xytot - xtot * ytot) / (np * x2tot - xtot * xtot)
                 ' The fitted line is extended across the whole frame width, or height in the other
