@@ -607,9 +607,9 @@ Partial Public Class frmMain
         If Incrocio(3).X <> 99 Then
             If Incrocio(3).X = Incrocio(4).X And Incrocio(3).Y = Incrocio(4).Y Then
                 If Lum3 > MediaL Then
-                    Incrocio(3) = New Point(99, 99)
-                Else
                     Incrocio(4) = New Point(99, 99)
+                Else
+                    Incrocio(3) = New Point(99, 99)
                 End If
             End If
         End If
