@@ -206,8 +206,10 @@ Partial Public Class frmMain
                                 YCerchio = Cerchio1.Item2.Y
                                 ' Direzione codes run clockwise from 1 = up, with image Y growing
                                 ' downward. Odd codes are straight and even codes diagonal. The
-                                ' sample point moves by QuantoManca in that direction.
+                                ' sample point moves by QuantoManca in that direction, by none where
+                                ' no rule below applies.
                                 Cambio = Direzione(YCerchio, XCerchio)
+                                QuantoManca = 0
 
                                 If Cambio = 1 And J = 0 Then
                                     QuantoManca = CInt(DimensionePietra(I, J, 4) / 3)
@@ -437,8 +439,9 @@ Partial Public Class frmMain
                                 ' Both keys exist here, because any cell missing from TrovateB or
                                 ' TrovateN this frame was zeroed above and cannot reach 10. The
                                 ' colour with the larger stored PietraNera score keeps its count.
-                                ' On a tie the black count (AreaS) survives.
-                                If Val(TrovateB(Format(I, "00") & Format(J, "00"))) > Val(TrovateN(Format(I, "00") & Format(J, "00"))) Then AreaS(I, J) = 0 Else AreaH(I, J) = 0
+                                ' On a tie the black count (AreaS) survives. The other colour warns no
+                                ' more in this frame.
+                                If Val(TrovateB(Format(I, "00") & Format(J, "00"))) > Val(TrovateN(Format(I, "00") & Format(J, "00"))) Then AreaS(I, J) = 0 : NJ = 0 Else AreaH(I, J) = 0 : NI = 0
                             End If
 
                             If NI >= H_AreaTroppoGrande Then
