@@ -254,7 +254,7 @@ Partial Public Class frmMain
             End If
         Next
 
-        If UBound(P, 1) > 0 Then
+        If Cont > 1 Then
             Return (Cont * SommaXY - SommaX * SommaY) / (Cont * SommaXX - SommaX * SommaX)
         Else
             Return 0
