@@ -383,8 +383,10 @@ Partial Public Class frmMain
         If picEquazione.Visible Then picEquazione.Visible = False
         ' Lets the picture appear before the slower save starts.
         Application.DoEvents()
-        ' KifuBmp stays assigned to picFrame, so only the Graphics is released here.
+        ' KifuBmp stays assigned to picFrame, so only the Graphics and the pens, brushes and fonts
+        ' it drew with are released here.
         Grafica.Dispose()
+        BoardFont.Dispose() : CoordFont.Dispose() : BrushLightGrey.Dispose() : BrushGrey.Dispose() : PenGrid.Dispose()
         BarraDiStato(D("Saving kifu.", -1), False, False)
         Me.Cursor = Cursors.WaitCursor
         Application.DoEvents()
@@ -401,6 +403,8 @@ Partial Public Class frmMain
         SaveKifu = NomeFileCompleto("." & D("Move", -1) & Format(NumeroMossa(-1), "000") & ".png", True)
         KifuCV_WithBorder.Save(SaveKifu)
         If Err.Number <> 0 Then SaveKifu = ""
+        KifuCV.Dispose()
+        KifuCV_WithBorder.Dispose()
         On Error GoTo 0
         Me.Cursor = Cursors.Default
 

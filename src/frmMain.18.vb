@@ -517,6 +517,8 @@ Partial Public Class frmMain
         ' With Otsu the threshold argument is ignored and the computed one is returned; the output
         ' image is not used.
         Soglia = CvInvoke.Threshold(GraySrc, New_Threshold, 255, 0, ThresholdType.Otsu)
+        GraySrc.Dispose()
+        New_Threshold.Dispose()
         Return CInt(Soglia)
     End Function
 

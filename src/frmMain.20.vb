@@ -446,6 +446,7 @@ Partial Public Class frmMain
         ' thickness argument.
         CvInvoke.Rectangle(Tach, New Rectangle(CentroTach, New Size(0, 0)), New MCvScalar(64, 64, 64), I_SuicidioIllecito)
         picIcona.Image = Tach.ToBitmap()
+        Tach.Dispose()
 
     End Sub
 

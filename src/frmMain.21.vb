@@ -194,6 +194,8 @@ Partial Public Class frmMain
             GrigliaAsyncStabile = 0
             CopiaGoban(Goban, GobanAsync)
         End If
+        NuovoFA.Dispose()
+        TempMat.Dispose()
 
     End Sub
 

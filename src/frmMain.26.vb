@@ -146,6 +146,7 @@ Partial Public Class frmMain
                         ' cropping the overflow.
                         picFrame.Image = ImmaginePassaggio.
                         Resize(Math.Max(picFrame.Width / ImmaginePassaggio.Width, picFrame.Height / ImmaginePassaggio.Height), Inter.Area).ToBitmap()
+                        ImmaginePassaggio.Dispose()
 
                         If picEquazione.Visible Then picEquazione.Visible = False
 

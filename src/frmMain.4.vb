@@ -784,6 +784,7 @@ Partial Public Class frmMain
                         ' Points are indexed as X + Y*DG, the same encoding DisegnaPietra uses for
                         ' negative n.
                         If PietraEvidenziata = X + Y * DG Then
+                            Pn.Dispose()
                             Pn = New Pen(SystemColors.Highlight, 2 * DR)
                         End If
                         Pn.Alignment = PenAlignment.Center
@@ -795,6 +796,7 @@ Partial Public Class frmMain
                             PG = New Point((X + 1) * DQ, (Y + 1) * DQ)
                             Goban.DrawEllipse(Pn, PG.X - FR * 25 / 2, PG.Y - FR * 25 / 2, FR * 25, FR * 25)
                         End If
+                        Pn.Dispose()
                     Next
                 Next
             Else
@@ -814,6 +816,7 @@ Partial Public Class frmMain
                                 Pn = New Pen(Color.Red, DR)
                         End Select
                         If PietraEvidenziata = X + Y * DG Then
+                            Pn.Dispose()
                             Pn = New Pen(SystemColors.Highlight, 2 * DR)
                         End If
                         Pn.Alignment = PenAlignment.Center
@@ -836,6 +839,7 @@ Partial Public Class frmMain
                                                   CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica)), _
                                                   CInt(FR * DimensionePietra(X, Y, D_AltezzaEllittica)))
                         End If
+                        Pn.Dispose()
                     Next
                 Next
             End If

@@ -116,6 +116,10 @@ Namespace Emgu.CV
             End Using
             r.Dispose()
         End Sub
+        ''' <summary>Lets the pixels go; the image is not to be used after.</summary>
+        Public Sub Dispose()
+            Arr = Nothing
+        End Sub
     End Class
 
     Public Class Matrix(Of TDepth As Structure)
@@ -319,6 +323,9 @@ Namespace Emgu.CV
         End Function
         Friend Sub Assign(r As OC.Mat) Implements IPin.Assign
             Inner = r
+        End Sub
+        Public Sub Dispose()
+            Inner.Dispose()
         End Sub
         Public Function Clone() As Mat
             Return New Mat(Inner.Clone())
