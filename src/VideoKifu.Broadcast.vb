@@ -148,7 +148,7 @@ Public Class frmBroadcast
                                                            "2. If filled in, the fields under ""Game details"" will be sent as chat messages." & vbNewLine &
                                                            "3. In case of ""Customised"" (unsupported) rules, the default ""Japanese"" ones will be set." & vbNewLine &
                                                            "4. Handicap is not supported: any handicap stone will be simulated with " & VKTV.OGSWhiteUsername & "'s Passes.", -1) _
-                                         Else Me.txtWarnings.Text = ""
+                                         Else chkFTP_CheckedChanged(Me, System.EventArgs.Empty)
         End If
 
     End Sub

@@ -129,7 +129,7 @@ Partial Public Class frmMain
                         End If
                     End If
                 End If
-                FileOld = FileOriginale.Clone()
+                If Not IsNothing(FileOriginale) Then FileOld = FileOriginale.Clone()
             End If
             If Ritaglio = New Size(-1, -1) Then
                 CalcolaRitaglio()

@@ -532,14 +532,14 @@ Partial Public Class frmMain
             If S.X > 0 Then
                 ThetaS = Atan(S.Y / S.X)
             ElseIf S.X < 0 Then
-                ThetaS = Atan(S.Y / S.X) + PI * Sign(S.Y)
+                ThetaS = Atan(S.Y / S.X) + If(S.Y < 0, -PI, PI)
             Else
                 ThetaS = Sign(S.Y) * PiQuarti(2)
             End If
             If E.X > 0 Then
                 ThetaE = Atan(E.Y / E.X)
             ElseIf E.X < 0 Then
-                ThetaE = Atan(E.Y / E.X) + PI * Sign(E.Y)
+                ThetaE = Atan(E.Y / E.X) + If(E.Y < 0, -PI, PI)
             Else
                 ThetaE = Sign(E.Y) * PiQuarti(2)
             End If

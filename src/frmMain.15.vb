@@ -791,11 +791,11 @@ Partial Public Class frmMain
                 W = Testo
                 'Ingrandisco caso mai ci fosse più spazio disponibile
                 If AddToFill Then
-                    ' Stops at the first width over Pixel, so the result is one underscore wider
-                    ' than the space.
+                    ' Stops at the first width over Pixel, then takes that last underscore off.
                     Do While TextRenderer.MeasureText(W, f).Width <= Pixel
                         W = W & "_"
                     Loop
+                    W = Strings.Left(W, Len(W) - 1)
                 End If
             Else
                 'Aggiungo i puntini di sospensione e poi elimino qualche carattere finchè non trovo lo spazio necessario per le scritte

@@ -391,7 +391,7 @@ Partial Public Class frmMain
             If Mid(sender.ToString, 6, 1) = "+" Then lstMosse(0, I).Value = "  " & Format(NumeroMossa(J), "000") & "."
             lstMosse(1, I).Value = " " & XY2Go(Partita.Mossa(I).X, Partita.Mossa(I).Y, NumeroMossa(J))
         Else
-            If NumeroMossa(I) > 0 Then lstMosse(0, I).Value = "  " & Format(NumeroMossa(NumeroMossa(I)), "000") & "."
+            If NumeroMossa(I) > 0 Then lstMosse(0, I).Value = "  " & Format(NumeroMossa(I), "000") & "."
             lstMosse(1, I).Value = " " & XY2Go(Partita.Mossa(I).X, Partita.Mossa(I).Y, NumeroMossa(I))
         End If
         ' An insertion inside the handicap stones makes the handicap one stone larger before it is

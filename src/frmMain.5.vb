@@ -72,6 +72,7 @@ Partial Public Class frmMain
             .Alignment = Drawing2D.PenAlignment.Center
         }
         Kifu.DrawClosedCurve(myPen, P1)
+        myPen.Dispose()
         picFrame.Refresh()
         ' The Graphics is released before DoEvents lets other events repaint.
         Kifu.Dispose()
@@ -273,7 +274,7 @@ Partial Public Class frmMain
             SpanDimensionePietra *= Math.Sign(DG1 \ 2 - PV.X)
             CvInvoke.Line(MG(0), SpostamentoRosso, New Point(SpostamentoRosso.X + SpanDimensionePietra * Math.Cos(Angolo), SpostamentoRosso.Y - SpanDimensionePietra * Math.Sin(Angolo)), New Bgr(Color.Red).MCvScalar, 1, LineType.EightConnected)
             Angolo = DimensionePietra(PV.X, PV.Y, 7)
-            SpanDimensionePietra = Math.Abs(SpanDimensionePietra) * Math.Sign(PV.Y - DG1 \ 2)
+            SpanDimensionePietra = 16 * Math.Sign(PV.Y - DG1 \ 2)
             CvInvoke.Line(MG(0), SpostamentoRosso, New Point(SpostamentoRosso.X + SpanDimensionePietra * Math.Cos(Angolo), SpostamentoRosso.Y - SpanDimensionePietra * Math.Sin(Angolo)), New Bgr(Color.Red).MCvScalar, 1, LineType.EightConnected)
             ' The Tag holds the vertex only while it lies inside the magnified square. A vertex
             ' within RaggioR+16 but outside that square clears the Tag, and a farther one leaves
@@ -367,7 +368,7 @@ Partial Public Class frmMain
         Else
             foreColor = SystemColors.GrayText
         End If
-        TextRenderer.DrawText(g, sender.Text, sender.Font, textRect, SystemColors.ControlText, flags)
+        TextRenderer.DrawText(g, sender.Text, sender.Font, textRect, foreColor, flags)
 
         ' Imposta il rettangolo sopra il testo in modo da non essere mascherato dalla
         ' TextRenderer.DrawText
@@ -388,6 +389,7 @@ Partial Public Class frmMain
         g.DrawLine(p, textRect.X + textRect.Width, vertPosY, proposedRectangle.Width - borderSize + 1, vertPosY)    ' caselle centro destra del bordo della casella
         g.DrawLine(p, proposedRectangle.Width - borderSize, vertPosY, proposedRectangle.Width - borderSize, proposedRectangle.Height - 1)
 
+        p.Dispose()
         g.Dispose()
     End Sub
 

@@ -82,11 +82,11 @@ Partial Public Class frmMain
         For i As Integer = 0 To UBound(Fascio, 1)
             ' The same rule applies: reject when within DeltaX of a stored X, otherwise fill the
             ' first (0,0) slot. Return -1 on a duplicate or when there is no room.
-            If Math.Abs(Retta.X - Fascio(i).X) < DeltaX Then Return -1
             If Fascio(i).X = 0 AndAlso Fascio(i).Y = 0 Then
                 Fascio(i) = Retta
                 Return i
             End If
+            If Math.Abs(Retta.X - Fascio(i).X) < DeltaX Then Return -1
         Next
 
         Return -1
@@ -283,7 +283,7 @@ Partial Public Class frmMain
 
         For n = 0 To DG1
             For m = 0 To DG1
-                If RaffinaVertici Or (n > 0 And n < DG1) Or (m > 0 Or m < DG1) Then
+                If RaffinaVertici Or (n > 0 And n < DG1) Or (m > 0 And m < DG1) Then
                     GobanIO(n, m) = Point.Round(DuRette(Vr(n).P1, Vr(n).P2, Hr(m).P1, Hr(m).P2))
                 End If
             Next
