@@ -688,6 +688,7 @@ Partial Public Class frmMain
 
             CoordinateTesto = CalcolaCoordinateTesto(DG1, X, -1, 0, FD, F, C)
             OutlinedPrint(gr, F, C, CoordinateTesto, True)
+            F.Dispose()
 
             Select Case PN
                 Case "N"
@@ -706,6 +707,7 @@ Partial Public Class frmMain
             End If
             CoordinateTesto = CalcolaCoordinateTesto(X, DG1, 0, -1, FD, F, C)
             OutlinedPrint(gr, F, C, CoordinateTesto, True)
+            F.Dispose()
 
             If chkRettifica.Checked Then
                 F = New Font("Arial", 10 * FontRatio, FStyle, GraphicsUnit.Pixel)
@@ -714,6 +716,7 @@ Partial Public Class frmMain
             End If
             CoordinateTesto = CalcolaCoordinateTesto(X, 0, 0, 1, FD, F, C)
             OutlinedPrint(gr, F, C, CoordinateTesto, True)
+            F.Dispose()
         Next
     End Sub
     Sub DisegnaIconaBroadcast()

@@ -159,6 +159,7 @@ Partial Public Class frmMain
                 If (X0 = 0) = (Y0 = 0) Or DG = 19 Then gr.FillRectangle(Brushes.Black, GobanA + (X0 + DG1 \ 2) * HalfSize - MinW, GobanB + (Y0 + DG1 \ 2) * HalfSize - MinW, 2 * MinW + 1, 2 * MinW + 1)
             Next Y0
         Next X0
+        gr.Dispose() : Pen.Dispose() : ft.Dispose() : SBr.Dispose()
 
         MG(1) = New Image(Of Bgr, Byte)(bmpBarra)
     End Sub
