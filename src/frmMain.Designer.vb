@@ -202,7 +202,7 @@ Partial Class frmMain
         Me.cmdElabora.Enabled = False
         Me.cmdElabora.ImageKey = "cmdPlay.png"
         Me.cmdElabora.ImageList = Me.imlBottoni
-        Me.cmdElabora.Location = New System.Drawing.Point(8, H_PochiCerchiTrovati)
+        Me.cmdElabora.Location = New System.Drawing.Point(8, 14)
         Me.cmdElabora.Name = "cmdElabora"
         Me.cmdElabora.Size = New System.Drawing.Size(40, 40)
         Me.cmdElabora.TabIndex = 19
@@ -300,7 +300,7 @@ Partial Class frmMain
         Me.lblTitolo.AutoSize = True
         Me.lblTitolo.Location = New System.Drawing.Point(671, 112)
         Me.lblTitolo.Name = "lblTitolo"
-        Me.lblTitolo.Size = New System.Drawing.Size(43, H_GobanFuoriDalFrame)
+        Me.lblTitolo.Size = New System.Drawing.Size(43, 13)
         Me.lblTitolo.TabIndex = 331
         Me.lblTitolo.Text = "lblTitolo"
         '
@@ -313,7 +313,7 @@ Partial Class frmMain
         '
         'txtTitolo
         '
-        Me.txtTitolo.Location = New System.Drawing.Point(674, I_PietraDaEliminare)
+        Me.txtTitolo.Location = New System.Drawing.Point(674, 128)
         Me.txtTitolo.Name = "txtTitolo"
         Me.txtTitolo.Size = New System.Drawing.Size(138, 20)
         Me.txtTitolo.TabIndex = 332
@@ -325,7 +325,7 @@ Partial Class frmMain
         Me.lblByoyomi.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblByoyomi.Location = New System.Drawing.Point(462, 66)
         Me.lblByoyomi.Name = "lblByoyomi"
-        Me.lblByoyomi.Size = New System.Drawing.Size(66, H_GobanFuoriDalFrame)
+        Me.lblByoyomi.Size = New System.Drawing.Size(66, 13)
         Me.lblByoyomi.TabIndex = 319
         Me.lblByoyomi.Text = "lblByoyomi"
         '
@@ -334,7 +334,7 @@ Partial Class frmMain
         Me.lblEsito.AutoSize = True
         Me.lblEsito.Location = New System.Drawing.Point(671, 66)
         Me.lblEsito.Name = "lblEsito"
-        Me.lblEsito.Size = New System.Drawing.Size(40, H_GobanFuoriDalFrame)
+        Me.lblEsito.Size = New System.Drawing.Size(40, 13)
         Me.lblEsito.TabIndex = 321
         Me.lblEsito.Text = "lblEsito"
         '
@@ -343,14 +343,14 @@ Partial Class frmMain
         Me.txtTempo.Location = New System.Drawing.Point(329, 82)
         Me.txtTempo.MaxLength = 8
         Me.txtTempo.Name = "txtTempo"
-        Me.txtTempo.Size = New System.Drawing.Size(I_PietraDaEliminare, 20)
+        Me.txtTempo.Size = New System.Drawing.Size(128, 20)
         Me.txtTempo.TabIndex = 318
         '
         'txtTurno
         '
-        Me.txtTurno.Location = New System.Drawing.Point(530, I_PietraDaEliminare)
+        Me.txtTurno.Location = New System.Drawing.Point(530, 128)
         Me.txtTurno.Name = "txtTurno"
-        Me.txtTurno.Size = New System.Drawing.Size(I_PietraDaEliminare, 20)
+        Me.txtTurno.Size = New System.Drawing.Size(128, 20)
         Me.txtTurno.TabIndex = 330
         '
         'lblTempo
@@ -359,7 +359,7 @@ Partial Class frmMain
         Me.lblTempo.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblTempo.Location = New System.Drawing.Point(326, 66)
         Me.lblTempo.Name = "lblTempo"
-        Me.lblTempo.Size = New System.Drawing.Size(58, H_GobanFuoriDalFrame)
+        Me.lblTempo.Size = New System.Drawing.Size(58, 13)
         Me.lblTempo.TabIndex = 317
         Me.lblTempo.Text = "lblTempo"
         '
@@ -368,13 +368,13 @@ Partial Class frmMain
         Me.lblTurno.AutoSize = True
         Me.lblTurno.Location = New System.Drawing.Point(527, 112)
         Me.lblTurno.Name = "lblTurno"
-        Me.lblTurno.Size = New System.Drawing.Size(45, H_GobanFuoriDalFrame)
+        Me.lblTurno.Size = New System.Drawing.Size(45, 13)
         Me.lblTurno.TabIndex = 329
         Me.lblTurno.Text = "lblTurno"
         '
         'txtLuogo
         '
-        Me.txtLuogo.Location = New System.Drawing.Point(9, I_PietraDaEliminare)
+        Me.txtLuogo.Location = New System.Drawing.Point(9, 128)
         Me.txtLuogo.Name = "txtLuogo"
         Me.txtLuogo.Size = New System.Drawing.Size(152, 20)
         Me.txtLuogo.TabIndex = 324
@@ -385,7 +385,7 @@ Partial Class frmMain
         Me.lblRegole.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblRegole.Location = New System.Drawing.Point(174, 66)
         Me.lblRegole.Name = "lblRegole"
-        Me.lblRegole.Size = New System.Drawing.Size(60, H_GobanFuoriDalFrame)
+        Me.lblRegole.Size = New System.Drawing.Size(60, 13)
         Me.lblRegole.TabIndex = 315
         Me.lblRegole.Text = "lblRegole"
         '
@@ -395,7 +395,7 @@ Partial Class frmMain
         Me.lblLuogo.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblLuogo.Location = New System.Drawing.Point(6, 112)
         Me.lblLuogo.Name = "lblLuogo"
-        Me.lblLuogo.Size = New System.Drawing.Size(55, H_GobanFuoriDalFrame)
+        Me.lblLuogo.Size = New System.Drawing.Size(55, 13)
         Me.lblLuogo.TabIndex = 323
         Me.lblLuogo.Text = "lblLuogo"
         '
@@ -414,7 +414,7 @@ Partial Class frmMain
         '
         'txtData
         '
-        Me.txtData.Location = New System.Drawing.Point(169, I_PietraDaEliminare)
+        Me.txtData.Location = New System.Drawing.Point(169, 128)
         Me.txtData.Name = "txtData"
         Me.txtData.Size = New System.Drawing.Size(144, 20)
         Me.txtData.TabIndex = 326
@@ -425,7 +425,7 @@ Partial Class frmMain
         Me.lblKomi.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblKomi.Location = New System.Drawing.Point(6, 66)
         Me.lblKomi.Name = "lblKomi"
-        Me.lblKomi.Size = New System.Drawing.Size(47, H_GobanFuoriDalFrame)
+        Me.lblKomi.Size = New System.Drawing.Size(47, 13)
         Me.lblKomi.TabIndex = 311
         Me.lblKomi.Text = "lblKomi"
         '
@@ -434,7 +434,7 @@ Partial Class frmMain
         Me.lblData.AutoSize = True
         Me.lblData.Location = New System.Drawing.Point(166, 112)
         Me.lblData.Name = "lblData"
-        Me.lblData.Size = New System.Drawing.Size(40, H_GobanFuoriDalFrame)
+        Me.lblData.Size = New System.Drawing.Size(40, 13)
         Me.lblData.TabIndex = 325
         Me.lblData.Text = "lblData"
         '
@@ -450,7 +450,7 @@ Partial Class frmMain
         '
         'txtEvento
         '
-        Me.txtEvento.Location = New System.Drawing.Point(329, I_PietraDaEliminare)
+        Me.txtEvento.Location = New System.Drawing.Point(329, 128)
         Me.txtEvento.Name = "txtEvento"
         Me.txtEvento.Size = New System.Drawing.Size(193, 20)
         Me.txtEvento.TabIndex = 328
@@ -461,7 +461,7 @@ Partial Class frmMain
         Me.lblEvento.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblEvento.Location = New System.Drawing.Point(326, 112)
         Me.lblEvento.Name = "lblEvento"
-        Me.lblEvento.Size = New System.Drawing.Size(60, H_GobanFuoriDalFrame)
+        Me.lblEvento.Size = New System.Drawing.Size(60, 13)
         Me.lblEvento.TabIndex = 327
         Me.lblEvento.Text = "lblEvento"
         '
@@ -470,7 +470,7 @@ Partial Class frmMain
         Me.lblHandicap.AutoSize = True
         Me.lblHandicap.Location = New System.Drawing.Point(86, 66)
         Me.lblHandicap.Name = "lblHandicap"
-        Me.lblHandicap.Size = New System.Drawing.Size(63, H_GobanFuoriDalFrame)
+        Me.lblHandicap.Size = New System.Drawing.Size(63, 13)
         Me.lblHandicap.TabIndex = 313
         Me.lblHandicap.Text = "lblHandicap"
         '
@@ -486,7 +486,7 @@ Partial Class frmMain
         Me.lblTeamBianco.AutoSize = True
         Me.lblTeamBianco.Location = New System.Drawing.Point(261, 21)
         Me.lblTeamBianco.Name = "lblTeamBianco"
-        Me.lblTeamBianco.Size = New System.Drawing.Size(77, H_GobanFuoriDalFrame)
+        Me.lblTeamBianco.Size = New System.Drawing.Size(77, 13)
         Me.lblTeamBianco.TabIndex = 304
         Me.lblTeamBianco.Text = "lblTeamBianco"
         '
@@ -502,7 +502,7 @@ Partial Class frmMain
         Me.lblTeamNero.AutoSize = True
         Me.lblTeamNero.Location = New System.Drawing.Point(671, 21)
         Me.lblTeamNero.Name = "lblTeamNero"
-        Me.lblTeamNero.Size = New System.Drawing.Size(67, H_GobanFuoriDalFrame)
+        Me.lblTeamNero.Size = New System.Drawing.Size(67, 13)
         Me.lblTeamNero.TabIndex = 309
         Me.lblTeamNero.Text = "lblTeamNero"
         '
@@ -514,7 +514,7 @@ Partial Class frmMain
         Me.cboRankNero.Items.AddRange(New Object() {"9p", "8p", "7p", "6p", "5p", "4p", "3p", "2p", "1p", "9d", "8d", "7d", "6d", "5d", "4d", "3d", "2d", "1d", "1k", "2k", "3k", "4k", "5k", "6k", "7k", "8k", "9k", "10k", "11k", "12k", "13k", "14k", "15k", "16k", "17k", "18k", "19k", "20k", "21k", "22k", "23k", "24k", "25k", "26k", "27k", "28k", "29k", "30k"})
         Me.cboRankNero.Location = New System.Drawing.Point(602, 37)
         Me.cboRankNero.Name = "cboRankNero"
-        Me.cboRankNero.Size = New System.Drawing.Size(I_InfrazioneKo, 21)
+        Me.cboRankNero.Size = New System.Drawing.Size(64, 21)
         Me.cboRankNero.TabIndex = 308
         '
         'cboRankBianco
@@ -525,7 +525,7 @@ Partial Class frmMain
         Me.cboRankBianco.Items.AddRange(New Object() {"9p", "8p", "7p", "6p", "5p", "4p", "3p", "2p", "1p", "9d", "8d", "7d", "6d", "5d", "4d", "3d", "2d", "1d", "1k", "2k", "3k", "4k", "5k", "6k", "7k", "8k", "9k", "10k", "11k", "12k", "13k", "14k", "15k", "16k", "17k", "18k", "19k", "20k", "21k", "22k", "23k", "24k", "25k", "26k", "27k", "28k", "29k", "30k"})
         Me.cboRankBianco.Location = New System.Drawing.Point(192, 37)
         Me.cboRankBianco.Name = "cboRankBianco"
-        Me.cboRankBianco.Size = New System.Drawing.Size(I_InfrazioneKo, 21)
+        Me.cboRankBianco.Size = New System.Drawing.Size(64, 21)
         Me.cboRankBianco.TabIndex = 303
         '
         'txtNero
@@ -540,7 +540,7 @@ Partial Class frmMain
         Me.lblNero.AutoSize = True
         Me.lblNero.Location = New System.Drawing.Point(416, 21)
         Me.lblNero.Name = "lblNero"
-        Me.lblNero.Size = New System.Drawing.Size(40, H_GobanFuoriDalFrame)
+        Me.lblNero.Size = New System.Drawing.Size(40, 13)
         Me.lblNero.TabIndex = 306
         Me.lblNero.Text = "lblNero"
         '
@@ -556,7 +556,7 @@ Partial Class frmMain
         Me.lblBianco.AutoSize = True
         Me.lblBianco.Location = New System.Drawing.Point(6, 21)
         Me.lblBianco.Name = "lblBianco"
-        Me.lblBianco.Size = New System.Drawing.Size(50, H_GobanFuoriDalFrame)
+        Me.lblBianco.Size = New System.Drawing.Size(50, 13)
         Me.lblBianco.TabIndex = 301
         Me.lblBianco.Text = "lblBianco"
         '
@@ -567,7 +567,7 @@ Partial Class frmMain
         Me.cmdExit.Location = New System.Drawing.Point(62, 51)
         Me.cmdExit.Name = "cmdExit"
         Me.cmdExit.Size = New System.Drawing.Size(40, 40)
-        Me.cmdExit.TabIndex = H_QuadrilateroCasualeNonTrovato
+        Me.cmdExit.TabIndex = 17
         Me.cmdExit.UseVisualStyleBackColor = True
         '
         'cmdInfo
@@ -579,7 +579,7 @@ Partial Class frmMain
         Me.cmdInfo.Location = New System.Drawing.Point(-1, 5)
         Me.cmdInfo.Name = "cmdInfo"
         Me.cmdInfo.Size = New System.Drawing.Size(57, 86)
-        Me.cmdInfo.TabIndex = H_PochiCentriTrovati
+        Me.cmdInfo.TabIndex = 15
         Me.cmdInfo.UseVisualStyleBackColor = True
         '
         'fraPartita
@@ -601,12 +601,12 @@ Partial Class frmMain
         Me.trbMosse.AutoSize = False
         Me.trbMosse.BackColor = System.Drawing.SystemColors.Window
         Me.trbMosse.Enabled = False
-        Me.trbMosse.LargeChange = H_AreaTroppoGrande
+        Me.trbMosse.LargeChange = 10
         Me.trbMosse.Location = New System.Drawing.Point(9, 311)
         Me.trbMosse.Name = "trbMosse"
         Me.trbMosse.Size = New System.Drawing.Size(173, 30)
         Me.trbMosse.TabIndex = 6
-        Me.trbMosse.TickFrequency = H_AreaTroppoGrande
+        Me.trbMosse.TickFrequency = 10
         '
         'cmd0
         '
@@ -614,7 +614,7 @@ Partial Class frmMain
         Me.cmd0.Image = CType(resources.GetObject("cmd0.Image"), System.Drawing.Image)
         Me.cmd0.Location = New System.Drawing.Point(220, 310)
         Me.cmd0.Name = "cmd0"
-        Me.cmd0.Size = New System.Drawing.Size(I_SuicidioIllecito, I_SuicidioIllecito)
+        Me.cmd0.Size = New System.Drawing.Size(32, 32)
         Me.cmd0.TabIndex = 8
         Me.cmd0.UseVisualStyleBackColor = True
         '
@@ -624,7 +624,7 @@ Partial Class frmMain
         Me.cmdDX.Image = CType(resources.GetObject("cmdDX.Image"), System.Drawing.Image)
         Me.cmdDX.Location = New System.Drawing.Point(251, 310)
         Me.cmdDX.Name = "cmdDX"
-        Me.cmdDX.Size = New System.Drawing.Size(I_SuicidioIllecito, I_SuicidioIllecito)
+        Me.cmdDX.Size = New System.Drawing.Size(32, 32)
         Me.cmdDX.TabIndex = 9
         Me.cmdDX.UseVisualStyleBackColor = True
         '
@@ -634,7 +634,7 @@ Partial Class frmMain
         Me.cmdSX.Image = CType(resources.GetObject("cmdSX.Image"), System.Drawing.Image)
         Me.cmdSX.Location = New System.Drawing.Point(189, 310)
         Me.cmdSX.Name = "cmdSX"
-        Me.cmdSX.Size = New System.Drawing.Size(I_SuicidioIllecito, I_SuicidioIllecito)
+        Me.cmdSX.Size = New System.Drawing.Size(32, 32)
         Me.cmdSX.TabIndex = 7
         Me.cmdSX.UseVisualStyleBackColor = True
         '
@@ -660,8 +660,8 @@ Partial Class frmMain
         Me.cmdTogli.Image = CType(resources.GetObject("cmdTogli.Image"), System.Drawing.Image)
         Me.cmdTogli.Location = New System.Drawing.Point(953, 375)
         Me.cmdTogli.Name = "cmdTogli"
-        Me.cmdTogli.Size = New System.Drawing.Size(57, DQ)
-        Me.cmdTogli.TabIndex = H_OrdineVerticiSballato
+        Me.cmdTogli.Size = New System.Drawing.Size(57, 25)
+        Me.cmdTogli.TabIndex = 12
         Me.cmdTogli.TextAlign = System.Drawing.ContentAlignment.TopCenter
         Me.cmdTogli.UseVisualStyleBackColor = True
         '
@@ -673,8 +673,8 @@ Partial Class frmMain
         Me.cmdAggiungi.Image = CType(resources.GetObject("cmdAggiungi.Image"), System.Drawing.Image)
         Me.cmdAggiungi.Location = New System.Drawing.Point(890, 375)
         Me.cmdAggiungi.Name = "cmdAggiungi"
-        Me.cmdAggiungi.Size = New System.Drawing.Size(57, DQ)
-        Me.cmdAggiungi.TabIndex = H_GrigliaNonConvessa
+        Me.cmdAggiungi.Size = New System.Drawing.Size(57, 25)
+        Me.cmdAggiungi.TabIndex = 11
         Me.cmdAggiungi.TextAlign = System.Drawing.ContentAlignment.TopCenter
         Me.cmdAggiungi.UseVisualStyleBackColor = True
         '
@@ -701,7 +701,7 @@ Partial Class frmMain
         Me.lstMosse.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.lstMosse.ShowCellToolTips = False
         Me.lstMosse.Size = New System.Drawing.Size(118, 378)
-        Me.lstMosse.TabIndex = H_AreaTroppoGrande
+        Me.lstMosse.TabIndex = 10
         '
         'clmN
         '
@@ -835,7 +835,7 @@ Partial Class frmMain
         Me.cboFinestre.AutoCompleteMode = System.Windows.Forms.AutoCompleteMode.SuggestAppend
         Me.cboFinestre.AutoCompleteSource = System.Windows.Forms.AutoCompleteSource.ListItems
         Me.cboFinestre.FormattingEnabled = True
-        Me.cboFinestre.ItemHeight = H_GobanFuoriDalFrame
+        Me.cboFinestre.ItemHeight = 13
         Me.cboFinestre.Location = New System.Drawing.Point(153, 69)
         Me.cboFinestre.Name = "cboFinestre"
         Me.cboFinestre.Size = New System.Drawing.Size(338, 21)
@@ -849,7 +849,7 @@ Partial Class frmMain
         Me.lblWebcam.AutoSize = True
         Me.lblWebcam.Location = New System.Drawing.Point(150, 54)
         Me.lblWebcam.Name = "lblWebcam"
-        Me.lblWebcam.Size = New System.Drawing.Size(60, H_GobanFuoriDalFrame)
+        Me.lblWebcam.Size = New System.Drawing.Size(60, 13)
         Me.lblWebcam.TabIndex = 105
         Me.lblWebcam.Text = "lblWebcam"
         Me.lblWebcam.Visible = False
@@ -903,7 +903,7 @@ Partial Class frmMain
         Me.lblRegoleV.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lblRegoleV.Location = New System.Drawing.Point(615, 100)
         Me.lblRegoleV.Name = "lblRegoleV"
-        Me.lblRegoleV.Size = New System.Drawing.Size(68, H_GobanFuoriDalFrame)
+        Me.lblRegoleV.Size = New System.Drawing.Size(68, 13)
         Me.lblRegoleV.TabIndex = 113
         Me.lblRegoleV.Text = "lblRegoleV"
         '
@@ -933,7 +933,7 @@ Partial Class frmMain
         '
         Me.txtFile.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.txtFile.Location = New System.Drawing.Point(24, DQ)
+        Me.txtFile.Location = New System.Drawing.Point(24, 25)
         Me.txtFile.Name = "txtFile"
         Me.txtFile.ReadOnly = True
         Me.txtFile.Size = New System.Drawing.Size(593, 20)
@@ -975,7 +975,7 @@ Partial Class frmMain
         Me.lblDestinazione.AutoSize = True
         Me.lblDestinazione.Location = New System.Drawing.Point(2, 100)
         Me.lblDestinazione.Name = "lblDestinazione"
-        Me.lblDestinazione.Size = New System.Drawing.Size(78, H_GobanFuoriDalFrame)
+        Me.lblDestinazione.Size = New System.Drawing.Size(78, 13)
         Me.lblDestinazione.TabIndex = 110
         Me.lblDestinazione.Text = "lblDestinazione"
         '
@@ -985,7 +985,7 @@ Partial Class frmMain
         Me.optFile.Checked = True
         Me.optFile.Location = New System.Drawing.Point(5, 7)
         Me.optFile.Name = "optFile"
-        Me.optFile.Size = New System.Drawing.Size(56, H_QuadrilateroCasualeNonTrovato)
+        Me.optFile.Size = New System.Drawing.Size(56, 17)
         Me.optFile.TabIndex = 100
         Me.optFile.TabStop = True
         Me.optFile.Tag = ":"
@@ -997,7 +997,7 @@ Partial Class frmMain
         Me.optWebcam.AutoSize = True
         Me.optWebcam.Location = New System.Drawing.Point(5, 52)
         Me.optWebcam.Name = "optWebcam"
-        Me.optWebcam.Size = New System.Drawing.Size(83, H_QuadrilateroCasualeNonTrovato)
+        Me.optWebcam.Size = New System.Drawing.Size(83, 17)
         Me.optWebcam.TabIndex = 103
         Me.optWebcam.Tag = ":"
         Me.optWebcam.Text = "optWebcam"
@@ -1058,7 +1058,7 @@ Partial Class frmMain
         Me.chkBeep.AutoSize = True
         Me.chkBeep.Location = New System.Drawing.Point(8, 22)
         Me.chkBeep.Name = "chkBeep"
-        Me.chkBeep.Size = New System.Drawing.Size(69, H_QuadrilateroCasualeNonTrovato)
+        Me.chkBeep.Size = New System.Drawing.Size(69, 17)
         Me.chkBeep.TabIndex = 412
         Me.chkBeep.Text = "chkBeep"
         Me.chkBeep.UseVisualStyleBackColor = True
@@ -1103,7 +1103,7 @@ Partial Class frmMain
         Me.chkKifu.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkKifu.Location = New System.Drawing.Point(8, 44)
         Me.chkKifu.Name = "chkKifu"
-        Me.chkKifu.Size = New System.Drawing.Size(185, H_QuadrilateroCasualeNonTrovato)
+        Me.chkKifu.Size = New System.Drawing.Size(185, 17)
         Me.chkKifu.TabIndex = 413
         Me.chkKifu.Text = "chkKifu"
         Me.chkKifu.UseVisualStyleBackColor = True
@@ -1125,7 +1125,7 @@ Partial Class frmMain
         Me.lblDPI.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
         Me.lblDPI.Location = New System.Drawing.Point(198, 45)
         Me.lblDPI.Name = "lblDPI"
-        Me.lblDPI.Size = New System.Drawing.Size(35, H_GobanFuoriDalFrame)
+        Me.lblDPI.Size = New System.Drawing.Size(35, 13)
         Me.lblDPI.TabIndex = 416
         Me.lblDPI.Text = "lblDPI"
         '
@@ -1137,7 +1137,7 @@ Partial Class frmMain
         Me.fraLingua.Location = New System.Drawing.Point(-3, 9)
         Me.fraLingua.Name = "fraLingua"
         Me.fraLingua.Size = New System.Drawing.Size(140, 91)
-        Me.fraLingua.TabIndex = LatoTachimetroBase
+        Me.fraLingua.TabIndex = 400
         Me.fraLingua.TabStop = False
         Me.fraLingua.Text = "fraLingua"
         '
@@ -1150,7 +1150,7 @@ Partial Class frmMain
         Me.optKO.ImageList = Me.imlIcone
         Me.optKO.Location = New System.Drawing.Point(8, 65)
         Me.optKO.Name = "optKO"
-        Me.optKO.Size = New System.Drawing.Size(74, H_QuadrilateroCasualeNonTrovato)
+        Me.optKO.Size = New System.Drawing.Size(74, 17)
         Me.optKO.TabIndex = 403
         Me.optKO.TabStop = True
         Me.optKO.Text = "한국어"
@@ -1171,14 +1171,14 @@ Partial Class frmMain
         Me.imlIcone.Images.SetKeyName(7, "FlagKO.png")
         Me.imlIcone.Images.SetKeyName(8, "lblGrigliaBlack.png")
         Me.imlIcone.Images.SetKeyName(9, "lblGrigliaGreen.png")
-        Me.imlIcone.Images.SetKeyName(H_AreaTroppoGrande, "lblGrigliaRed.png")
-        Me.imlIcone.Images.SetKeyName(H_GrigliaNonConvessa, "lblGrigliaYellow.png")
-        Me.imlIcone.Images.SetKeyName(H_OrdineVerticiSballato, "lblIngrandimentoBlu+.png")
-        Me.imlIcone.Images.SetKeyName(H_GobanFuoriDalFrame, "lblIngrandimentoBlu-.png")
-        Me.imlIcone.Images.SetKeyName(H_PochiCerchiTrovati, "lblIngrandimentoNero+.png")
-        Me.imlIcone.Images.SetKeyName(H_PochiCentriTrovati, "lblIngrandimentoNero-.png")
+        Me.imlIcone.Images.SetKeyName(10, "lblGrigliaRed.png")
+        Me.imlIcone.Images.SetKeyName(11, "lblGrigliaYellow.png")
+        Me.imlIcone.Images.SetKeyName(12, "lblIngrandimentoBlu+.png")
+        Me.imlIcone.Images.SetKeyName(13, "lblIngrandimentoBlu-.png")
+        Me.imlIcone.Images.SetKeyName(14, "lblIngrandimentoNero+.png")
+        Me.imlIcone.Images.SetKeyName(15, "lblIngrandimentoNero-.png")
         Me.imlIcone.Images.SetKeyName(16, "Move.png")
-        Me.imlIcone.Images.SetKeyName(H_QuadrilateroCasualeNonTrovato, "NotOK.png")
+        Me.imlIcone.Images.SetKeyName(17, "NotOK.png")
         Me.imlIcone.Images.SetKeyName(18, "OK.png")
         Me.imlIcone.Images.SetKeyName(19, "Swap.png")
         '
@@ -1190,7 +1190,7 @@ Partial Class frmMain
         Me.optIT.ImageList = Me.imlIcone
         Me.optIT.Location = New System.Drawing.Point(8, 43)
         Me.optIT.Name = "optIT"
-        Me.optIT.Size = New System.Drawing.Size(75, H_QuadrilateroCasualeNonTrovato)
+        Me.optIT.Size = New System.Drawing.Size(75, 17)
         Me.optIT.TabIndex = 402
         Me.optIT.TabStop = True
         Me.optIT.Text = "Italiano"
@@ -1205,7 +1205,7 @@ Partial Class frmMain
         Me.optEN.ImageList = Me.imlIcone
         Me.optEN.Location = New System.Drawing.Point(8, 21)
         Me.optEN.Name = "optEN"
-        Me.optEN.Size = New System.Drawing.Size(75, H_QuadrilateroCasualeNonTrovato)
+        Me.optEN.Size = New System.Drawing.Size(75, 17)
         Me.optEN.TabIndex = 401
         Me.optEN.TabStop = True
         Me.optEN.Text = "English"
@@ -1245,7 +1245,7 @@ Partial Class frmMain
         Me.chkTooltips.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkTooltips.Location = New System.Drawing.Point(8, 22)
         Me.chkTooltips.Name = "chkTooltips"
-        Me.chkTooltips.Size = New System.Drawing.Size(81, H_QuadrilateroCasualeNonTrovato)
+        Me.chkTooltips.Size = New System.Drawing.Size(81, 17)
         Me.chkTooltips.TabIndex = 406
         Me.chkTooltips.Text = "chkTooltips"
         Me.chkTooltips.UseVisualStyleBackColor = True
@@ -1257,7 +1257,7 @@ Partial Class frmMain
         Me.chkDecorazioni.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkDecorazioni.Location = New System.Drawing.Point(26, 59)
         Me.chkDecorazioni.Name = "chkDecorazioni"
-        Me.chkDecorazioni.Size = New System.Drawing.Size(100, H_QuadrilateroCasualeNonTrovato)
+        Me.chkDecorazioni.Size = New System.Drawing.Size(100, 17)
         Me.chkDecorazioni.TabIndex = 408
         Me.chkDecorazioni.Text = "chkDecorazioni"
         Me.chkDecorazioni.UseVisualStyleBackColor = True
@@ -1267,7 +1267,7 @@ Partial Class frmMain
         Me.chkRettifica.AutoSize = True
         Me.chkRettifica.Location = New System.Drawing.Point(8, 82)
         Me.chkRettifica.Name = "chkRettifica"
-        Me.chkRettifica.Size = New System.Drawing.Size(83, H_QuadrilateroCasualeNonTrovato)
+        Me.chkRettifica.Size = New System.Drawing.Size(83, 17)
         Me.chkRettifica.TabIndex = 409
         Me.chkRettifica.Tag = "False"
         Me.chkRettifica.Text = "chkRettifica"
@@ -1281,7 +1281,7 @@ Partial Class frmMain
         Me.chkMostraFotogramma.CheckState = System.Windows.Forms.CheckState.Checked
         Me.chkMostraFotogramma.Location = New System.Drawing.Point(8, 44)
         Me.chkMostraFotogramma.Name = "chkMostraFotogramma"
-        Me.chkMostraFotogramma.Size = New System.Drawing.Size(134, H_QuadrilateroCasualeNonTrovato)
+        Me.chkMostraFotogramma.Size = New System.Drawing.Size(134, 17)
         Me.chkMostraFotogramma.TabIndex = 407
         Me.chkMostraFotogramma.Text = "chkMostraFotogramma"
         Me.chkMostraFotogramma.UseVisualStyleBackColor = True
@@ -1319,7 +1319,7 @@ Partial Class frmMain
         Me.lblFPS.AutoSize = True
         Me.lblFPS.Location = New System.Drawing.Point(416, 59)
         Me.lblFPS.Name = "lblFPS"
-        Me.lblFPS.Size = New System.Drawing.Size(37, H_GobanFuoriDalFrame)
+        Me.lblFPS.Size = New System.Drawing.Size(37, 13)
         Me.lblFPS.TabIndex = 503
         Me.lblFPS.Text = "lblFPS"
         '
@@ -1343,7 +1343,7 @@ Partial Class frmMain
         Me.cmdPunteggio.Location = New System.Drawing.Point(4, 6)
         Me.cmdPunteggio.Name = "cmdPunteggio"
         Me.cmdPunteggio.Padding = New System.Windows.Forms.Padding(8, 0, 8, 0)
-        Me.cmdPunteggio.Size = New System.Drawing.Size(LatoTachimetroBase, 131)
+        Me.cmdPunteggio.Size = New System.Drawing.Size(400, 131)
         Me.cmdPunteggio.TabIndex = 500
         Me.cmdPunteggio.Text = "cmdPunteggio"
         Me.cmdPunteggio.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
@@ -1434,7 +1434,7 @@ Partial Class frmMain
         Me.lblSoglia.AutoSize = True
         Me.lblSoglia.Location = New System.Drawing.Point(1, 93)
         Me.lblSoglia.Name = "lblSoglia"
-        Me.lblSoglia.Size = New System.Drawing.Size(46, H_GobanFuoriDalFrame)
+        Me.lblSoglia.Size = New System.Drawing.Size(46, 13)
         Me.lblSoglia.TabIndex = 513
         Me.lblSoglia.Text = "lblSoglia"
         '
@@ -1448,7 +1448,7 @@ Partial Class frmMain
         Me.trbRaggio.Maximum = 145
         Me.trbRaggio.Name = "trbRaggio"
         Me.trbRaggio.Size = New System.Drawing.Size(155, 24)
-        Me.trbRaggio.TabIndex = I_MossaAffidabile
+        Me.trbRaggio.TabIndex = 512
         Me.trbRaggio.TickStyle = System.Windows.Forms.TickStyle.None
         '
         'lblRaggio
@@ -1456,7 +1456,7 @@ Partial Class frmMain
         Me.lblRaggio.AutoSize = True
         Me.lblRaggio.Location = New System.Drawing.Point(1, 47)
         Me.lblRaggio.Name = "lblRaggio"
-        Me.lblRaggio.Size = New System.Drawing.Size(51, H_GobanFuoriDalFrame)
+        Me.lblRaggio.Size = New System.Drawing.Size(51, 13)
         Me.lblRaggio.TabIndex = 510
         Me.lblRaggio.Text = "lblRaggio"
         '
@@ -1478,7 +1478,7 @@ Partial Class frmMain
         Me.lblFattore.AutoSize = True
         Me.lblFattore.Location = New System.Drawing.Point(1, 2)
         Me.lblFattore.Name = "lblFattore"
-        Me.lblFattore.Size = New System.Drawing.Size(50, H_GobanFuoriDalFrame)
+        Me.lblFattore.Size = New System.Drawing.Size(50, 13)
         Me.lblFattore.TabIndex = 507
         Me.lblFattore.Text = "lblFattore"
         '
@@ -1491,7 +1491,7 @@ Partial Class frmMain
         Me.fraComandi.Location = New System.Drawing.Point(891, 433)
         Me.fraComandi.Name = "fraComandi"
         Me.fraComandi.Size = New System.Drawing.Size(101, 91)
-        Me.fraComandi.TabIndex = H_PochiCerchiTrovati
+        Me.fraComandi.TabIndex = 14
         Me.fraComandi.TabStop = False
         '
         'cmdCreate
@@ -1627,11 +1627,11 @@ Partial Class frmMain
         '
         'tmrArresta
         '
-        Me.tmrArresta.Interval = LatoTachimetroBase
+        Me.tmrArresta.Interval = 400
         '
         'tmrHover
         '
-        Me.tmrHover.Interval = I_InfrazioneKo
+        Me.tmrHover.Interval = 64
         '
         'cmdConfermaGriglia
         '
@@ -1663,8 +1663,8 @@ Partial Class frmMain
         Me.cmdScambiaPietre.Image = CType(resources.GetObject("cmdScambiaPietre.Image"), System.Drawing.Image)
         Me.cmdScambiaPietre.Location = New System.Drawing.Point(890, 399)
         Me.cmdScambiaPietre.Name = "cmdScambiaPietre"
-        Me.cmdScambiaPietre.Size = New System.Drawing.Size(120, DQ)
-        Me.cmdScambiaPietre.TabIndex = H_GobanFuoriDalFrame
+        Me.cmdScambiaPietre.Size = New System.Drawing.Size(120, 25)
+        Me.cmdScambiaPietre.TabIndex = 13
         Me.cmdScambiaPietre.TextAlign = System.Drawing.ContentAlignment.TopCenter
         Me.cmdScambiaPietre.UseVisualStyleBackColor = True
         '
