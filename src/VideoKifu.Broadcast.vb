@@ -178,7 +178,7 @@ Public Class frmBroadcast
 
     Private Sub cmdFTPSendGame_Click(sender As Object, e As EventArgs) Handles cmdFTPSendGame.Click
 
-        Dim save As String
+        Dim Risultato As String
         ' VKTV is swapped for the edited settings only for this send and restored afterwards, so
         ' nothing is applied until OK.
         Dim VKTVtemp As VideoKifuTV = VKTV
@@ -190,8 +190,8 @@ Public Class frmBroadcast
         If frmMain.lstMosse.Rows.Count > 1 Then
             VKTV = Settings : VKTV.FTPEnabled = chkFTP.Checked : VKTV.GameID = VKTVtemp.GameID
 
-            save = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), False)
-            If save = "OK" Then txtWarnings.Text &= D("&OK", -1).Replace("&", "") Else txtWarnings.Text &= save
+            Risultato = frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), False)
+            If Risultato = "OK" Then txtWarnings.Text &= D("&OK", -1).Replace("&", "") Else txtWarnings.Text &= Risultato
 
             VKTV = VKTVtemp
         Else
@@ -205,7 +205,7 @@ Public Class frmBroadcast
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
 
         Dim GameIDold As String = VKTV.GameID, FTPAliasold As String = VKTV.FTPAlias
-        Dim save As String
+        Dim FileRemoto As String
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -219,9 +219,9 @@ Public Class frmBroadcast
             ' republishing. On the default server that name carries the old alias as a "{alias} "
             ' prefix.
             If VKTV.FTPAlias <> FTPAliasold Then
-                save = System.IO.Path.GetFileName(frmMain.NomeFileCompleto(".sgf", False))
-                If VKTV.FTPDestination = "ftp://ftp.kifu-archive.example/" AndAlso Not FTPAliasold = "" Then save = "{" & FTPAliasold & "} " & save
-                FTPdel(save, Settings)
+                FileRemoto = System.IO.Path.GetFileName(frmMain.NomeFileCompleto(".sgf", False))
+                If VKTV.FTPDestination = "ftp://ftp.kifu-archive.example/" AndAlso Not FTPAliasold = "" Then FileRemoto = "{" & FTPAliasold & "} " & FileRemoto
+                FTPdel(FileRemoto, Settings)
             End If
             frmMain.SaveVKTV((frmMain.CaricatoVK Or Status = frmMain.S_End), True)
         End If

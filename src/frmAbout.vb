@@ -194,7 +194,7 @@ Public Class frmAbout
 
     Private Sub tmrRingraziamenti_Tick(sender As Object, e As EventArgs) Handles tmrRingraziamenti.Tick
 
-        Dim NextTop As Integer = Me.cmdReadMe.Top
+        Dim TopPrecedente As Integer = Me.cmdReadMe.Top
 
         ' The list is built only once, after the background download has filled Elenco. If the
         ' download fails, Elenco stays empty, the panel stays hidden and the buttons keep their
@@ -216,7 +216,7 @@ Public Class frmAbout
 
             ' Shrinks the button by as much as it moved down, so its bottom edge stays put (128 -
             ' 50 = 78).
-            Me.cmdReadMe.Height += NextTop - Me.cmdReadMe.Top
+            Me.cmdReadMe.Height += TopPrecedente - Me.cmdReadMe.Top
 
             Me.cmdReadMe.ImageAlign = ContentAlignment.TopCenter
             Me.cmdReadMe.Padding = New Padding(0, 5, 0, 3)

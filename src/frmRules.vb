@@ -56,21 +56,21 @@ Public Class frmRules
             ' A Ko value outside 0 to 7 leaves no ko option checked, so Regole_Changed keeps the
             ' existing Nuove.Ko.
             Select Case Regole.Ko
-                Case 0
+                Case K_Giapponese
                     optGiapponese.Checked = True
-                Case 1
+                Case K_SuperPosizionale
                     optSuperPosizionale.Checked = True
-                Case 2
+                Case K_SuperSituazionale
                     optSuperSituazionale.Checked = True
-                Case 3
+                Case K_SuperSituazionaleNaturale
                     optSuperSituazionaleNaturale.Checked = True
-                Case 4
+                Case K_Ing
                     optIng.Checked = True
-                Case 5
+                Case K_CicloLungo
                     optCicloLungo.Checked = True
-                Case 6
+                Case K_CicloCorto
                     optCicloCorto.Checked = True
-                Case 7
+                Case K_Fisso
                     optFisso.Checked = True
             End Select
             ' Hoshi is checked only when H.InHoshi is also true.
@@ -125,37 +125,37 @@ Public Class frmRules
         Nuove.Nome = Trim(txtNome.Text)
         Nuove.ConteggioTerritorio = optTerritorio.Checked
         Nuove.SuicidioAmmesso = optAmmesso.Checked
-        If optGiapponese.Checked Then Nuove.Ko = 0
-        If optSuperPosizionale.Checked Then Nuove.Ko = 1
-        If optSuperSituazionale.Checked Then Nuove.Ko = 2
-        If optSuperSituazionaleNaturale.Checked Then Nuove.Ko = 3
-        If optIng.Checked Then Nuove.Ko = 4
-        If optCicloLungo.Checked Then Nuove.Ko = 5
-        If optCicloCorto.Checked Then Nuove.Ko = 6
-        If optFisso.Checked Then Nuove.Ko = 7
+        If optGiapponese.Checked Then Nuove.Ko = K_Giapponese
+        If optSuperPosizionale.Checked Then Nuove.Ko = K_SuperPosizionale
+        If optSuperSituazionale.Checked Then Nuove.Ko = K_SuperSituazionale
+        If optSuperSituazionaleNaturale.Checked Then Nuove.Ko = K_SuperSituazionaleNaturale
+        If optIng.Checked Then Nuove.Ko = K_Ing
+        If optCicloLungo.Checked Then Nuove.Ko = K_CicloLungo
+        If optCicloCorto.Checked Then Nuove.Ko = K_CicloCorto
+        If optFisso.Checked Then Nuove.Ko = K_Fisso
         Nuove.HandicapInHoshi = optHoshi.Checked
         Nuove.IllecitoSconfitta = optSconfitta.Checked
 
         ' Setting txtNome.Text re-enters this handler through TextChanged; the second pass finds a
         ' non-empty name and stops.
         Select Case TipoRegole(Nuove)
-            Case 0
+            Case R_AGA
                 If String.IsNullOrEmpty(Trim(txtNome.Text)) Then
                     txtNome.Text = D("AGA", -1)
                 End If
-            Case 1
+            Case R_Cinese
                 If String.IsNullOrEmpty(Trim(txtNome.Text)) Then
                     txtNome.Text = D("Chinese", -1)
                 End If
-            Case 2
+            Case R_Giapponese
                 If String.IsNullOrEmpty(Trim(txtNome.Text)) Then
                     txtNome.Text = D("Japanese", -1)
                 End If
-            Case 3
+            Case R_GOE
                 If String.IsNullOrEmpty(Trim(txtNome.Text)) Then
                     txtNome.Text = D("GOE", -1)
                 End If
-            Case 4
+            Case R_NZ
                 If String.IsNullOrEmpty(Trim(txtNome.Text)) Then
                     txtNome.Text = D("NZ", -1)
                 End If

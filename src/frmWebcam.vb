@@ -30,7 +30,7 @@ Public Class frmWebcam
         trbLeft.TickFrequency = Max(4, trbLeft.Maximum \ 10)
         lblLeft.Text = D("Left (###):").Replace("###", GetRange(trbLeft))
         ' Sides above 1600 are highlighted to match the warning that frames are reduced to 1600.
-        If trbWidth.Value > 1600 Then
+        If trbWidth.Value > LatoMax Then
             lblWidth.Left = lblLeft.Left + 3
             lblWidth.BackColor = Drawing.SystemColors.Highlight
             lblWidth.ForeColor = Drawing.SystemColors.HighlightText
@@ -53,7 +53,7 @@ Public Class frmWebcam
         trbTop.TickFrequency = Max(4, trbTop.Maximum \ 10)
         lblTop.Text = D("Top (###):").Replace("###", GetRange(trbTop))
         '---------------------------------------------------------------------------------------------------
-        If trbHeight.Value > 1600 Then
+        If trbHeight.Value > LatoMax Then
             lblHeight.Left = lblTop.Left + 3
             lblHeight.BackColor = Drawing.SystemColors.Highlight
             lblHeight.ForeColor = Drawing.SystemColors.HighlightText
@@ -81,8 +81,8 @@ Public Class frmWebcam
                         Ritaglio <> InitRitaglio Or
                         Offset <> InitOffset
         '...Aggiorna lo stato del messaggio di avviso----------------------------------------
-        If trbWidth.Value > 1600 Or trbHeight.Value > 1600 Then
-            txtAvviso.Text = D("Frames will be automatically reduced to a maximum side of ### pixels.").Replace("###", Format(1600))
+        If trbWidth.Value > LatoMax Or trbHeight.Value > LatoMax Then
+            txtAvviso.Text = D("Frames will be automatically reduced to a maximum side of ### pixels.").Replace("###", Format(LatoMax))
         Else
             txtAvviso.Text = ""
         End If
@@ -313,7 +313,7 @@ Public Class frmWebcam
     End Sub
 
     Private Sub cmdRisoluzione_Click(sender As Object, e As EventArgs) Handles cmdRisoluzione.Click
-        If CBool(frmMain.SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)")) And CBool(Not IsNothing(CaptureZ)) Then
+        If frmMain.SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)") And Not IsNothing(CaptureZ) Then
             ' Width and height are written separately. Aggiorna shows the resolution the driver
             ' actually kept.
             CaptureZ.SetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameWidth, Val(cboLarghezza.Text))
