@@ -57,7 +57,7 @@ Partial Public Class frmMain
         ' frame.
         If EffettuataCalibrazioneManuale Then
             EffettuataCalibrazioneManuale = False
-            Return (0)
+            Return AMR_OK
         End If
 
         For i = 0 To 3
@@ -122,21 +122,21 @@ Partial Public Class frmMain
 
         ' Each failed check adds its own negative weight (-1, -2, -4, -8), so a negative result
         ' rejects the frame and its value says which checks failed.
-        AMR = 0
+        AMR = AMR_OK
         ' Drift is checked only once a reference cross-ratio exists.
         If DBV > BVToll And BirapportoVertici <> Complex.Zero Then
-            AMR += -1
+            AMR += AMR_NoPerBirapporto
         End If
         If MRA(3) > 2 * MRA(2) Then
-            AMR += -2
+            AMR += AMR_NoPerDeltaVSingolo
         End If
         If (MRA(3) + MRA(2)) > 3 * (MRA(1) + MRA(0)) Then
-            AMR += -4
+            AMR += AMR_NoPerDeltaVCoppia
         End If
         ' RA holds tangents of each side's rotation since the last frame. A spread of 0.021 is
         ' about 1.2 degrees.
         If RA(3) - RA(0) > 0.021 Then
-            AMR += -8
+            AMR += AMR_NoPerDeltaP
         End If
         If Dubbi > (DG * 2) Then
             AMR += AMR_NoPerDubbi
@@ -277,15 +277,15 @@ Partial Public Class frmMain
 
         ' Without a stone size for the corner there is no template, so the old corner is kept with
         ' the worst score.
-        If DimensionePietra(lx, ly, 4) < 0 Or DimensionePietra(lx, ly, 5) < 0 Then
+        If DimensionePietra(lx, ly, D_LarghezzaEllittica) < 0 Or DimensionePietra(lx, ly, D_AltezzaEllittica) < 0 Then
             Rmin = 1
             Return (Goban(lx, ly))
         End If
 
         ' DimensionePietra restituisce una misura L "profonda" DDG * DQ * 2 \ 9
         ' Traslo a 3 / 4 di L per essere evidentemente dentro la pietra
-        S = New Size(CInt(DimensionePietra(lx, ly, 4) * 3 / 4) - 1,
-                     CInt(DimensionePietra(lx, ly, 5) * 3 / 4) - 1)
+        S = New Size(CInt(DimensionePietra(lx, ly, D_LarghezzaEllittica) * 3 / 4) - 1,
+                     CInt(DimensionePietra(lx, ly, D_AltezzaEllittica) * 3 / 4) - 1)
 
         FrameBNOld.ROI = New Rectangle(Goban(lx, ly) - S, New Size((1 + (2 * S.Width)), 1 + (2 * S.Height)))
 
@@ -348,8 +348,8 @@ Partial Public Class frmMain
 
             Dim p As Point = AMRVertice
             If chkRettifica.Checked Then p = QDaFrame(p)
-            myGraphics.DrawLine(trov, p.X - H_PochiCentriTrovati, p.Y, p.X + H_PochiCentriTrovati, p.Y)
-            myGraphics.DrawLine(trov, p.X, p.Y - H_PochiCentriTrovati, p.X, p.Y + H_PochiCentriTrovati)
+            myGraphics.DrawLine(trov, p.X - 15, p.Y, p.X + 15, p.Y)
+            myGraphics.DrawLine(trov, p.X, p.Y - 15, p.X, p.Y + 15)
             picFrame.Refresh()
             myGraphics.Dispose()
         End If
@@ -386,7 +386,7 @@ Partial Public Class frmMain
         Dim y1 As Integer = Coord.Y
         Dim y2 As Integer = y1 + SG(x, y).Height
 
-        D2P8C = DimensionePietra(x, y, 4) / 6
+        D2P8C = DimensionePietra(x, y, D_LarghezzaEllittica) / 6
 
         If Not PuntoInterno(New Point(x1 - D2P8C, y1 - D2P8C)) Or
            Not PuntoInterno(New Point(x1 + D2P8C, y1 + D2P8C)) Or
@@ -441,7 +441,7 @@ Partial Public Class frmMain
         R(2) = DM
 
         rTV = 0
-        Raggio = DimensionePietra(x, y, 4) / 8
+        Raggio = DimensionePietra(x, y, D_LarghezzaEllittica) / 8
 
         Dim Lr, Lg As Double
         Lr = 0 : Lg = 0
@@ -509,13 +509,13 @@ Partial Public Class frmMain
     Private Function AvvisiTestuali(ElencoAvvisi As Integer, Prefisso As String, Suffisso As String) As String
         Dim s As String = ""
 
-        If (ElencoAvvisi And 1) = 1 Then s = s + Prefisso + D("handicap stones not in hoshi", -1) + Suffisso
-        If (ElencoAvvisi And 2) = 2 Then s = s + Prefisso + D("number of handicap stones wrongly declared", -1) + Suffisso
-        If (ElencoAvvisi And 4) = 4 Then s = s + Prefisso + D("&Illegal move", -1).Replace("&", "").ToLower() + Suffisso
-        If (ElencoAvvisi And 8) = 8 Then s = s + Prefisso + D("verify Pass", -1) + Suffisso
-        If (ElencoAvvisi And 16) = 16 Then s = s + Prefisso + D("verify moves' order", -1) + Suffisso
+        If (ElencoAvvisi And I_HandicapNonInHoshi) = I_HandicapNonInHoshi Then s = s + Prefisso + D("handicap stones not in hoshi", -1) + Suffisso
+        If (ElencoAvvisi And I_HandicapMalDichiarato) = I_HandicapMalDichiarato Then s = s + Prefisso + D("number of handicap stones wrongly declared", -1) + Suffisso
+        If (ElencoAvvisi And I_MossaIllecita) = I_MossaIllecita Then s = s + Prefisso + D("&Illegal move", -1).Replace("&", "").ToLower() + Suffisso
+        If (ElencoAvvisi And I_PassoDaVerificare) = I_PassoDaVerificare Then s = s + Prefisso + D("verify Pass", -1) + Suffisso
+        If (ElencoAvvisi And I_SequenzaDaVerificare) = I_SequenzaDaVerificare Then s = s + Prefisso + D("verify moves' order", -1) + Suffisso
         If (ElencoAvvisi And I_SuicidioIllecito) = I_SuicidioIllecito Then s = s + Prefisso + D("suicide move", -1) + Suffisso
-        If (ElencoAvvisi And I_InfrazioneKo) = I_InfrazioneKo Then s = s + Prefisso + If(Regole.Ko = 4, D("possible breach of the selected ko rule", -1), D("breach of the selected ko rule", -1)) + Suffisso
+        If (ElencoAvvisi And I_InfrazioneKo) = I_InfrazioneKo Then s = s + Prefisso + If(Regole.Ko = K_Ing, D("possible breach of the selected ko rule", -1), D("breach of the selected ko rule", -1)) + Suffisso
         If (ElencoAvvisi And I_PietraDaEliminare) = I_PietraDaEliminare Then s = s + Prefisso + D("stone possibly wrongly recognised", -1) + Suffisso
         If (ElencoAvvisi And I_PietraInserita) = I_PietraInserita Then s = s + Prefisso + D("stone possibly recognised late", -1) + Suffisso
         If (ElencoAvvisi And I_MossaAffidabile) = I_MossaAffidabile Then s = s + Prefisso + D("certain move", -1) + Suffisso
@@ -593,7 +593,7 @@ Partial Public Class frmMain
         PV(3) = GobanIO(0, DG1) + SGIO(0, DG1)
 
         ' The board corners map to a square with a fixed 25-pixel margin top-left and a DQ margin
-        ' bottom-right. For DG 18 and DQ 20 the corners fall at 25 and 360 in a 380-pixel image.
+        ' bottom-right. For DG 19 the corners fall at 25 and 475 in a 500-pixel image.
         PVQ(0) = New PointF(25, 25)
         PVQ(1) = New PointF(DG * DQ, 25)
         PVQ(2) = New PointF(DG * DQ, DG * DQ)
@@ -610,7 +610,7 @@ Partial Public Class frmMain
         ' call.
         While FileIOQ Is Nothing
             Application.DoEvents()
-            Thread.Sleep(H_PochiCentriTrovati)
+            Thread.Sleep(Pausa)
         End While
 
         CvInvoke.WarpPerspective(FileIO, FileIOQ, M, New Size(DQ * (DG + 1), DQ * (DG + 1)),

@@ -39,9 +39,9 @@ Partial Public Class frmMain
 				Coordinate = New Point(CInt(QDaFrame(Goban(Gx, Gy)).X + Distanza * Math.Cos(Angolo) - TextRenderer.MeasureText(Testo, f).Width / 2), CInt(QDaFrame(Goban(Gx, Gy)).Y - Distanza * Math.Sin(Angolo) - TextRenderer.MeasureText(Testo, f).Height / 2))
 			Else
 				If Ix = 0 Then
-					Angolo = DimensionePietra(Gx, Gy, 7)
+					Angolo = DimensionePietra(Gx, Gy, D_AngoloOrdinataGriglia)
 				Else
-					Angolo = DimensionePietra(Gx, Gy, 6)
+					Angolo = DimensionePietra(Gx, Gy, D_AngoloAscissaGriglia)
 				End If
 				' Off the rectified view the offset scales with the real distance to the
 				' neighbouring node, so labels follow perspective.
@@ -139,7 +139,7 @@ Partial Public Class frmMain
 	Private Function CalcolaFileSGF(SoloCalcoloPerVKTV As Boolean, Optional VKTVoffset As Integer = 0) As String()
 		Dim bw As StreamWriter
 		Dim Posizione As String
-		Dim i, VKTVindice As Integer
+		Dim i, PosizioneSeparatore As Integer
 		Dim Stampa As String
 		Dim rigaGIB As String() = Lista2SGFRuotato()
 		Dim NomeFile As String
@@ -150,48 +150,48 @@ Partial Public Class frmMain
 		If Versione.EndsWith("demo") Then SGFin = SGFin.Replace("demoforWindows", "demo-forWindows")
 		SGFin += vbCrLf
 		If Not String.IsNullOrEmpty(txtTitolo.Text) Then SGFin = SGFin & "GN[" & txtTitolo.Text & "]" & vbCrLf
-		Dim Rank As String
+		Dim Valore As String
 		' In VKTV mode the fields come from VKTVstrings: 0 white rank, 1 black rank, 2 result, 3
 		' komi, 4 handicap, 5 rules.
-		If SoloCalcoloPerVKTV Then Rank = VKTVstrings(0) Else Rank = cboRankBianco.Text
-		If Not String.IsNullOrEmpty(txtBianco.Text) Or Not String.IsNullOrEmpty(Rank) Or Not String.IsNullOrEmpty(txtTeamBianco.Text) Then
+		If SoloCalcoloPerVKTV Then Valore = VKTVstrings(0) Else Valore = cboRankBianco.Text
+		If Not String.IsNullOrEmpty(txtBianco.Text) Or Not String.IsNullOrEmpty(Valore) Or Not String.IsNullOrEmpty(txtTeamBianco.Text) Then
 			If Not String.IsNullOrEmpty(txtBianco.Text) Then SGFin = SGFin & "PW[" & txtBianco.Text & "]"
-			If Not String.IsNullOrEmpty(Rank) Then SGFin = SGFin & "WR[" & Rank & "]"
+			If Not String.IsNullOrEmpty(Valore) Then SGFin = SGFin & "WR[" & Valore & "]"
 			If Not String.IsNullOrEmpty(txtTeamBianco.Text) Then SGFin = SGFin & "WT[" & txtTeamBianco.Text & "]"
 			SGFin += vbCrLf
 		End If
-		If SoloCalcoloPerVKTV Then Rank = VKTVstrings(1) Else Rank = cboRankNero.Text
-		If Not String.IsNullOrEmpty(txtNero.Text) Or Not String.IsNullOrEmpty(Rank) Or Not String.IsNullOrEmpty(txtTeamNero.Text) Then
+		If SoloCalcoloPerVKTV Then Valore = VKTVstrings(1) Else Valore = cboRankNero.Text
+		If Not String.IsNullOrEmpty(txtNero.Text) Or Not String.IsNullOrEmpty(Valore) Or Not String.IsNullOrEmpty(txtTeamNero.Text) Then
 			If Not String.IsNullOrEmpty(txtNero.Text) Then SGFin = SGFin & "PB[" & txtNero.Text & "]"
-			If Not String.IsNullOrEmpty(Rank) Then SGFin = SGFin & "BR[" & Rank & "]"
+			If Not String.IsNullOrEmpty(Valore) Then SGFin = SGFin & "BR[" & Valore & "]"
 			If Not String.IsNullOrEmpty(txtTeamNero.Text) Then SGFin = SGFin & "BT[" & txtTeamNero.Text & "]"
 			SGFin += vbCrLf
 		End If
 		If SoloCalcoloPerVKTV Then
-			Rank = VKTVstrings(5)
+			Valore = VKTVstrings(5)
 		Else
-			If cboRegoleV.SelectedIndex <> 5 Then
-				Rank = D(DKey(cboRegoleV.Text, L), 0) & "]"
+			If cboRegoleV.SelectedIndex <> R_Personalizzato Then
+				Valore = D(DKey(cboRegoleV.Text, L), 0) & "]"
 			Else
-				Rank = Regole.Nome & "]"
+				Valore = Regole.Nome & "]"
 			End If
 		End If
-		' Rank already carries the closing bracket of RU.
-		Stampa = "RU[" & Rank
+		' Valore already carries the closing bracket of RU.
+		Stampa = "RU[" & Valore
 		If SoloCalcoloPerVKTV Then
-			Rank = VKTVstrings(3)
+			Valore = VKTVstrings(3)
 		Else
-			Rank = cboKomi.Text
+			Valore = cboKomi.Text
 		End If
-		If Not String.IsNullOrEmpty(Rank) Then Stampa += "KM[" & Rank & "]"
+		If Not String.IsNullOrEmpty(Valore) Then Stampa += "KM[" & Valore & "]"
 		If SoloCalcoloPerVKTV Then
-			Rank = VKTVstrings(4)
+			Valore = VKTVstrings(4)
 		Else
 			' HA is the selected index plus one, so index 1 writes HA[2] and index 0 writes
 			' nothing.
-			If cboHandicap.SelectedIndex > 0 Then Rank = Format(cboHandicap.SelectedIndex + 1) Else Rank = ""
+			If cboHandicap.SelectedIndex > 0 Then Valore = Format(cboHandicap.SelectedIndex + 1) Else Valore = ""
 		End If
-		If Not String.IsNullOrEmpty(Rank) Then Stampa += "HA[" & Rank & "]"
+		If Not String.IsNullOrEmpty(Valore) Then Stampa += "HA[" & Valore & "]"
 		If Not String.IsNullOrEmpty(txtTempo.Text) Then Stampa += "TM[" & txtTempo.Text & "]"
 		If Not String.IsNullOrEmpty(txtByoyomi.Text) Then Stampa += "OT[" & txtByoyomi.Text & "]"
 		SGFin += Stampa & vbCrLf
@@ -204,20 +204,20 @@ Partial Public Class frmMain
 		End If
 
 		If SoloCalcoloPerVKTV Then
-			Rank = VKTVstrings(2)
+			Valore = VKTVstrings(2)
 		Else
-			Rank = cboEsito.Text
+			Valore = cboEsito.Text
 		End If
-		If Not String.IsNullOrEmpty(Rank) Then
-			If IndiceElemento(cboEsito, Rank) >= 0 Then
-				SGFin += "RE[" & D(DKey(Rank, L), 0) & "]" & vbCrLf
+		If Not String.IsNullOrEmpty(Valore) Then
+			If IndiceElemento(cboEsito, Valore) >= 0 Then
+				SGFin += "RE[" & D(DKey(Valore, L), 0) & "]" & vbCrLf
 			Else
 				' A result not in the list keeps its text, but a leading localized W or B is
 				' written as the SGF letter.
-				Select Case Strings.Left(Rank, 1)
-					Case D("W", -1) : SGFin += "RE[W" & Strings.Right(Rank, Len(Rank) - 1) & "]" & vbCrLf
-					Case D("B", -1) : SGFin += "RE[B" & Strings.Right(Rank, Len(Rank) - 1) & "]" & vbCrLf
-					Case Else : SGFin += "RE[" & Rank & "]" & vbCrLf
+				Select Case Strings.Left(Valore, 1)
+					Case D("W", -1) : SGFin += "RE[W" & Strings.Right(Valore, Len(Valore) - 1) & "]" & vbCrLf
+					Case D("B", -1) : SGFin += "RE[B" & Strings.Right(Valore, Len(Valore) - 1) & "]" & vbCrLf
+					Case Else : SGFin += "RE[" & Valore & "]" & vbCrLf
 				End Select
 			End If
 		End If
@@ -242,15 +242,15 @@ Partial Public Class frmMain
 		If Not String.IsNullOrEmpty(rigaGIB(0)) Then SGFin += "AB" & rigaGIB(0) & vbCrLf
 		rigaGIB(1) += ")"
 		Do While Not String.IsNullOrEmpty(rigaGIB(1))
-			VKTVindice = 0
-			' With H_AreaTroppoGrande = 10 this finds the 11th ';', so each line holds 10 moves; a
+			PosizioneSeparatore = 0
+			' This finds the 11th ';', so each line holds 10 moves; a
 			' remainder with fewer semicolons, including the closing ')', goes out whole. 25 moves
 			' give lines of 10, 10 and 5.
-			For i = 0 To H_AreaTroppoGrande
-				If InStr(VKTVindice + 1, rigaGIB(1), ";") > 0 Then VKTVindice = InStr(VKTVindice + 1, rigaGIB(1), ";") Else VKTVindice = -1 : Exit For
+			For i = 0 To 10
+				If InStr(PosizioneSeparatore + 1, rigaGIB(1), ";") > 0 Then PosizioneSeparatore = InStr(PosizioneSeparatore + 1, rigaGIB(1), ";") Else PosizioneSeparatore = -1 : Exit For
 			Next
-			If VKTVindice > 0 Then
-				Posizione = Strings.Left(rigaGIB(1), VKTVindice - 1)
+			If PosizioneSeparatore > 0 Then
+				Posizione = Strings.Left(rigaGIB(1), PosizioneSeparatore - 1)
 			Else
 				Posizione = rigaGIB(1)
 			End If
@@ -396,18 +396,18 @@ Partial Public Class frmMain
 #End Region
 #Region "Compact.Save"
 	Private Sub CalcolaRitaglio()
-		Dim PeculiarSauce As Boolean = False
+		Dim RitaglioSalvato As Boolean = False
 		optWebcam.Tag = ""
 		If optWebcam.Checked And SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1) Then
 			' A clipping saved for this same window is used as is, with its own offset.
 			If LiveForm = WCD.WindowName AndAlso WCD.Clipping <> New Size(-1, -1) Then
-				PeculiarSauce = True
+				RitaglioSalvato = True
 				Ritaglio = WCD.Clipping
 				Offset = WCD.Offset
 			Else
 				' Screenshot crops are clamped to between 480 and 1600 pixels per side; webcam
 				' crops are only capped at 1600.
-				Ritaglio = New Size(Math.Max(Math.Min(1600, WinRect.Right - WinRect.Left), 480), Math.Max(Math.Min(1600, WinRect.Bottom - WinRect.Top), 480))
+				Ritaglio = New Size(Math.Max(Math.Min(LatoMax, WinRect.Right - WinRect.Left), 480), Math.Max(Math.Min(LatoMax, WinRect.Bottom - WinRect.Top), 480))
 				Offset = New Point(WinRect.Right - WinRect.Left, WinRect.Bottom - WinRect.Top)
 			End If
 			If hWnd = IntPtr.Zero Then
@@ -415,11 +415,11 @@ Partial Public Class frmMain
 			End If
 		Else
 			If CaptureZ IsNot Nothing Then
-				Ritaglio = New Size(Math.Min(1600, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameWidth))), Math.Min(1600, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameHeight))))
+				Ritaglio = New Size(Math.Min(LatoMax, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameWidth))), Math.Min(LatoMax, CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameHeight))))
 				Offset = New Point(CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameWidth)), CInt(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.FrameHeight)))
 			End If
 		End If
-		If Not PeculiarSauce Then
+		If Not RitaglioSalvato Then
 			' Offset held the full frame size until here; it becomes the offset that centres the
 			' crop, e.g. a 1920 wide frame with a 1600 crop gives 160.
 			Offset = New Point((Offset.X - Ritaglio.Width) \ 2, (Offset.Y - Ritaglio.Height) \ 2)

@@ -152,8 +152,8 @@ Partial Public Class frmMain
         Return True
     End Function
 
-    Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal Flag As Boolean) As Boolean
-        ' True when the grid has not moved: the mean shift of the intersections (with Flag, the
+    Private Function CheckSpostamentoGriglia(ByVal Soglia As Double, ByRef Nuovo(,) As Point, ByRef Vecchio(,) As Point, ByVal UsaMassimo As Boolean) As Boolean
+        ' True when the grid has not moved: the mean shift of the intersections (with UsaMassimo, the
         ' largest one, as the start needs) stays under Soglia cells.
         If DG1 <= 0 Then Return False
         Dim Cella As Double = (Modulo(Nuovo(0, 0), Nuovo(DG1, 0)) + Modulo(Nuovo(DG1, 0), Nuovo(DG1, DG1)) +
@@ -167,7 +167,7 @@ Partial Public Class frmMain
                 Massimo = Math.Max(Massimo, d)
             Next
         Next
-        Return If(Flag, Massimo, Somma / (DG * DG)) < Soglia * Cella
+        Return If(UsaMassimo, Massimo, Somma / (DG * DG)) < Soglia * Cella
     End Function
 
     Private Function CheckVuoto(ByVal p As Point, Optional ByVal Dati() As Double = Nothing) As Boolean
@@ -273,9 +273,9 @@ Partial Public Class frmMain
         Dim P As Point
         P.X = E.X * picFrame.Image.Width / picFrame.Width
         P.Y = E.Y * picFrame.Image.Height / picFrame.Height
-        Dim Raggio As Integer = (Lato \ 5 - 1) \ 2
-        Dim Sinistra As Integer = Math.Min(Lato - Img.Width, 5 * Math.Max(0, Raggio - P.X))
-        Dim Sopra As Integer = Math.Min(Lato - Img.Height, 5 * Math.Max(0, Raggio - P.Y))
+        Dim Raggio As Integer = (Lato \ Zoom - 1) \ 2
+        Dim Sinistra As Integer = Math.Min(Lato - Img.Width, Zoom * Math.Max(0, Raggio - P.X))
+        Dim Sopra As Integer = Math.Min(Lato - Img.Height, Zoom * Math.Max(0, Raggio - P.Y))
         Dim Bordata As New Image(Of Bgr, Byte)(Lato, Lato)
         CvInvoke.CopyMakeBorder(Img, Bordata, Sopra, Lato - Img.Height - Sopra, Sinistra, Lato - Img.Width - Sinistra, BorderType.Constant, New MCvScalar())
         Img = Bordata
@@ -380,17 +380,17 @@ Partial Public Class frmMain
         Voce(D("&Cancel", -1).Replace("&", ""), "Cancel.png", AddressOf PopupAnnulla, Nothing)
         cmsPopup.Items.Add(New ToolStripSeparator)
         If Popup.AttesoSecondoClick Then
-            If Popup.TipoSecondoClick = 0 And J < 0 Then
+            If Popup.TipoSecondoClick = P_Spostare And J < 0 Then
                 Voce(D("Shift move ""?1?"" here (?2?)", -1).Replace("?1?", Mossa(Popup.IndicePrimaMossa)).Replace("?2?", XY2Go(p.X, p.Y)), "Move.png", AddressOf PopupAMossa, p)
-            ElseIf Popup.TipoSecondoClick <> 0 And J >= 0 And J <> Popup.IndicePrimaMossa Then
+            ElseIf Popup.TipoSecondoClick <> P_Spostare And J >= 0 And J <> Popup.IndicePrimaMossa Then
                 Voce(D("Swap move ""?1?"" with move ""?2?""", -1).Replace("?1?", Mossa(Popup.IndicePrimaMossa)).Replace("?2?", Mossa(J)), "Swap.png", AddressOf PopupAMossa, J)
             End If
         ElseIf J < 0 Then
             Voce(D("Add stone here (???)...", -1).Replace("???", XY2Go(p.X, p.Y)), "", AddressOf PopupAggiungi, p)
         Else
             Voce(D("Remove this move (???)...", -1).Replace("???", Mossa(J)), "Delete.png", AddressOf PopupTogli, J)
-            Voce(D("Shift this move (???) to [right click again to select destination]", -1).Replace("???", Mossa(J)), "Move.png", AddressOf PopupDaMossa, New Point(J, 0))
-            Voce(D("Swap this move (???) with [right click again to select the other move]", -1).Replace("???", Mossa(J)), "Swap.png", AddressOf PopupDaMossa, New Point(J, 1))
+            Voce(D("Shift this move (???) to [right click again to select destination]", -1).Replace("???", Mossa(J)), "Move.png", AddressOf PopupDaMossa, New Point(J, P_Spostare))
+            Voce(D("Swap this move (???) with [right click again to select the other move]", -1).Replace("???", Mossa(J)), "Swap.png", AddressOf PopupDaMossa, New Point(J, P_ScambiareNera))
             If (Partita.Avvisi(J) And I_MossaAffidabile) = 0 Then
                 Voce(D("Mark this move (???) as certain", -1).Replace("???", Mossa(J)), "OK.png", AddressOf PopupMossaAffidabile, J)
             Else
@@ -549,7 +549,7 @@ Partial Public Class frmMain
                 D1 = Math.Abs(Goban(x + x1, y).X - Goban(x, y).X)
                 D2 = Math.Abs(Goban(x + x1, y).Y - Goban(x, y).Y)
                 If 4 * Math.Abs(D1 - DL) > D1 + DL Then  'le rette y=Dy e x=Dx sono molto divergenti
-                    ' Same ellipse as in AngoloXForzato, solved for the vertical semi-axis h, with
+                    ' Same ellipse as in the D_LarghezzaEllittica case, solved for the vertical semi-axis h, with
                     ' the roles of the X and Y offsets swapped.
                     Return Math.Sqrt(Math.Abs((D1 * D1 * DA * DA - D2 * D2 * DL * DL) / (D1 * D1 - DL * DL)))
                 Else
@@ -730,9 +730,7 @@ Partial Public Class frmMain
         'costruisce il goban virtuale disegnato su frame
         Dim X As Integer, Y As Integer, Mossa As Integer, DR As Single
         Dim FR As Single
-        ' This local Graphics shadows the Goban field, which is reached here only through
-        ' Me.Goban.
-        Dim Goban As Graphics, IlRaggio As Integer, Pn As Pen
+        Dim Grafica As Graphics, IlRaggio As Integer, Pn As Pen
         Dim PG As Point
 
         FR = 0.92  'rapporto raggio pietra
@@ -743,7 +741,7 @@ Partial Public Class frmMain
         If Me.Goban(DG1, DG1).X = 0 Or Me.Goban(DG1, DG1).Y = 0 Then Exit Sub
         ' If the conversion fails, bmpFrame keeps its previous bitmap.
         Try
-            'Goban come immagine di salvataggio
+            'Grafica come immagine di salvataggio
             If ForzaRettRosso Then
                 bmpFrame = CType(picFrame.Image, Bitmap)
             ElseIf chkRettifica.Checked Then
@@ -760,10 +758,10 @@ Partial Public Class frmMain
         Else
             Mossa = Math.Max(Numero - 1, 0)
         End If
-        Goban = Graphics.FromImage(bmpFrame)
+        Grafica = Graphics.FromImage(bmpFrame)
 
         If chkDecorazioni.Checked Or Coordinate Or (Status = S_End) Or (Status = S_Pause) Then
-            DisegnaCoordinate("S", FStyle, Goban)
+            DisegnaCoordinate("S", FStyle, Grafica)
         End If
 
         'disegno pietre
@@ -793,11 +791,11 @@ Partial Public Class frmMain
                         Pn.Alignment = PenAlignment.Center
                         If Partita.Posizione(X, Y, Mossa) = 0 Then
                             PG = QDaFrame(Me.Goban(X, Y))
-                            Goban.DrawLine(Pn, PG.X - IlRaggio, PG.Y, PG.X + IlRaggio + 1, PG.Y)
-                            Goban.DrawLine(Pn, PG.X, PG.Y - IlRaggio, PG.X, PG.Y + IlRaggio + 1)
+                            Grafica.DrawLine(Pn, PG.X - IlRaggio, PG.Y, PG.X + IlRaggio + 1, PG.Y)
+                            Grafica.DrawLine(Pn, PG.X, PG.Y - IlRaggio, PG.X, PG.Y + IlRaggio + 1)
                         Else
                             PG = New Point((X + 1) * DQ, (Y + 1) * DQ)
-                            Goban.DrawEllipse(Pn, PG.X - FR * 25 / 2, PG.Y - FR * 25 / 2, FR * 25, FR * 25)
+                            Grafica.DrawEllipse(Pn, PG.X - FR * DQ / 2, PG.Y - FR * DQ / 2, FR * DQ, FR * DQ)
                         End If
                         Pn.Dispose()
                     Next
@@ -827,17 +825,17 @@ Partial Public Class frmMain
                             ' Empty points get a short cross whose arms follow the local
                             ' horizontal and vertical grid angles, so it lines up with the filmed
                             ' board.
-                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))))
+                            Grafica.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloAscissaGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloAscissaGriglia))))
                             'linea che congiunge bordi opposti
-                            Goban.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))))
+                            Grafica.DrawLine(Pn, CInt(Me.Goban(X, Y).X - IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y + IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).X + IlRaggio * Math.Cos(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))), CInt(Me.Goban(X, Y).Y - IlRaggio * Math.Sin(DimensionePietra(X, Y, D_AngoloOrdinataGriglia))))
 
                             If VisualizzareSG Then
-                                Goban.DrawEllipse(Pens.Yellow, Me.Goban(X, Y).X + SG(X, Y).Width - 2, Me.Goban(X, Y).Y + SG(X, Y).Height - 2, 4, 4)
+                                Grafica.DrawEllipse(Pens.Yellow, Me.Goban(X, Y).X + SG(X, Y).Width - 2, Me.Goban(X, Y).Y + SG(X, Y).Height - 2, 4, 4)
                             End If
                         Else
                             ' The ellipse is centred on the intersection shifted by SG, with axes
                             ' FR times the local spacing on each axis.
-                            Goban.DrawEllipse(Pn, Me.Goban(X, Y).X + SG(X, Y).Width - CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica) / 2), _
+                            Grafica.DrawEllipse(Pn, Me.Goban(X, Y).X + SG(X, Y).Width - CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica) / 2), _
                                                   CInt(Me.Goban(X, Y).Y + SG(X, Y).Height - FR * DimensionePietra(X, Y, D_AltezzaEllittica) / 2), _
                                                   CInt(FR * DimensionePietra(X, Y, D_LarghezzaEllittica)), _
                                                   CInt(FR * DimensionePietra(X, Y, D_AltezzaEllittica)))
@@ -854,14 +852,14 @@ Partial Public Class frmMain
                 DisegnaQuadrilateroRosso(Mossa)
             End If
         Else
-            If Fase = 2 Then
+            If Fase = F_AttesaPrimaBianca Then
                 picFrame.Image = bmpFrame
                 If picEquazione.Visible Then picEquazione.Visible = False
                 picFrame.Refresh()
             End If
         End If
 
-        Goban.Dispose()
+        Grafica.Dispose()
     End Sub
     Private Sub DisegnaFrecciaKifu(ByRef Kifu As Graphics, ByRef f As Font, X As Single, Y As Single, Spessore As Single, Optional Testo As Boolean = False)
         ' freccia come contorno di → messa a cavallo di G
@@ -968,7 +966,7 @@ Partial Public Class frmMain
             Else
                 ' A negative n encodes a point as x + y*DG. With DG = 19, n = -22 gives column 22
                 ' Mod 19 = 3, letter "D", and row 1 + 22 \ 19 = 2, so the label is "D2".
-                P = Mid(Coordinate, 1 + Val(-n Mod DG), 1) & Format(1 + (-n \ DG), "")
+                P = Mid(Coordinate, 1 + (-n Mod DG), 1) & Format(1 + (-n \ DG), "")
             End If
             If col = 0 Then B = Brushes.White Else B = Brushes.Black
             Kifu.DrawString(P, f, B, CSng(X - TextRenderer.MeasureText(P, f).Width / 2 + Spessore / 2), CSng(Y - TextRenderer.MeasureText(P, f).Height / 2))

@@ -28,7 +28,7 @@ Partial Public Class frmMain
         Dim P(5) As PointF
         Select Case PosN
             Case "N"
-                R = DimensionePietra(DG1 \ 2, 0, 4)
+                R = DimensionePietra(DG1 \ 2, 0, D_LarghezzaEllittica)
                 ' Mirrors the first inner vertex across the edge vertex as 2*edge - inner. An edge
                 ' at (100, 20) and an inner vertex at (100, 50) give (100, -10).
                 P(0) = New PointF(2 * Goban(DG1 \ 2, 0).X - Goban(DG1 \ 2, 1).X, 2 * Goban(DG1 \ 2, 0).Y - Goban(DG1 \ 2, 1).Y)
@@ -38,7 +38,7 @@ Partial Public Class frmMain
                 P(4) = New PointF((Goban(DG1 \ 2, 1).X + Goban(DG1 \ 2 - 1, 1).X) / 2, (Goban(DG1 \ 2, 1).Y + Goban(DG1 \ 2 - 1, 1).Y) / 2)
                 P(5) = New PointF((Goban(DG1 \ 2 - 2, 1).X + Goban(DG1 \ 2 - 1, 1).X) / 2, (Goban(DG1 \ 2 - 2, 1).Y + Goban(DG1 \ 2 - 1, 1).Y) / 2)
             Case "S"
-                R = DimensionePietra(DG1 \ 2, DG1, 4)
+                R = DimensionePietra(DG1 \ 2, DG1, D_LarghezzaEllittica)
                 P(0) = New PointF(2 * Goban(DG1 \ 2, DG1).X - Goban(DG1 \ 2, DG1 - 1).X, 2 * Goban(DG1 \ 2, DG1).Y - Goban(DG1 \ 2, DG1 - 1).Y)
                 P(1) = New PointF((Goban(DG1 \ 2 + 2, DG1 - 1).X + Goban(DG1 \ 2 + 1, DG1 - 1).X) / 2, (Goban(DG1 \ 2 + 2, DG1 - 1).Y + Goban(DG1 \ 2 + 1, DG1 - 1).Y) / 2)
                 P(2) = New PointF((Goban(DG1 \ 2, DG1 - 1).X + Goban(DG1 \ 2 + 1, DG1 - 1).X) / 2, (Goban(DG1 \ 2, DG1 - 1).Y + Goban(DG1 \ 2 + 1, DG1 - 1).Y) / 2)
@@ -46,7 +46,7 @@ Partial Public Class frmMain
                 P(4) = New PointF((Goban(DG1 \ 2, DG1 - 1).X + Goban(DG1 \ 2 - 1, DG1 - 1).X) / 2, (Goban(DG1 \ 2, DG1 - 1).Y + Goban(DG1 \ 2 - 1, DG1 - 1).Y) / 2)
                 P(5) = New PointF((Goban(DG1 \ 2 - 2, DG1 - 1).X + Goban(DG1 \ 2 - 1, DG1 - 1).X) / 2, (Goban(DG1 \ 2 - 2, DG1 - 1).Y + Goban(DG1 \ 2 - 1, DG1 - 1).Y) / 2)
             Case "E"
-                R = DimensionePietra(DG1, DG1 \ 2, 4)
+                R = DimensionePietra(DG1, DG1 \ 2, D_LarghezzaEllittica)
                 P(0) = New PointF(2 * Goban(DG1, DG1 \ 2).X - Goban(DG1 - 1, DG1 \ 2).X, 2 * Goban(DG1, DG1 \ 2).Y - Goban(DG1 - 1, DG1 \ 2).Y)
                 P(1) = New PointF((Goban(DG1 - 1, DG1 \ 2 + 2).X + Goban(DG1 - 1, DG1 \ 2 + 1).X) / 2, (Goban(DG1 - 1, DG1 \ 2 + 2).Y + Goban(DG1 - 1, DG1 \ 2 + 1).Y) / 2)
                 P(2) = New PointF((Goban(DG1 - 1, DG1 \ 2).X + Goban(DG1 - 1, DG1 \ 2 + 1).X) / 2, (Goban(DG1 - 1, DG1 \ 2).Y + Goban(DG1 - 1, DG1 \ 2 + 1).Y) / 2)
@@ -54,7 +54,7 @@ Partial Public Class frmMain
                 P(4) = New PointF((Goban(DG1 - 1, DG1 \ 2).X + Goban(DG1 - 1, DG1 \ 2 - 1).X) / 2, (Goban(DG1 - 1, DG1 \ 2).Y + Goban(DG1 - 1, DG1 \ 2 - 1).Y) / 2)
                 P(5) = New PointF((Goban(DG1 - 1, DG1 \ 2 - 2).X + Goban(DG1 - 1, DG1 \ 2 - 1).X) / 2, (Goban(DG1 - 1, DG1 \ 2 - 2).Y + Goban(DG1 - 1, DG1 \ 2 - 1).Y) / 2)
             Case "W"
-                R = DimensionePietra(0, DG1 \ 2, 4)
+                R = DimensionePietra(0, DG1 \ 2, D_LarghezzaEllittica)
                 P(0) = New PointF(2 * Goban(0, DG1 \ 2).X - Goban(1, DG1 \ 2).X, 2 * Goban(0, DG1 \ 2).Y - Goban(1, DG1 \ 2).Y)
                 P(1) = New PointF((Goban(1, DG1 \ 2 + 2).X + Goban(1, DG1 \ 2 + 1).X) / 2, (Goban(1, DG1 \ 2 + 2).Y + Goban(1, DG1 \ 2 + 1).Y) / 2)
                 P(2) = New PointF((Goban(1, DG1 \ 2).X + Goban(1, DG1 \ 2 + 1).X) / 2, (Goban(1, DG1 \ 2).Y + Goban(1, DG1 \ 2 + 1).Y) / 2)
@@ -62,16 +62,14 @@ Partial Public Class frmMain
                 P(4) = New PointF((Goban(1, DG1 \ 2).X + Goban(1, DG1 \ 2 - 1).X) / 2, (Goban(1, DG1 \ 2).Y + Goban(1, DG1 \ 2 - 1).Y) / 2)
                 P(5) = New PointF((Goban(1, DG1 \ 2 - 2).X + Goban(1, DG1 \ 2 - 1).X) / 2, (Goban(1, DG1 \ 2 - 2).Y + Goban(1, DG1 \ 2 - 1).Y) / 2)
         End Select
-        Dim P1() As PointF = {P(0), P(1), P(2), P(3), P(4), P(5)}
         DisegnaCoordinate(PosN, FontStyle.Bold, Kifu)
-        ' The pen width is a sixth of the measure and at least 2 px. The red component reuses the
-        ' 128 constant.
+        ' The pen width is a sixth of the measure and at least 2 px.
         R /= 6
         If R < 2 Then R = 2
-        Dim myPen As New Pen(Color.FromArgb(I_PietraDaEliminare, 0, 0), R) With {
+        Dim myPen As New Pen(Color.FromArgb(128, 0, 0), R) With {
             .Alignment = Drawing2D.PenAlignment.Center
         }
-        Kifu.DrawClosedCurve(myPen, P1)
+        Kifu.DrawClosedCurve(myPen, P)
         myPen.Dispose()
         picFrame.Refresh()
         ' The Graphics is released before DoEvents lets other events repaint.
@@ -89,9 +87,7 @@ Partial Public Class frmMain
         Dim N As Integer
         Dim PI(3), P1 As Point
 
-        Dim ne As Integer = ElencoPietreContemporanee(IndicePartita, True)
-
-        For N = 0 To ne
+        For N = 0 To ElencoPietreContemporanee(IndicePartita, True)
             P1 = Goban(ELP(N).X, ELP(N).Y) + SG(ELP(N).X, ELP(N).Y)
             ' In the rectified view the stone shape is fixed. 6.25 and 4.1667 are what the other
             ' branch gives for a measure of 25 (25/4 and 25/6), with angles 0 and PiQuarti(2). The
@@ -103,10 +99,10 @@ Partial Public Class frmMain
                 T2 = PiQuarti(2)
                 P1 = QDaFrame(P1)
             Else
-                A = DimensionePietra(ELP(N).X, ELP(N).Y, 4) / 4
-                T1 = DimensionePietra(ELP(N).X, ELP(N).Y, 6)
-                B = DimensionePietra(ELP(N).X, ELP(N).Y, 5) / 6
-                T2 = DimensionePietra(ELP(N).X, ELP(N).Y, 7)
+                A = DimensionePietra(ELP(N).X, ELP(N).Y, D_LarghezzaEllittica) / 4
+                T1 = DimensionePietra(ELP(N).X, ELP(N).Y, D_AngoloAscissaGriglia)
+                B = DimensionePietra(ELP(N).X, ELP(N).Y, D_AltezzaEllittica) / 6
+                T2 = DimensionePietra(ELP(N).X, ELP(N).Y, D_AngoloOrdinataGriglia)
             End If
             ' Zero or negative half-axes would give a degenerate polygon, so that stone is
             ' skipped.
@@ -143,7 +139,7 @@ Partial Public Class frmMain
             ' "B2".
             s = Format(n1, "")
         Else
-            s = Mid(Coordinate, 1 + Val(-n1 Mod DG), 1) & Format(1 + -n1 \ DG, "")
+            s = Mid(Coordinate, 1 + (-n1 Mod DG), 1) & Format(1 + -n1 \ DG, "")
         End If
         If col1 = 0 Then
             c = Brushes.White
@@ -164,7 +160,7 @@ Partial Public Class frmMain
         If n2 > 0 Then
             s = Format(n2, "")
         Else
-            s = Mid(Coordinate, 1 + Val(-n2 Mod DG), 1) & Format(1 + -n2 \ DG, "")
+            s = Mid(Coordinate, 1 + (-n2 Mod DG), 1) & Format(1 + -n2 \ DG, "")
         End If
         If col2 = 0 Then
             c = Brushes.White
@@ -202,7 +198,7 @@ Partial Public Class frmMain
         Dim SpostamentoRosso As Point
         Dim ToolTip As String
         Dim P, PV As Point
-        Dim RaggioR As Integer = (picStones.Width \ 5 - 1) \ 2
+        Dim RaggioR As Integer = (picStones.Width \ Zoom - 1) \ 2
         Dim DimensioneRiquadroNero As Integer = Math.Min(8, RaggioR \ 2)
 
         picFrame.Cursor = Cursors.UpArrow
@@ -241,39 +237,39 @@ Partial Public Class frmMain
         UltimoZoom = P
         'Disegna prima la pietra ingrandita
         FileAttuale.ROI = New Rectangle(P.X - RaggioR, P.Y - RaggioR, 2 * RaggioR + 1, 2 * RaggioR + 1)
-        MG(0) = FileAttuale.Copy.Resize(5, Inter.Area)
+        MG(0) = FileAttuale.Copy.Resize(Zoom, Inter.Area)
         FileAttuale.ROI = Rectangle.Empty
 
-        CompletaRitaglio(MG(0), 5 * (2 * RaggioR + 1), E)
+        CompletaRitaglio(MG(0), Zoom * (2 * RaggioR + 1), E)
         'Disegna una piccola croce al centro della pietra, come traccia
         If ClickSuFoto = False And P.X >= 0 And P.Y >= 0 And P.X < FileAttuale.Width And P.Y < FileAttuale.Height Then
             ' Luma uses Rec. 601 weights, where index 2 is red in BGR. Below 128 the cross is
             ' white, otherwise black, for contrast.
             IntensitàProblematica = 0.299 * FileAttuale.Data(P.Y, P.X, 2) + 0.587 * FileAttuale.Data(P.Y, P.X, 1) + 0.114 * FileAttuale.Data(P.Y, P.X, 0)
-            If IntensitàProblematica < I_PietraDaEliminare Then
+            If IntensitàProblematica < 128 Then
                 F = New Bgr(Color.White).MCvScalar
             Else
                 F = New Bgr(Color.Black).MCvScalar
             End If
             ' The arms start 5 px (one source pixel) from the centre, so the centre pixel stays
             ' visible.
-            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2, MG(0).Height \ 2 - 5), New Point(MG(0).Width \ 2, MG(0).Height \ 2 - 5 * DimensioneRiquadroNero), F, 1, LineType.EightConnected)
-            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2 + 5, MG(0).Height \ 2), New Point(MG(0).Width \ 2 + 5 * DimensioneRiquadroNero, MG(0).Height \ 2), F, 1, LineType.EightConnected)
-            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2, MG(0).Height \ 2 + 5), New Point(MG(0).Width \ 2, MG(0).Height \ 2 + 5 * DimensioneRiquadroNero), F, 1, LineType.EightConnected)
-            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2 - 5, MG(0).Height \ 2), New Point(MG(0).Width \ 2 - 5 * DimensioneRiquadroNero, MG(0).Height \ 2), F, 1, LineType.EightConnected)
+            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2, MG(0).Height \ 2 - Zoom), New Point(MG(0).Width \ 2, MG(0).Height \ 2 - Zoom * DimensioneRiquadroNero), F, 1, LineType.EightConnected)
+            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2 + Zoom, MG(0).Height \ 2), New Point(MG(0).Width \ 2 + Zoom * DimensioneRiquadroNero, MG(0).Height \ 2), F, 1, LineType.EightConnected)
+            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2, MG(0).Height \ 2 + Zoom), New Point(MG(0).Width \ 2, MG(0).Height \ 2 + Zoom * DimensioneRiquadroNero), F, 1, LineType.EightConnected)
+            CvInvoke.Line(MG(0), New Point(MG(0).Width \ 2 - Zoom, MG(0).Height \ 2), New Point(MG(0).Width \ 2 - Zoom * DimensioneRiquadroNero, MG(0).Height \ 2), F, 1, LineType.EightConnected)
         End If
 
         'Disegna il quadratino rosso al centro del vertice
         If Math.Abs(Pi.X - P.X) <= RaggioR + SpanDimensionePietra And Math.Abs(Pi.Y - P.Y) <= RaggioR + SpanDimensionePietra Then
             ' Offsets are multiplied by 5 to match the magnification.
-            SpostamentoRosso = New Point(MG(0).Width \ 2 + 5 * (Pi.X - P.X), MG(0).Height \ 2 + 5 * (Pi.Y - P.Y))
+            SpostamentoRosso = New Point(MG(0).Width \ 2 + Zoom * (Pi.X - P.X), MG(0).Height \ 2 + Zoom * (Pi.Y - P.Y))
             CvInvoke.Line(MG(0), New Point(SpostamentoRosso.X - DelX, SpostamentoRosso.Y), New Point(SpostamentoRosso.X + DelX, SpostamentoRosso.Y), New Bgr(Color.Red).MCvScalar, 3, LineType.EightConnected)
             CvInvoke.Line(MG(0), New Point(SpostamentoRosso.X, SpostamentoRosso.Y - DelX), New Point(SpostamentoRosso.X, SpostamentoRosso.Y + DelX), New Bgr(Color.Red).MCvScalar, 3, LineType.EightConnected)
-            Angolo = DimensionePietra(PV.X, PV.Y, 6)
+            Angolo = DimensionePietra(PV.X, PV.Y, D_AngoloAscissaGriglia)
             ' The sign of each tick follows which half of the board the vertex lies in.
             SpanDimensionePietra *= Math.Sign(DG1 \ 2 - PV.X)
             CvInvoke.Line(MG(0), SpostamentoRosso, New Point(SpostamentoRosso.X + SpanDimensionePietra * Math.Cos(Angolo), SpostamentoRosso.Y - SpanDimensionePietra * Math.Sin(Angolo)), New Bgr(Color.Red).MCvScalar, 1, LineType.EightConnected)
-            Angolo = DimensionePietra(PV.X, PV.Y, 7)
+            Angolo = DimensionePietra(PV.X, PV.Y, D_AngoloOrdinataGriglia)
             SpanDimensionePietra = 16 * Math.Sign(PV.Y - DG1 \ 2)
             CvInvoke.Line(MG(0), SpostamentoRosso, New Point(SpostamentoRosso.X + SpanDimensionePietra * Math.Cos(Angolo), SpostamentoRosso.Y - SpanDimensionePietra * Math.Sin(Angolo)), New Bgr(Color.Red).MCvScalar, 1, LineType.EightConnected)
             ' The Tag holds the vertex only while it lies inside the magnified square. A vertex
@@ -314,7 +310,7 @@ Partial Public Class frmMain
     ''' Stepping by DG1 visits only indices 0 and DG1.
     ''' </summary>
     Private Function DistanzaGrigliaDaBordo() As Integer
-        Dim Dmin As Integer = I_MascheraTotale
+        Dim Dmin As Integer = Integer.MaxValue
         Dim Pi, Pj As Integer
 
         If DG1 <= 0 Then Return -1
@@ -496,7 +492,7 @@ Partial Public Class frmMain
         ' Rows are inserted and removed while the analysis is paused or over. The last row is the
         ' new-row line, which can take an insertion but not a removal.
         Dim Riga As Integer = If(lstMosse.CurrentCell Is Nothing, -1, lstMosse.CurrentCell.RowIndex)
-        Dim Modifica As Boolean = (Status = 2 Or Status = 4) And Riga >= 0
+        Dim Modifica As Boolean = (Status = S_Pause Or Status = S_End) And Riga >= 0
         cmdAggiungi.Enabled = Modifica
         cmdTogli.Enabled = Modifica And Riga <= lstMosse.Rows.Count - 2
     End Sub
@@ -560,11 +556,11 @@ Partial Public Class frmMain
             VKTerminali.Clear()
         End If
         ' With no game found (White never played) the analysis stays paused and can be resumed.
-        Status = If(Fase > 2, S_End, S_Pause)
+        Status = If(Fase > F_AttesaPrimaBianca, S_End, S_Pause)
         cmdElabora.ImageKey = "cmdPlay.png"
         cmdElabora.Enabled = (Status = S_Pause)
         cmdArresta.Enabled = False
-        cmdCreate.Enabled = (Fase > 2)
+        cmdCreate.Enabled = (Fase > F_AttesaPrimaBianca)
         If Not IsNothing(FileAttuale) Then DisegnaGrigliaCalibrazione(False, False)
         picEquazione.Visible = False
         DisegnaDecorazioniGoban(True, True, FontStyle.Bold, -1, False)

@@ -23,10 +23,6 @@ Partial Public Class frmMain
     Private Const FPSE = 6
     Private Const LatoTachimetroBase = 400
     Private Const MaxOffset = 1
-    ''' <summary>
-    ''' ReadOnly fields can be set only in their declaration or in a constructor. For PiQuarti the
-    ''' array reference is fixed, but its elements can still be changed.
-    ''' </summary>
     Private ReadOnly Passo As Point
     Private ReadOnly PiQuarti() As Double
     Private ReadOnly SogliaHC As PointF
@@ -132,8 +128,7 @@ Partial Public Class frmMain
     Private Const S_Giallo = 0
     Private Const S_Verde = 1
     ''' <summary>
-    ''' S_Start, S_Run and S_End are Public and readable from other classes; S_Pause and S_Kifu are
-    ''' not. S_Start shares the value 0 with S_Giallo, A_File and others, so a state should only be
+    ''' S_Start shares the value 0 with S_Giallo, A_File and others, so a state should only be
     ''' compared with constants from its own group.
     ''' </summary>
     Public Const S_Start = 0
@@ -304,9 +299,6 @@ Partial Public Class frmMain
     Private TimeMachine() As Mat
     Private TimerAvvisi() As Date
     Private TMindex As Integer
-    ''' <summary>
-    ''' Visual Basic Collection indices start at 1, unlike the ArrayList above.
-    ''' </summary>
     Private TrovateB As Collection
     Private TrovateN As Collection
     Private TrovateV As Collection

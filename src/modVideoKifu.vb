@@ -90,7 +90,7 @@ Module modVideoKifu
     ''' Current interface language: en or it. D and DKey fall back to it for any out-of-range
     ''' language argument.
     ''' </summary>
-    Public L As Integer = 0
+    Public L As Integer = en
     Public Offset As New Point(0, 0)
     Public Regole As Regolamento
     Public Ritaglio As New Size(-1, -1)
@@ -127,8 +127,7 @@ Module modVideoKifu
 
     Public Function D(ByVal DKey As String, Optional ByVal Lingua As Integer = -1) As String
         ' While HomePath is not set, every lookup yields an empty string, so texts requested
-        ' before initialisation appear blank. Or does not short-circuit, so both tests always run;
-        ' neither has side effects.
+        ' before initialisation appear blank.
         If String.IsNullOrEmpty(DKey) Or String.IsNullOrEmpty(HomePath) Then Return ""
         ' Any out-of-range language, including the default -1, falls back to the current language
         ' L.
