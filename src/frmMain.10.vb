@@ -19,13 +19,12 @@ Partial Public Class frmMain
         Dim IsScreenshot As Boolean = False
         ' Salva stays False on every early return; it is set only after a normal read.
         Salva = False
-        ' An IP camera whose Tag is not yet True yields no frame. A Tag of Nothing converts to
-        ' False.
+        ' An IP camera whose Tag is not yet True yields no frame.
         If optWebcam.Checked AndAlso SelectedWebcam = D("IP camera", -1) AndAlso Not CBool(txtWebcam.Tag) Then
             Return False
         End If
         Try
-            If Fotogramma >= 0 AndAlso Analisi = 0 Then
+            If Fotogramma >= 0 AndAlso Analisi = A_File Then
                 CaptureZ.SetCaptureProperty(Emgu.CV.CvEnum.CapProp.PosFrames, Fotogramma)
             End If
             ' Either of the two D texts for the screenshot entry counts as a screenshot source.
@@ -108,15 +107,15 @@ Partial Public Class frmMain
                 ' Resetting here makes the next screenshot session record its size afresh.
                 ScreenshotSize = New Size(0, 0)
             End If
-            If Analisi = 1 AndAlso Status = 1 Then
+            If Analisi = A_Stream AndAlso Status = S_Run Then
                 If IsNothing(FileOld) OrElse IsNothing(FileOriginale) OrElse FileOriginale.Equals(FileOld) Then
-                    ' FileOldN stops at H_OrdineVerticiSballato + 1 (13), so it cannot grow
+                    ' FileOldN stops at 13, so it cannot grow
                     ' without bound. The status bar is flagged only after more than 12 unchanged
                     ' frames in a row.
-                    If FileOldN <= H_OrdineVerticiSballato Then
+                    If FileOldN <= 12 Then
                         FileOldN += 1
                     End If
-                    If FileOldN > H_OrdineVerticiSballato AndAlso lblStatus.BackColor <> Color.Red Then
+                    If FileOldN > 12 AndAlso lblStatus.BackColor <> Color.Red Then
                         BarraDiStato("", False, True)
                     End If
                 Else
@@ -134,7 +133,7 @@ Partial Public Class frmMain
             If Ritaglio = New Size(-1, -1) Then
                 CalcolaRitaglio()
             End If
-            If Ritaglio <> New Size(-1, -1) AndAlso Analisi = 1 AndAlso FileAttuale.Size <> Ritaglio Then
+            If Ritaglio <> New Size(-1, -1) AndAlso Analisi = A_Stream AndAlso FileAttuale.Size <> Ritaglio Then
                 FileAttuale.ROI = New Rectangle(Offset.X, Offset.Y, Ritaglio.Width, Ritaglio.Height)
                 FileAttuale = FileAttuale.Copy()
             End If
@@ -156,7 +155,7 @@ Partial Public Class frmMain
                 FileAttuale = FileOriginale.ToImage(Of Emgu.CV.Structure.Bgr, Byte)(False)
             End If
             DimensioneFrameElaborato = FileAttuale.Size
-            If Status = 0 AndAlso optWebcam.Checked Then
+            If Status = S_Start AndAlso optWebcam.Checked Then
                 TimeMachine(TMindex) = FileOriginale.Clone()
                 ' TimeMachine is a ring buffer; the index wraps to 0 after the last slot.
                 TMindex = (TMindex + 1) Mod (UBound(TimeMachine, 1) + 1)
@@ -166,7 +165,7 @@ Partial Public Class frmMain
                 Salva = True
                 FrameEsaminati += 1
             End If
-            If Analisi = 0 Then
+            If Analisi = A_File Then
                 ' TrackBar.Value throws outside Minimum..Maximum, so the index is clamped first.
                 trbMosse.Value = Math.Max(trbMosse.Minimum, Math.Min(trbMosse.Maximum, IndiceFotogramma()))
             End If
@@ -174,7 +173,7 @@ Partial Public Class frmMain
             SorgenteVideo(optFile.Checked Or optWebcam.Checked)
             ' After an error the source is reopened and there is a short pause before returning
             ' False.
-            Threading.Thread.Sleep(H_PochiCentriTrovati)
+            Threading.Thread.Sleep(Pausa)
             Return False
         End Try
         CV_Autogamma(FileAttuale)
@@ -190,7 +189,7 @@ Partial Public Class frmMain
         FrameBN = CV_DifferenceOfGaussians(FileAttuale)
         If DG < 0 Then
             FrameRettRosso = FileAttuale.Clone()
-        ElseIf Fase >= 2 And Status = 1 Then
+        ElseIf Fase >= F_AttesaPrimaBianca And Status = S_Run Then
             ' EvitareAMR skips tracking for exactly one frame and clears itself.
             If EvitareAMR Then
                 EvitareAMR = False
@@ -213,7 +212,7 @@ Partial Public Class frmMain
                     End If
                 End If
             Else
-                If Not chkDisableTracking.Checked AndAlso AMR() = 0 Then
+                If Not chkDisableTracking.Checked AndAlso AMR() = AMR_OK Then
                     InizializzaBirapporti()
                 End If
                 ' Capping at 2 keeps a background result from being adopted on the frame after
@@ -226,7 +225,7 @@ Partial Public Class frmMain
         If Not IsNothing(CannyQ) Then
             CannyQ = Nothing
         End If
-        If Fase >= 3 Then
+        If Fase >= F_RicercaPietre Then
             ' Dubbi of -1 means no check was made before Fase 3. The move index is floored at 0.
             Dubbi = CheckVuotoGlobale(Math.Max(Numero - 1, 0))
         Else
@@ -234,28 +233,27 @@ Partial Public Class frmMain
         End If
         ' The worker starts only when idle and gets its own clones, so the next LoadFrame can
         ' replace FrameBN and FileAttuale while it runs.
-        If Not chkDisableTracking.Checked AndAlso Not bgwGrigliaAsincrona.IsBusy AndAlso Fase >= 2 AndAlso Status = 1 Then
+        If Not chkDisableTracking.Checked AndAlso Not bgwGrigliaAsincrona.IsBusy AndAlso Fase >= F_AttesaPrimaBianca AndAlso Status = S_Run Then
             FrameBNAsync = FrameBN.Clone()
             FileAttualeAsync = FileAttuale.Clone()
             bgwGrigliaAsincrona.RunWorkerAsync(lstMosse.Rows.Count - 1)
         End If
-        If Analisi = 0 Then
+        If Analisi = A_File Then
             Text = FormattaTempo(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.PosMsec) / 1000, False, False)
         Else
             Text = FormattaTempo(Now.Subtract(InizioAnalisi).TotalSeconds, False, False)
         End If
         Text = Text & " " & D("[Frame: ", -1)
-        If Analisi = 0 Then
+        If Analisi = A_File Then
             ' File playback shows the frame index one lower than live capture does.
             Text = Text & Format(IndiceFotogramma() - 1, "#,###,###,##0")
         Else
             Text = Text & Format(IndiceFotogramma(), "#,###,###,##0")
         End If
         Text = Text & FrameTotali & "] " & NomeSorgenteVideo & " - VideoKifu by Sample Author & Other Author"
-        If chkMostraFotogramma.Checked Or Status = 0 Or Status = 2 Then
-            ' And binds tighter than Or, so this reads (Fase = 0 And Griglia.OK = 0) Or Fotogramma
-            ' >= 0. A seek request always redraws the frame.
-            If Fase = 0 And Griglia.OK = 0 Or Fotogramma >= 0 Then
+        If chkMostraFotogramma.Checked Or Status = S_Start Or Status = S_Pause Then
+            ' A seek request always redraws the frame.
+            If Fase = F_RiconoscimentoGriglia And Griglia.OK = 0 Or Fotogramma >= 0 Then
                 If DG > 0 And chkRettifica.Checked Then
                     picFrame.Image = FileAttualeQ.ToBitmap()
                 Else
@@ -281,7 +279,7 @@ Partial Public Class frmMain
             End If
         End If
         picFrame.Refresh()
-        If Status = 0 Then
+        If Status = S_Start Then
             If Not String.IsNullOrEmpty(txtDestinazione.Text) AndAlso IO.Directory.Exists(txtDestinazione.Text) Then
                 txtDestinazione.BackColor = SystemColors.Control
                 txtDestinazione.ForeColor = SystemColors.WindowText
@@ -292,7 +290,7 @@ Partial Public Class frmMain
         End If
         ' DoEvents lets pending UI events run before the grid icon is updated.
         Application.DoEvents()
-        If Status = 0 Then
+        If Status = S_Start Then
             i = DistanzaGrigliaDaBordo()
             ' A negative distance means there is no grid to measure, so the icon is greyed out.
             If i < 0 Then

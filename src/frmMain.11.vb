@@ -29,8 +29,8 @@ Partial Public Class frmMain
         WCD.Offset = New Point(0, 0)
         WCD.WindowName = ""
         ' The rule list must be filled before index 2 can be selected.
-        If cboRegoleV.Items.Count = 0 Then InizializzaRegoleV(0)
-        cboRegoleV.SelectedIndex = 2
+        If cboRegoleV.Items.Count = 0 Then InizializzaRegoleV(en)
+        cboRegoleV.SelectedIndex = R_Giapponese
         ' With no file, defaults are applied and saved so that the next start finds a file.
         If Not File.Exists(HomePath & "VideoKifu.ini") Then
             If System.Globalization.CultureInfo.CurrentCulture.TwoLetterISOLanguageName = "it" Then
@@ -74,7 +74,7 @@ Partial Public Class frmMain
             If Not s.StartsWith("[VideoKifu v") Or Not s.EndsWith(" by Luca Bianchi & Paolo Rossi]") Then LoadGood = False
             ' The header prefix "[VideoKifu v" is 12 characters long, so taking text from position
             ' 13 starts right at the version.
-            VerS = Mid(s, H_GobanFuoriDalFrame)
+            VerS = Mid(s, 13)
             ' The version must be more than four characters long and be followed by a space;
             ' otherwise the file is treated as damaged.
             If InStr(VerS, " ") > 5 Then
@@ -108,10 +108,10 @@ Partial Public Class frmMain
             If VersioneStringToInteger(VerS) > 1005004 Then
                 ' The upper bound is Integer.MaxValue, so only negative values below the lower
                 ' bound are rejected.
-                WCD.Clipping.Height = VRead(.ReadLine, "LastLiveFormHeight=", -1, LoadGood, -1, I_MascheraTotale)
-                WCD.Offset.X = VRead(.ReadLine, "LastLiveFormLeft=", 0, LoadGood, 0, I_MascheraTotale)
-                WCD.Offset.Y = VRead(.ReadLine, "LastLiveFormTop=", 0, LoadGood, 0, I_MascheraTotale)
-                WCD.Clipping.Width = VRead(.ReadLine, "LastLiveFormWidth=", -1, LoadGood, -1, I_MascheraTotale)
+                WCD.Clipping.Height = VRead(.ReadLine, "LastLiveFormHeight=", -1, LoadGood, -1, Integer.MaxValue)
+                WCD.Offset.X = VRead(.ReadLine, "LastLiveFormLeft=", 0, LoadGood, 0, Integer.MaxValue)
+                WCD.Offset.Y = VRead(.ReadLine, "LastLiveFormTop=", 0, LoadGood, 0, Integer.MaxValue)
+                WCD.Clipping.Width = VRead(.ReadLine, "LastLiveFormWidth=", -1, LoadGood, -1, Integer.MaxValue)
             End If
             ' Files from these versions keep LastIPCamera at this position instead.
             If VersioneStringToInteger(VerS) > 1000000 And VersioneStringToInteger(VerS) < 1005005 Then
@@ -130,7 +130,7 @@ Partial Public Class frmMain
                     RegolePersonalizzate.IllecitoSconfitta = (Mid(s, 6, 1) = "1")
                     RegolePersonalizzate.Nome = Mid(s, 7)
                 End If
-                cboRegoleV.SelectedIndex = VRead(.ReadLine, "LastRules=", 2, LoadGood, 0, 5)
+                cboRegoleV.SelectedIndex = VRead(.ReadLine, "LastRules=", R_Giapponese, LoadGood, R_AGA, R_Personalizzato)
             End If
             chkMassimizza.Checked = VRead(.ReadLine, "Maximise=", False, LoadGood, Integer.MinValue, Integer.MinValue)
             chkBeep.Checked = VRead(.ReadLine, "PlayBeep=", False, LoadGood, Integer.MinValue, Integer.MinValue)
@@ -208,7 +208,6 @@ Partial Public Class frmMain
             End If
             DisegnaIconaBroadcast()
             .Close()
-            ' Errors raised after this point are reported normally again.
             On Error GoTo 0
             CheckDimensioneKifu()
             If Not LoadGood Then Beep()

@@ -19,7 +19,7 @@ Partial Public Class frmMain
         Dim X As Integer
         Dim Y As Integer
         Dim DefinitivoVirtuale As Boolean
-        Dim AMR As Point3D
+        Dim Catturata As Point3D
         Dim APosition As Point
         Dim VKFileWriter As TextWriter
         Dim s As String
@@ -135,7 +135,7 @@ Partial Public Class frmMain
             s = VKFileReader.ReadLine()
         End If
 
-        'Spacing HT/AMR
+        'Spacing HT/Catturata
         Select Case s
             Case D("Spacing ..: ", -1) & D("Computed", -1)
                 SpaziaturaHT = True
@@ -175,7 +175,7 @@ Partial Public Class frmMain
 
         ' The value must be "RRR-GGG-BBB", with dashes at value positions 4 and 8 and the three
         ' components at positions 1, 5 and 9.
-        If Not s.StartsWith(D("Colour ...: ", -1)) Or Not Len(s) = PosizioneMetà + H_GrigliaNonConvessa Or Not Mid(s, PosizioneMetà + 4, 1) = "-" Or Not Mid(s, PosizioneMetà + 8, 1) = "-" Then
+        If Not s.StartsWith(D("Colour ...: ", -1)) Or Not Len(s) = PosizioneMetà + 11 Or Not Mid(s, PosizioneMetà + 4, 1) = "-" Or Not Mid(s, PosizioneMetà + 8, 1) = "-" Then
             Error 666 'VK-ERR-12
         End If
 
@@ -332,7 +332,7 @@ Partial Public Class frmMain
         Else
             ' The custom index is selected before the rule fields are filled, and is then replaced
             ' by the matching preset below.
-            cboRegoleV.SelectedIndex = 5
+            cboRegoleV.SelectedIndex = R_Personalizzato
             Regole.Nome = Mid(s, PosizioneMetà + 1)
         End If
 
@@ -378,19 +378,19 @@ Partial Public Class frmMain
 
         Select Case Regole.Nome
             Case D("AGA", -1)
-                cboRegoleV.SelectedIndex = 0
+                cboRegoleV.SelectedIndex = R_AGA
             Case D("Chinese", -1)
-                cboRegoleV.SelectedIndex = 1
+                cboRegoleV.SelectedIndex = R_Cinese
             Case D("Japanese", -1)
-                cboRegoleV.SelectedIndex = 2
+                cboRegoleV.SelectedIndex = R_Giapponese
             Case D("GOE", -1)
-                cboRegoleV.SelectedIndex = 3
+                cboRegoleV.SelectedIndex = R_GOE
             Case D("NZ", -1)
-                cboRegoleV.SelectedIndex = 4
+                cboRegoleV.SelectedIndex = R_NZ
             Case Else
                 ' Rules with an unknown name are kept as the custom set.
                 RegolePersonalizzate = Regole
-                cboRegoleV.SelectedIndex = 5
+                cboRegoleV.SelectedIndex = R_Personalizzato
         End Select
 
         'Tempo base
@@ -509,7 +509,7 @@ Partial Public Class frmMain
 
             If Not s.StartsWith(D("Move .....: ", -1)) Then
                 Error 666 'VK-ERR-37
-            ElseIf Len(s) < PosizioneMetà + H_OrdineVerticiSballato Or s.EndsWith(")") = False Then
+            ElseIf Len(s) < PosizioneMetà + 12 Or s.EndsWith(")") = False Then
                 Error 666 'VK-ERR-7a
             End If
 
@@ -531,10 +531,10 @@ Partial Public Class frmMain
                 For Y = 0 To 1
                     For X = 0 To 1
                         ' Each of the four corners, in order (0,0), (1,0), (0,1), (1,1), takes a
-                        ' field of H_AreaTroppoGrande characters: X in four characters at offset
+                        ' field of 10 characters: X in four characters at offset
                         ' 1, Y in four at offset 6.
-                        Partita.Vertici(X, Y, counter).X = Val(Mid(s, Indice * H_AreaTroppoGrande + 1, 4))
-                        Partita.Vertici(X, Y, counter).Y = Val(Mid(s, Indice * H_AreaTroppoGrande + 6, 4))
+                        Partita.Vertici(X, Y, counter).X = Val(Mid(s, Indice * 10 + 1, 4))
+                        Partita.Vertici(X, Y, counter).Y = Val(Mid(s, Indice * 10 + 6, 4))
                         Indice += 1
                     Next X
                 Next Y
@@ -670,16 +670,16 @@ Partial Public Class frmMain
                     Error 666 'VK-ERR-48a
                 Else
                     For counter = 0 To Len(s) \ 6 - 1
-                        AMR.P.X = Val(Mid(s, 1 + counter * 6, 2))
+                        Catturata.P.X = Val(Mid(s, 1 + counter * 6, 2))
                         If Not Mid(s, 3 + counter * 6, 1) = ";" Then
                             Error 666 'VK-ERR-48b
                         End If
-                        AMR.P.Y = Val(Mid(s, 4 + counter * 6, 2))
+                        Catturata.P.Y = Val(Mid(s, 4 + counter * 6, 2))
                         If Not Mid(s, 6 + counter * 6, 1) = "|" Then
                             Error 666 'VK-ERR-48c
                         End If
-                        AMR.N = 0
-                        Catturate.Add(AMR)
+                        Catturata.N = 0
+                        Catturate.Add(Catturata)
                     Next counter
                 End If
             End If
@@ -739,8 +739,8 @@ Partial Public Class frmMain
             For Y = 0 To 1
                 For X = 0 To 1
                     ' The final vertices go into slot NumMosse, one past the last move.
-                    Partita.Vertici(X, Y, NumMosse).X = Val(Mid(s, Indice * H_AreaTroppoGrande + 1, 4))
-                    Partita.Vertici(X, Y, NumMosse).Y = Val(Mid(s, Indice * H_AreaTroppoGrande + 6, 4))
+                    Partita.Vertici(X, Y, NumMosse).X = Val(Mid(s, Indice * 10 + 1, 4))
+                    Partita.Vertici(X, Y, NumMosse).Y = Val(Mid(s, Indice * 10 + 6, 4))
                     Indice += 1
                 Next X
             Next Y
@@ -790,12 +790,12 @@ Partial Public Class frmMain
         ' If the last recorded move comes before the last analysed frame, analysis can resume. The
         ' tooltip shows OldFrame + 1.
         If Partita.Fotogramma(Numero) < OldFrame Then
-            Status = 2
+            Status = S_Pause
             BarraDiStato(D("Looking for player's moves.", -1), False, False)
             tipInfo.SetToolTip(cmd0, D("Latest analysed frame (###)", -1).Replace("###", Format(OldFrame + 1)))
             cmdElabora.Enabled = True
         Else
-            Status = 4
+            Status = S_End
             BarraDiStato(D("Processing completed.", -1), False, False)
         End If
 
@@ -837,17 +837,17 @@ Fine:
         lstMosse.Enabled = True
         cmdRegole.Enabled = True
         ' Create is enabled only once the saved phase is past 2.
-        cmdCreate.Enabled = UltimaFase > 2
+        cmdCreate.Enabled = UltimaFase > F_AttesaPrimaBianca
         ' Phase 3 is used when the move list contains a white move.
         If IndicePrimaBianca() >= 0 Then
-            Fase = 3
+            Fase = F_RicercaPietre
         Else
-            Fase = 2
+            Fase = F_AttesaPrimaBianca
         End If
         ' This runs after an error as well, so it selects the last row of whatever list
         ' ResetGlobale leaves.
         lstMosse.CurrentCell = lstMosse(1, lstMosse.Rows.Count - 1)
-        Analisi = 0
+        Analisi = A_File
         Evidenzia = True
 
         Cursor = Cursors.Default

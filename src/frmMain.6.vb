@@ -8,11 +8,6 @@ Partial Public Class frmMain
     ' Logica di analisi delle immagini per il riconoscimento della griglia del goban
 
     Private Const RadToDeg As Double = 180 / Math.PI
-    ''' <summary>
-    ''' The H_ constants also serve as plain numbers: row indices 10 to 17, the count threshold 10,
-    ''' the 12-second notice interval and the 15 ms sleep. Changing one value changes all these
-    ''' uses.
-    ''' </summary>
     Private Const H_AreaTroppoGrande As Integer = 10
     Private Const H_GrigliaNonConvessa As Integer = 11
     Private Const H_OrdineVerticiSballato As Integer = 12
@@ -108,7 +103,7 @@ Partial Public Class frmMain
         Dim RettaCentro As PointF
 
         If FrazioneGobanCoperto(Num) > 0.5 Then
-            Return 1
+            Return H_TroppePietre
         End If
 
         ' The extended grid is cleared first. Every early return therefore leaves it zeroed with
@@ -130,7 +125,7 @@ Partial Public Class frmMain
 
         RetteMax = UBound(RawLines.ToArray())
         ' With no line there is no vanishing point either (see below).
-        If RetteMax < 0 Then Return 2
+        If RetteMax < 0 Then Return H_NoPuntiAllInfinito
 
         ' Estremi degli angoli delle rette trovate
         For I = 0 To Math.Min(127, RetteMax)
@@ -252,7 +247,7 @@ Partial Public Class frmMain
         If Aux > 1 Then
             Direzione = New PointF(CSng(Direzione.X / Aux), CSng(Direzione.Y / Aux))
         Else
-            Return 2
+            Return H_NoPuntiAllInfinito
         End If
 
         ' Retta per il centro dell'immagine parallela alla congiungente dei punti di fuga
@@ -287,7 +282,7 @@ Partial Public Class frmMain
 
         ' The median spacing needs at least two gaps.
         If n(0) < 3 Or n(1) < 3 Then
-            Return 3
+            Return H_PocheRetteSelezionate
         End If
 
         ' Ordinamento delle rette di ciascuna famiglia
@@ -330,11 +325,11 @@ Partial Public Class frmMain
         For K = 0 To 1
             PuntoA = DuRetteCV(RettaCentro, Verticali(18 - K).RH)
             If Single.IsNaN(PuntoA.X) Or Single.IsNaN(PuntoA.Y) Then
-                Return 4
+                Return H_NessunPuntoSuLineaTerra
             End If
             PuntoB = DuRetteCV(RettaCentro, Verticali(17 + K).RH)
             If Single.IsNaN(PuntoB.X) Or Single.IsNaN(PuntoB.Y) Then
-                Return 4
+                Return H_NessunPuntoSuLineaTerra
             End If
             H = Math.Sign((PuntoB.X - PuntoA.X) * Direzione.X + (PuntoB.Y - PuntoA.Y) * Direzione.Y)
             For I = 1 To 17
@@ -387,7 +382,7 @@ Partial Public Class frmMain
         Next
 
         If DimG < 0 Then
-            Return 5
+            Return H_NessunaGrigliaRegolamentare
         End If
 
         ' ***********************************************************
@@ -413,7 +408,7 @@ Partial Public Class frmMain
 
         ' Fewer than three points in Pdiag leave the index at -1.
         If AngoloMin.Indice < 0 Then
-            Return 6
+            Return H_NessunaDiagonale
         End If
 
         IndiciDiagonale.X = AngoloMin.Indice - 1
@@ -525,7 +520,7 @@ Partial Public Class frmMain
         ' ***********************************************************
 
         If GobanEstIndIO.X < 0 Or GobanEstIndIO.Y < 0 Or GobanEstIndIO.X + DG1 > UBound(GobanEstesoIO, 1) Or GobanEstIndIO.Y + DG1 > UBound(GobanEstesoIO, 1) Then
-            Return 7
+            Return H_FuoriDalGobanEsteso
         End If
 
         Vertici(0) = DuRetteCV(GobanEstesoIO(GobanEstIndIO.X, 0).RH, GobanEstesoIO(GobanEstIndIO.Y, 1).RH)
@@ -534,7 +529,7 @@ Partial Public Class frmMain
         Vertici(3) = DuRetteCV(GobanEstesoIO(GobanEstIndIO.X, 0).RH, GobanEstesoIO(GobanEstIndIO.Y + DG1, 1).RH)
         For I = 0 To 3
             If Not PuntoInterno(Point.Round(Vertici(I))) Then
-                Return 8
+                Return H_VerticiFuoriDalFrame
             End If
         Next
 
@@ -545,7 +540,7 @@ Partial Public Class frmMain
         Aux = Math.Abs(Diagonali(0).X * Diagonali(1).Y - Diagonali(0).Y * Diagonali(1).X) / (2 * BN.Width * BN.Height)
 
         If Aux < 0.08 Then
-            Return 9
+            Return H_AreaTroppoPiccola
         ElseIf Aux > 0.92 Then
             Return H_AreaTroppoGrande
         ElseIf Semipiano(Vertici(0), Vertici(2), Vertici(1)) * Semipiano(Vertici(0), Vertici(2), Vertici(3)) >= 0 Or
@@ -554,7 +549,7 @@ Partial Public Class frmMain
         ElseIf Vertici(0).X >= Vertici(1).X Or Vertici(1).Y >= Vertici(2).Y Or Vertici(2).X <= Vertici(3).X Or Vertici(3).Y <= Vertici(0).Y Then
             Return H_OrdineVerticiSballato
         ElseIf CalcolaGobanDaEsteso(GobanIO, GobanEstesoIO, GobanEstIndIO, CalcolareSpaziature, False, False) Then
-            Return 0
+            Return H_OK
         Else
             Return H_GobanFuoriDalFrame
         End If
@@ -660,11 +655,11 @@ Partial Public Class frmMain
         Dim i As Integer
         Dim VPo As Integer
         Dim B As Integer
-        Dim AvventoPar As Boolean
+        Dim VPoOrizzontale As Boolean
         '----------------------------------------------
 
         VPo = 1 - VPr
-        AvventoPar = VPo = Orizzontale
+        VPoOrizzontale = VPo = Orizzontale
 
         ' Azzeramento del goban esteso
 
@@ -691,7 +686,7 @@ Partial Public Class frmMain
         ' B is 35, but Orizzontali ends at 34, so slot 35 of the horizontal column is never
         ' written here.
         For i = 0 To B
-            If AvventoPar Then
+            If VPoOrizzontale Then
                 GobanEstesoIO(i, 0) = Verticali(i)
                 If i < B Then
                     GobanEstesoIO(i, 1) = Orizzontali(i)
@@ -707,7 +702,7 @@ Partial Public Class frmMain
 
         ' Ricopia gli indici Minimi negli indici di GobanEsteso
 
-        If AvventoPar Then
+        If VPoOrizzontale Then
             GobanEstIndIO = New Point(NormaMin(VPr).Indice, NormaMin(VPo).Indice)
         Else
             GobanEstIndIO = New Point(NormaMin(VPo).Indice, NormaMin(VPr).Indice)

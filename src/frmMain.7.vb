@@ -99,9 +99,9 @@ Partial Public Class frmMain
                               Offset As Integer, Ruotare As Boolean) As Double
 
         Dim Piano As Point = GobanEstIndIO
-        Dim i, j, k, Ir, Cr, Bianchi As Integer
+        Dim i, Totali, k, Ir, Cr, Bianchi As Integer
         Dim Rapporto As Double
-        Dim Intersezioni() As Double = New Double(1) {}
+        Dim FrazioniBianche() As Double = New Double(1) {}
         Dim PuntoScacchiera As Point
         Dim Bordo(1, 1) As Point
         Dim PB As PointF
@@ -123,7 +123,7 @@ Partial Public Class frmMain
 
             For i = 0 To 1
                 Bianchi = 0
-                j = 0
+                Totali = 0
                 For k = 0 To 1
                     'Calcola i due punti di corrispondenza
 
@@ -196,7 +196,7 @@ Partial Public Class frmMain
                         Dim minI = Math.Max(Math.Min(Cr, Ir), 0)
                         Dim maxI = Math.Min(Math.Max(Cr, Ir), BN.Width - 1)
                         For Colonna = minI To maxI
-                            j += 1
+                            Totali += 1
                             If BN.Data(Riga, Colonna, 0) > 0 Then Bianchi += 1
                         Next
                     Next
@@ -213,22 +213,22 @@ Partial Public Class frmMain
                         Dim minI = Math.Max(Math.Min(Cr, Ir), 0)
                         Dim maxI = Math.Min(Math.Max(Cr, Ir), BN.Height - 1)
                         For Riga = minI To maxI
-                            j += 1
+                            Totali += 1
                             If BN.Data(Riga, Colonna, 0) > 0 Then Bianchi += 1
                         Next
                     Next
                 End If
-                If j = 0 Then
-                    Intersezioni(i) = Double.PositiveInfinity
+                If Totali = 0 Then
+                    FrazioniBianche(i) = Double.PositiveInfinity
                 Else
-                    Intersezioni(i) = Bianchi / j
+                    FrazioniBianche(i) = Bianchi / Totali
                 End If
             Next
 
             ' The score is the fraction of white pixels in the worse of the two strips. It is
             ' PositiveInfinity when the line window leaves the array, a point leaves the image,
             ' the strip is degenerate or it holds no pixels.
-            Return Math.Max(Intersezioni(0), Intersezioni(1))
+            Return Math.Max(FrazioniBianche(0), FrazioniBianche(1))
         End If
 
     End Function
@@ -298,12 +298,11 @@ Partial Public Class frmMain
         ' intersecano
 
         Dim Pn As Integer
-        Dim EX, EY, EP As Double
+        Dim EX, EY As Double
         Dim ENMin As Double
         Dim H As RettaHS
 
-        EP = Double.PositiveInfinity
-        ENMin = EP
+        ENMin = Double.PositiveInfinity
 
         For Pn = 0 To NMax
             EX = Math.Abs(Retta.X - SemiRawLines(Pn).X) / Tolleranza.X
@@ -394,25 +393,25 @@ Partial Public Class frmMain
             Case 0
                 If cboHandicap.SelectedIndex <> -1 Then
                     cboHandicap.SelectedIndex = -1
-                    Aggiorna = Aggiorna Or 2
+                    Aggiorna = Aggiorna Or I_HandicapMalDichiarato
                 End If
             Case Else
                 If cboHandicap.SelectedIndex + 1 <> Hin.Pietre Then
                     HandicapShow(Hin.Pietre)
-                    Aggiorna = Aggiorna Or 2
+                    Aggiorna = Aggiorna Or I_HandicapMalDichiarato
                 End If
                 If Regole.HandicapInHoshi And Not Hin.InHoshi Then
-                    Aggiorna = Aggiorna Or 1
+                    Aggiorna = Aggiorna Or I_HandicapNonInHoshi
                     Regole.HandicapInHoshi = False
                     Regole.Nome = D("Customised", -1)
                     RegolePersonalizzate = Regole
                     ' Setting SelectedIndex to the value it already has raises no
                     ' SelectedIndexChanged, so the handler is called directly to apply the custom
                     ' rules.
-                    If cboRegoleV.SelectedIndex = 5 Then
+                    If cboRegoleV.SelectedIndex = R_Personalizzato Then
                         Me.cboRegoleV_SelectedIndexChanged(Me, EventArgs.Empty)
                     Else
-                        cboRegoleV.SelectedIndex = 5
+                        cboRegoleV.SelectedIndex = R_Personalizzato
                     End If
                 End If
         End Select
@@ -442,7 +441,7 @@ Partial Public Class frmMain
         If np < DG * DG Then
             If cboHandicap.SelectedIndex <> np - 1 Then
                 For j = 0 To IndicePrimaBianca() - 1
-                    Partita.Avvisi(j) = Partita.Avvisi(j) Or 2
+                    Partita.Avvisi(j) = Partita.Avvisi(j) Or I_HandicapMalDichiarato
                 Next
                 RicoloraLista(False)
             End If

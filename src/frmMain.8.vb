@@ -17,16 +17,16 @@ Partial Public Class frmMain
 
         Dim Slope As New List(Of Double)
         Dim kslope As Double
-        Dim Slope7 As Double = 0
+        Dim SlopeMediana As Double = 0
         Dim SG_Old As New SizeF(0, 0)
-        Dim CerchioDaEliminare As New ArrayList
+        Dim CentriConfermati As New ArrayList
 
         Dim Punti()() As CircleF
-        Dim Punti0() As PointF
+        Dim Involucro() As PointF
         Dim Punti1(3) As PointF
         Dim Punti4(3) As PointF
         Dim cc As Integer
-        Dim k2 As Double = 1
+        Dim PesoTotale As Double = 1
         Dim Max As Integer
         Dim PuntoCentrale As Size
         Dim KK As Integer
@@ -43,7 +43,7 @@ Partial Public Class frmMain
 
             ' The radius range is 11 to 13 pixels, about half of DQ (25), so only stone-sized
             ' circles are kept; circle centres must be at least 18 pixels apart.
-            Punti = CalcolaCannyQ(GobanUff, SGUff, FileAttualeAsync, FileClone, False, Max, Nothing, MI).HoughCircles(New Gray(Max), New Gray(8), 1, 18, H_GrigliaNonConvessa, H_GobanFuoriDalFrame)
+            Punti = CalcolaCannyQ(GobanUff, SGUff, FileAttualeAsync, FileClone, False, Max, Nothing, MI).HoughCircles(New Gray(Max), New Gray(8), 1, 18, 11, 13)
 
             If IsNothing(Punti) OrElse Punti(0).Count < Pietre \ 3 Then
                 Return H_PochiCerchiTrovati
@@ -64,7 +64,7 @@ Partial Public Class frmMain
                     ' A zero-size rectangle of thickness 5 marks a small blob, so a centre that
                     ' moves a couple of pixels is still matched in the next frame.
                     CvInvoke.Rectangle(QCannyNew, New Rectangle(Point.Round(Punti(0)(cc).Center), New Size(0, 0)), New MCvScalar(255), 5)
-                    CerchioDaEliminare.Add(Punti(0)(cc).Center)
+                    CentriConfermati.Add(Punti(0)(cc).Center)
 
                     Continue For
                 End If
@@ -79,18 +79,18 @@ Partial Public Class frmMain
         QOld = QCannyNew.Copy
 
 
-        If CerchioDaEliminare.Count < Pietre \ 6 Then
+        If CentriConfermati.Count < Pietre \ 6 Then
             Return H_PochiCentriTrovati
         End If
 
-        For p = 0 To CerchioDaEliminare.Count - 2
-            For Q = p + 1 To CerchioDaEliminare.Count - 1
-                If Modulo(CType(CerchioDaEliminare(p), PointF), CType(CerchioDaEliminare(Q), PointF)) < DQ * 1.25 Then
+        For p = 0 To CentriConfermati.Count - 2
+            For Q = p + 1 To CentriConfermati.Count - 1
+                If Modulo(CType(CentriConfermati(p), PointF), CType(CentriConfermati(Q), PointF)) < DQ * 1.25 Then
 
                     Dim p1, p2 As Double
 
-                    p1 = CType(CerchioDaEliminare(p), PointF).X - CType(CerchioDaEliminare(Q), PointF).X
-                    p2 = CType(CerchioDaEliminare(p), PointF).Y - CType(CerchioDaEliminare(Q), PointF).Y
+                    p1 = CType(CentriConfermati(p), PointF).X - CType(CentriConfermati(Q), PointF).X
+                    p2 = CType(CentriConfermati(p), PointF).Y - CType(CentriConfermati(Q), PointF).Y
 
                     ' Mostly vertical pairs use the perpendicular form, so every neighbour
                     ' direction folds into plus or minus 45 degrees around the grid axes.
@@ -106,42 +106,42 @@ Partial Public Class frmMain
             Next
         Next
 
-        ' A median needs more than DG samples. With fewer, Slope7 stays 0 and no rotation is
+        ' A median needs more than DG samples. With fewer, SlopeMediana stays 0 and no rotation is
         ' applied.
         If Slope.Count > DG Then
             Slope.Sort()
             If Slope.Count \ 2 = Slope.Count / 2.0 Then
-                Slope7 = (Slope(Slope.Count \ 2) + Slope(Slope.Count \ 2 - 1)) / 2.0
+                SlopeMediana = (Slope(Slope.Count \ 2) + Slope(Slope.Count \ 2 - 1)) / 2.0
             Else
-                Slope7 = Slope(Slope.Count \ 2)
+                SlopeMediana = Slope(Slope.Count \ 2)
             End If
         End If
 
-        kslope = Slope7 * 180 / PI
+        kslope = SlopeMediana * 180 / PI
 
-        If Slope7 <> 0 Then
+        If SlopeMediana <> 0 Then
 
-            Slope7 = -Slope7
+            SlopeMediana = -SlopeMediana
 
-            For cc = 0 To CerchioDaEliminare.Count - 1
-                CerchioDaEliminare(cc) = New PointF(CType(CerchioDaEliminare(cc), PointF).X * Math.Cos(Slope7) - CType(CerchioDaEliminare(cc), PointF).Y * Math.Sin(Slope7), CType(CerchioDaEliminare(cc), PointF).X * Math.Sin(Slope7) + CType(CerchioDaEliminare(cc), PointF).Y * Math.Cos(Slope7))
+            For cc = 0 To CentriConfermati.Count - 1
+                CentriConfermati(cc) = New PointF(CType(CentriConfermati(cc), PointF).X * Math.Cos(SlopeMediana) - CType(CentriConfermati(cc), PointF).Y * Math.Sin(SlopeMediana), CType(CentriConfermati(cc), PointF).X * Math.Sin(SlopeMediana) + CType(CentriConfermati(cc), PointF).Y * Math.Cos(SlopeMediana))
             Next
 
         End If
 
-        If CerchioDaEliminare.Count > 0 Then
-            For cc = 0 To CerchioDaEliminare.Count - 1
+        If CentriConfermati.Count > 0 Then
+            For cc = 0 To CentriConfermati.Count - 1
                 ' This adds up each centre's offset from the nearest multiple of DQ. For example,
                 ' X = 103 adds 3 and X = 96 adds -4.
-                SG_Old.Width += CType(CerchioDaEliminare(cc), PointF).X - DQ * CInt(CType(CerchioDaEliminare(cc), PointF).X / DQ)
-                SG_Old.Height += CType(CerchioDaEliminare(cc), PointF).Y - DQ * CInt(CType(CerchioDaEliminare(cc), PointF).Y / DQ)
+                SG_Old.Width += CType(CentriConfermati(cc), PointF).X - DQ * CInt(CType(CentriConfermati(cc), PointF).X / DQ)
+                SG_Old.Height += CType(CentriConfermati(cc), PointF).Y - DQ * CInt(CType(CentriConfermati(cc), PointF).Y / DQ)
             Next
 
-            SG_Old.Width = SG_Old.Width / CerchioDaEliminare.Count
-            SG_Old.Height = SG_Old.Height / CerchioDaEliminare.Count
+            SG_Old.Width = SG_Old.Width / CentriConfermati.Count
+            SG_Old.Height = SG_Old.Height / CentriConfermati.Count
 
-            For cc = 0 To CerchioDaEliminare.Count - 1
-                CerchioDaEliminare(cc) = CType(CerchioDaEliminare(cc), PointF) - SG_Old
+            For cc = 0 To CentriConfermati.Count - 1
+                CentriConfermati(cc) = CType(CentriConfermati(cc), PointF) - SG_Old
             Next
 
         End If
@@ -154,9 +154,9 @@ Partial Public Class frmMain
             For j = -DG1 \ 3 To DG1 \ 3
                 Max = 0
                 KK = 0
-                For cc = 0 To CerchioDaEliminare.Count - 1
-                    HH1 = CInt(CType(CerchioDaEliminare(cc), PointF).X / DQ) - 1 + j
-                    HH2 = CInt(CType(CerchioDaEliminare(cc), PointF).Y / DQ) - 1 + i
+                For cc = 0 To CentriConfermati.Count - 1
+                    HH1 = CInt(CType(CentriConfermati(cc), PointF).X / DQ) - 1 + j
+                    HH2 = CInt(CType(CentriConfermati(cc), PointF).Y / DQ) - 1 + i
                     If HH1 >= 0 AndAlso HH1 <= DG1 AndAlso HH2 >= 0 AndAlso HH2 <= DG1 Then
                         KK += 1
                         If Partita.Posizione(HH1, HH2, n) <> 0 Then Max += 1
@@ -168,38 +168,38 @@ Partial Public Class frmMain
                 End If
             Next
         Next
-        For cc = 0 To CerchioDaEliminare.Count - 1
-            CerchioDaEliminare(cc) = CType(CerchioDaEliminare(cc), PointF) + PuntoCentrale
+        For cc = 0 To CentriConfermati.Count - 1
+            CentriConfermati(cc) = CType(CentriConfermati(cc), PointF) + PuntoCentrale
         Next
         ' The list is walked backwards so that RemoveAt does not skip the next element.
-        For cc = CerchioDaEliminare.Count - 1 To 0 Step -1
-            Dim aa As Integer = CInt(CType(CerchioDaEliminare(cc), PointF).X / DQ) - 1
-            Dim bb As Integer = CInt(CType(CerchioDaEliminare(cc), PointF).Y / DQ) - 1
+        For cc = CentriConfermati.Count - 1 To 0 Step -1
+            Dim aa As Integer = CInt(CType(CentriConfermati(cc), PointF).X / DQ) - 1
+            Dim bb As Integer = CInt(CType(CentriConfermati(cc), PointF).Y / DQ) - 1
             If aa < 0 Or aa > DG1 Or bb < 0 Or bb > DG1 Then
-                CerchioDaEliminare.RemoveAt(cc)
+                CentriConfermati.RemoveAt(cc)
             ElseIf Partita.Posizione(aa, bb, n) = 0 Then
-                CerchioDaEliminare.RemoveAt(cc)
+                CentriConfermati.RemoveAt(cc)
             End If
         Next
 
-        For cc = CerchioDaEliminare.Count - 1 To 0 Step -1
-            Dim c1 = CInt(CType(CerchioDaEliminare(cc), PointF).X / DQ) * DQ
-            Dim c2 = CInt(CType(CerchioDaEliminare(cc), PointF).Y / DQ) * DQ
+        For cc = CentriConfermati.Count - 1 To 0 Step -1
+            Dim c1 = CInt(CType(CentriConfermati(cc), PointF).X / DQ) * DQ
+            Dim c2 = CInt(CType(CentriConfermati(cc), PointF).Y / DQ) * DQ
             ' Centres more than DQ/5 (5 pixels) from their node are dropped.
-            If Modulo(New PointF(c1, c2), CType(CerchioDaEliminare(cc), PointF)) > DQ / 5 Then
-                CerchioDaEliminare.RemoveAt(cc)
+            If Modulo(New PointF(c1, c2), CType(CentriConfermati(cc), PointF)) > DQ / 5 Then
+                CentriConfermati.RemoveAt(cc)
             End If
         Next
 
-        If CerchioDaEliminare.Count < 8 Then
-            Return 16
+        If CentriConfermati.Count < 8 Then
+            Return H_PochePietreNonDecentrate
         End If
 
-        Dim TrovaII4 As Double = 1
-        Dim TrovaAM4 As Double
+        Dim Peso As Double = 1
+        Dim AreaMax As Double
 
         Dim VerticiGriglia() As PointF
-        VerticiGriglia = HCSeleziona4Vertici(CerchioDaEliminare, Punti0, TrovaAM4)
+        VerticiGriglia = HCSeleziona4Vertici(CentriConfermati, Involucro, AreaMax)
 
         If Not IsNothing(VerticiGriglia) AndAlso VerticiGriglia.Count = 4 Then
 
@@ -207,32 +207,31 @@ Partial Public Class frmMain
                 v2(cc) = New PointF(CInt(VerticiGriglia(cc).X / DQ) * DQ, CInt(VerticiGriglia(cc).Y / DQ) * DQ)
             Next
 
-            ' The quadrilateral of largest area gives the first estimate, with weight 1 (k2 starts
+            ' The quadrilateral of largest area gives the first estimate, with weight 1 (PesoTotale starts
             ' at 1).
-            Punti1 = HCRetroproiezione(VerticiGriglia, SGIO, MI, -Slope7, SG_Old - PuntoCentrale)
-            Dim dd = Math.Max(8, Punti0.Count)
+            Punti1 = HCRetroproiezione(VerticiGriglia, SGIO, MI, -SlopeMediana, SG_Old - PuntoCentrale)
 
             ' Random quadrilaterals are averaged in, each weighted by its area ratio, but only
             ' when all four back-projected corners fall inside the frame.
-            For i = 2 To dd
+            For i = 2 To Math.Max(8, Involucro.Count)
 
-                Punti4 = HCQuadrilateroCasuale(Punti0, TrovaII4, TrovaAM4)
+                Punti4 = HCQuadrilateroCasuale(Involucro, Peso, AreaMax)
                 If IsNothing(Punti4) Then Return H_QuadrilateroCasualeNonTrovato
 
-                Punti4 = HCRetroproiezione(Punti4, SGIO, MI, -Slope7, SG_Old - PuntoCentrale)
+                Punti4 = HCRetroproiezione(Punti4, SGIO, MI, -SlopeMediana, SG_Old - PuntoCentrale)
                 If PuntoInterno(Point.Round(Punti4(0))) And PuntoInterno(Point.Round(Punti4(1))) And PuntoInterno(Point.Round(Punti4(2))) And PuntoInterno(Point.Round(Punti4(3))) Then
-                    k2 = k2 + TrovaII4
+                    PesoTotale = PesoTotale + Peso
                     For cc = 0 To 3
-                        Punti1(cc).X = CType(Punti1(cc).X + Punti4(cc).X * TrovaII4, Single)
-                        Punti1(cc).Y = CType(Punti1(cc).Y + Punti4(cc).Y * TrovaII4, Single)
+                        Punti1(cc).X = CType(Punti1(cc).X + Punti4(cc).X * Peso, Single)
+                        Punti1(cc).Y = CType(Punti1(cc).Y + Punti4(cc).Y * Peso, Single)
                     Next
                 End If
             Next
 
             ' Dividing by the total weight turns the sums into a weighted mean.
             For cc = 0 To 3
-                Punti1(cc).X = CType(Punti1(cc).X / k2, Single)
-                Punti1(cc).Y = CType(Punti1(cc).Y / k2, Single)
+                Punti1(cc).X = CType(Punti1(cc).X / PesoTotale, Single)
+                Punti1(cc).Y = CType(Punti1(cc).Y / PesoTotale, Single)
             Next
 
         End If
@@ -240,7 +239,7 @@ Partial Public Class frmMain
         For cc = 0 To 3
 
             v20(cc) = Point.Round(Punti1(cc))
-            If PuntoInterno(v20(cc)) = False Then Return 8
+            If PuntoInterno(v20(cc)) = False Then Return H_VerticiFuoriDalFrame
 
         Next
 
@@ -255,7 +254,7 @@ Partial Public Class frmMain
 
         CalcolaGrigliaDaVertici(GobanIO, True, False)
 
-        Return 0
+        Return H_OK
 
     End Function
 
@@ -284,30 +283,30 @@ Partial Public Class frmMain
 
     Private Function HCPietreNegliAngoli(n As Integer) As Boolean
 
-        Dim i As Integer
+        Dim LatoAngolo As Integer
         Dim Tot As Integer
         Dim Prem(1) As Point
         Dim MinPietre As Integer
 
         Select Case DG
             Case 9
-                i = 4
+                LatoAngolo = 4
                 MinPietre = 2
             Case 13
-                i = 5
+                LatoAngolo = 5
                 MinPietre = 2
             Case 19
-                i = 5
+                LatoAngolo = 5
                 MinPietre = 2
             Case Else
                 ' Only 9, 13 and 19 boards are checked.
                 Return False
         End Select
 
-        ' Each corner is checked as a square running from 0 to i-1 or from DG-i to DG1 in both
+        ' Each corner is checked as a square running from 0 to LatoAngolo-1 or from DG-LatoAngolo to DG1 in both
         ' directions. All four corners need at least MinPietre stones.
-        Prem(0) = New Point(0, i - 1)
-        Prem(1) = New Point(DG - i, DG1)
+        Prem(0) = New Point(0, LatoAngolo - 1)
+        Prem(1) = New Point(DG - LatoAngolo, DG1)
 
         For p1 = 0 To 1
             For p2 = 0 To 1
@@ -327,16 +326,15 @@ Partial Public Class frmMain
 
     Private Function HCQuadrilateroCasuale(ByRef Involucro As PointF(), ByRef Peso As Double, AreaQMax As Double) As PointF()
 
-        Dim AreaPQuadrilatero As Double
         Dim v() As Integer = New Integer(3) {}
-        Dim qq As Integer = 0
+        Dim Tentativi As Integer = 0
         Dim Trovato As Boolean = False
         Dim w(3) As PointF
 
-        ' I_PietraDaEliminare (128) is used here as the try limit. If no quadrilateral passes, the
+        ' At most 128 tries. If no quadrilateral passes, the
         ' last one tried is returned, together with its weight.
-        While Trovato = False And qq < I_PietraDaEliminare
-            qq += 1
+        While Trovato = False And Tentativi < 128
+            Tentativi += 1
             v = HCSceltaIndici(Involucro)
             If IsNothing(v) Then Return Nothing
 
@@ -347,8 +345,7 @@ Partial Public Class frmMain
                     w(bb) = Involucro(v(bb))
                 Next
 
-                AreaPQuadrilatero = HCValutaAreaParziale(w)
-                Peso = AreaPQuadrilatero / AreaQMax
+                Peso = HCValutaAreaParziale(w) / AreaQMax
 
                 If Peso > 0.75 Then    '       è una area notevole  --->  Esamina 
 
@@ -408,31 +405,29 @@ Partial Public Class frmMain
 
         Dim n As Integer = V.Count
         Dim jj As Integer
-        Dim A As Integer()
         Dim w(3) As Integer
-        Dim h2 As Integer
-        Dim h1(n - 1) As Integer
+        Dim Scelta As Integer
+        Dim IndiciLiberi(n - 1) As Integer
 
         ' At least six hull points are needed. With fewer there is no choice left apart from the
         ' selected corners.
         If n < 6 Then Return Nothing
 
-        For h2 = 0 To n - 1
-            h1(h2) = h2
+        For Scelta = 0 To n - 1
+            IndiciLiberi(Scelta) = Scelta
         Next
-        h2 = Rnd.Next(0, n)
+        Scelta = Rnd.Next(0, n)
         For jj = 0 To 3
             ' Used indices are set to -1, so the four picks are distinct.
-            While h1(h2) < 0
-                h2 = Rnd.Next(0, n)
+            While IndiciLiberi(Scelta) < 0
+                Scelta = Rnd.Next(0, n)
             End While
-            w(jj) = h1(h2)
-            h1(h2) = -1
+            w(jj) = IndiciLiberi(Scelta)
+            IndiciLiberi(Scelta) = -1
         Next
         Array.Sort(w)
-        A = w
 
-        Return A
+        Return w
 
     End Function
 
@@ -521,9 +516,9 @@ Partial Public Class frmMain
             ' Mode 0 reads the position from the capture, and mode 1 counts the frames examined.
             ' Other modes, and errors, give -1.
             Select Case Analisi
-                Case 0
+                Case A_File
                     Return CInt(CaptureZ.GetCaptureProperty(CapProp.PosFrames))
-                Case 1
+                Case A_Stream
                     Return FrameEsaminati
                 Case Else
                     Return -1
@@ -536,17 +531,17 @@ Partial Public Class frmMain
 
     Private Function IndicePrimaBianca() As Integer
 
-        Dim s1 As String
-        Dim s2 As String
+        Dim PrefissoBianco As String
+        Dim TestoMossa As String
 
-        s1 = " " & D("W", -1) & ":"
+        PrefissoBianco = " " & D("W", -1) & ":"
 
         ' The last row is skipped; it is the new-row line when the grid allows adding rows.
         For x As Integer = 0 To lstMosse.Rows.Count - 2
 
-            s2 = lstMosse.Item(1, x).Value
+            TestoMossa = lstMosse.Item(1, x).Value
 
-            If String.IsNullOrEmpty(s2) = False AndAlso s2.StartsWith(s1) Then Return x
+            If String.IsNullOrEmpty(TestoMossa) = False AndAlso TestoMossa.StartsWith(PrefissoBianco) Then Return x
 
         Next
 

@@ -9,7 +9,7 @@ Partial Public Class frmMain
     Private Const I_SuicidioIllecito As Integer = 32
 
     Private Sub IngrandimentoFrame(Optional ByVal Reset As Boolean = False, Optional ByVal CtrlPlus As Boolean = False)
-        If Status <> 1 Then Reset = True
+        If Status <> S_Run Then Reset = True
         If Reset Then
             fraFrame.Tag = 0
         Else
@@ -45,33 +45,33 @@ Partial Public Class frmMain
 
     Private Sub InizializzaBirapporti()
         Dim i, j As Integer
-        Dim Y(3) As Point
+        Dim Vertici(3) As Point
 
         BirapportoVertici = AMRBirapporto(Goban(0, 0), Goban(DG1, 0), Goban(DG1, DG1), Goban(0, DG1))
         BVToll = Double.PositiveInfinity
         For i = 0 To 3
             For j = 0 To 2
-                Y(0) = If(i = 0, Goban((3 - j) \ 2, (1 + j) \ 2), Goban(0, 0))
-                Y(1) = If(i = 1, Goban(DG1 - (3 - j) \ 2, (1 + j) \ 2), Goban(DG1, 0))
-                Y(2) = If(i = 2, Goban(DG1 - (3 - j) \ 2, DG1 - (1 + j) \ 2), Goban(DG1, DG1))
-                Y(3) = If(i = 3, Goban((3 - j) \ 2, DG1 - (1 + j) \ 2), Goban(0, DG1))
-                BVToll = Math.Min(BVToll, (BirapportoVertici - AMRBirapporto(Y(0), Y(1), Y(2), Y(3))).Magnitude)
+                Vertici(0) = If(i = 0, Goban((3 - j) \ 2, (1 + j) \ 2), Goban(0, 0))
+                Vertici(1) = If(i = 1, Goban(DG1 - (3 - j) \ 2, (1 + j) \ 2), Goban(DG1, 0))
+                Vertici(2) = If(i = 2, Goban(DG1 - (3 - j) \ 2, DG1 - (1 + j) \ 2), Goban(DG1, DG1))
+                Vertici(3) = If(i = 3, Goban((3 - j) \ 2, DG1 - (1 + j) \ 2), Goban(0, DG1))
+                BVToll = Math.Min(BVToll, (BirapportoVertici - AMRBirapporto(Vertici(0), Vertici(1), Vertici(2), Vertici(3))).Magnitude)
             Next j
         Next i
         BVToll /= 4.0
     End Sub
 
     Private Sub InizializzaGoban()
-        Dim Zero As New Point(FrameBN.Width \ 2, FrameBN.Height \ 2)
+        Dim Centro As New Point(FrameBN.Width \ 2, FrameBN.Height \ 2)
 
         If DG1 < 0 Then
             DG1 = 18
             DG = 19
         End If
-        Goban(0, 0) = New Point(Zero.X \ 2, Zero.Y \ 3)
-        Goban(DG1, 0) = New Point(3 * Zero.X \ 2, Zero.Y \ 3)
-        Goban(DG1, DG1) = New Point(7 * Zero.X \ 4, 7 * Zero.Y \ 4)
-        Goban(0, DG1) = New Point(Zero.X \ 4, 7 * Zero.Y \ 4)
+        Goban(0, 0) = New Point(Centro.X \ 2, Centro.Y \ 3)
+        Goban(DG1, 0) = New Point(3 * Centro.X \ 2, Centro.Y \ 3)
+        Goban(DG1, DG1) = New Point(7 * Centro.X \ 4, 7 * Centro.Y \ 4)
+        Goban(0, DG1) = New Point(Centro.X \ 4, 7 * Centro.Y \ 4)
         CalcolaGrigliaDaVertici(Goban, True, True)
     End Sub
 
@@ -80,7 +80,7 @@ Partial Public Class frmMain
         Dim HalfSize As Integer
         Dim Pen As Pen
         Dim GobanA, GobanB As Integer
-        Dim Width As Integer
+        Dim Scostamento As Integer
         Dim gr As Graphics
         Dim SBr As New SolidBrush(GobanRGB)
         Dim k As Integer = 1
@@ -105,7 +105,7 @@ Partial Public Class frmMain
         Tmp.Bitmap = picStones.ErrorImage
         For i = 0 To Tmp.Width - 1
             For j = 0 To Tmp.Height - 1
-                If Tmp.Data(j, i, 0) = 0 AndAlso Tmp.Data(j, i, 1) = 0 AndAlso Tmp.Data(j, i, 2) = I_PietraDaEliminare Then
+                If Tmp.Data(j, i, 0) = 0 AndAlso Tmp.Data(j, i, 1) = 0 AndAlso Tmp.Data(j, i, 2) = 128 Then
                     Tmp.Data(j, i, 0) = GobanRGB.B
                     Tmp.Data(j, i, 1) = GobanRGB.G
                     Tmp.Data(j, i, 2) = GobanRGB.R
@@ -119,19 +119,19 @@ Partial Public Class frmMain
                 MGPietre(0) = Tmp.Copy()
                 Tmp.ROI = New Rectangle(32, 1 * 27, 27, 27)
                 MGPietre(1) = Tmp.Copy()
-                Width = 2
+                Scostamento = 2
             Case 13
                 Tmp.ROI = New Rectangle(13, 0 * 19, 19, 19)
                 MGPietre(0) = Tmp.Copy()
                 Tmp.ROI = New Rectangle(13, 1 * 19, 19, 19)
                 MGPietre(1) = Tmp.Copy()
-                Width = 3
+                Scostamento = 3
             Case 19
                 Tmp.ROI = New Rectangle(0, 0 * 13, 13, 13)
                 MGPietre(0) = Tmp.Copy()
                 Tmp.ROI = New Rectangle(0, 1 * 13, 13, 13)
                 MGPietre(1) = Tmp.Copy()
-                Width = 3
+                Scostamento = 3
         End Select
 
         gr.Clear(SystemColors.Control)
@@ -143,7 +143,7 @@ Partial Public Class frmMain
 
             R = Format$(DG - i)
             MRotW = If(DG - i > 9, 0, (TextRenderer.MeasureText("10", ft).Width - TextRenderer.MeasureText(R, ft).Width) \ 2 - 1)
-            gr.DrawString(R, ft, Brushes.Black, GobanA - MRotW + Width - HalfSize \ 2 + DG * HalfSize + TextRenderer.MeasureText("10", ft).Width - TextRenderer.MeasureText(R, ft).Width, GobanB + i * HalfSize - TextRenderer.MeasureText(Coordinate, ft).Height \ 2)
+            gr.DrawString(R, ft, Brushes.Black, GobanA - MRotW + Scostamento - HalfSize \ 2 + DG * HalfSize + TextRenderer.MeasureText("10", ft).Width - TextRenderer.MeasureText(R, ft).Width, GobanB + i * HalfSize - TextRenderer.MeasureText(Coordinate, ft).Height \ 2)
             gr.DrawString(R, ft, Brushes.Black, GobanA - MRotW - 1 - TextRenderer.MeasureText(R, ft).Width - HalfSize \ 2, GobanB + i * HalfSize - TextRenderer.MeasureText(Coordinate, ft).Height \ 2)
         Next i
 
@@ -151,7 +151,7 @@ Partial Public Class frmMain
             gr.DrawLine(Pen, GobanA, GobanB + i * HalfSize, GobanA + DG1 * HalfSize, GobanB + i * HalfSize)
             gr.DrawLine(Pen, GobanA + i * HalfSize, GobanB, GobanA + i * HalfSize, GobanB + DG1 * HalfSize)
         Next i
-        Width = 1
+        Scostamento = 1
 
         n = (DG * DG - 12 * DG + 107) \ 40
         For X0 = -n To n Step n
@@ -201,9 +201,9 @@ Partial Public Class frmMain
 
     Private Sub InizializzaSliderMosse()
 
-        If Analisi = 0 Then
+        If Analisi = A_File Then
             trbMosse.Maximum = CInt(CaptureZ.GetCaptureProperty(CapProp.FrameCount))
-            If Status = 4 Then trbMosse.Maximum = Math.Max(trbMosse.Maximum - 1, 0)
+            If Status = S_End Then trbMosse.Maximum = Math.Max(trbMosse.Maximum - 1, 0)
             trbMosse.Minimum = 0
             trbMosse.TickFrequency = trbMosse.Maximum \ 20
             trbMosse.LargeChange = trbMosse.TickFrequency
@@ -221,8 +221,8 @@ Partial Public Class frmMain
         Dim k As Integer
         Dim DeltaNo As Integer = ElencoPietreContemporanee(Indice, False)
         Dim Delta As Integer
-        Dim OrdineVertici As Boolean = False
-        Dim VBN As Boolean = False
+        Dim BiancaPresente As Boolean = False
+        Dim NeraPresente As Boolean = False
 
         StatoMosse = "0-00-00-00-00-00-00-00-00"
         If DeltaNo > 3 Then Exit Sub
@@ -230,11 +230,11 @@ Partial Public Class frmMain
         Mid$(StatoMosse, 1, 1) = Format$(DeltaNo + 1, "0")
         For k = DeltaNo To 0 Step -1
             If ColoreMossa(NumeroMossa(Indice - k)) = D("B", -1) Then
-                If VBN Then Delta = 6 * 3 Else Delta = 6
-                VBN = True
+                If NeraPresente Then Delta = 6 * 3 Else Delta = 6
+                NeraPresente = True
             Else
-                If OrdineVertici Then Delta = 2 * 6 Else Delta = 0
-                OrdineVertici = True
+                If BiancaPresente Then Delta = 2 * 6 Else Delta = 0
+                BiancaPresente = True
             End If
             Mid$(StatoMosse, 3 + Delta, 2) = Format$(Partita.Mossa(Indice - k).X, "00")
             Mid$(StatoMosse, 6 + Delta, 2) = Format$(Partita.Mossa(Indice - k).Y, "00")
