@@ -68,7 +68,7 @@ Partial Public Class frmMain
             ' If the previous entry has neither the prediction flag (16) nor the inserted flag
             ' (256) and no pending mark, the flag is dropped here and the new row is marked as
             ' replacing a prediction.
-            If (Partita.Avvisi(lstMosse.Rows.Count - 2) And 16 + 256) = 0 And Preavvisi(lstMosse.Rows.Count - 2) = 0 Then
+            If (Partita.Avvisi(lstMosse.Rows.Count - 2) And I_SequenzaDaVerificare + I_PietraInserita) = 0 And Preavvisi(lstMosse.Rows.Count - 2) = 0 Then
                 ' Integer.MaxValue minus 256 has every bit but 256 set, so the And clears only
                 ' that flag for non-negative values.
                 AvvisiDaInserire = AvvisiDaInserire And (Integer.MaxValue - I_PietraInserita)
@@ -108,7 +108,7 @@ Partial Public Class frmMain
             End If
         End If
         If Not Manuale Then
-            If Fase = 2 Then
+            If Fase = F_AttesaPrimaBianca Then
                 NumMossa = lstMosse.Rows.Count 'Numerazione diretta nella fase 2
             Else
                 NumMossa = NumeroMossa(Numero) 'Determinazione del progressivo attendibile, SINO A Numero 
@@ -133,7 +133,7 @@ Partial Public Class frmMain
         If Not Manuale And Not CaricatoVK And AggiornaBarraDiStato Then
             If Accoda Then
                 BarraDiStato(", ", True, False)
-            ElseIf Analisi = 0 Then
+            ElseIf Analisi = A_File Then
                 BarraDiStato("[" & FormattaTempo(CaptureZ.GetCaptureProperty(CapProp.PosMsec) / 1000, False, False) & "] ", False, False)
             Else
                 BarraDiStato(Format(Now, "[HH:mm:ss] "), False, False)
@@ -404,7 +404,7 @@ Partial Public Class frmMain
         End If
     End Sub
     Public Sub OGSTimersManagement()
-        If Status <= 0 Then Exit Sub
+        If Status <= S_Start Then Exit Sub
         If VKTV.OGSEnabled Then
             If OGSTimer Is Nothing Then
                 ' Indexed by cboRegoleV.SelectedIndex, which must be 0..5; the second and last
@@ -506,7 +506,7 @@ Partial Public Class frmMain
         For i = 0 To DG1
             For k = 0 To DG1
                 SG(i, k) = ShiftLocale(vPdV7D(Migliore), i, k, 1 / 6)
-                If Modulo(CType(SG(i, k), Point)) > DimensionePietra(DG1 \ 2, DG1 \ 2, 0) Then PdVFine = True
+                If Modulo(CType(SG(i, k), Point)) > DimensionePietra(DG1 \ 2, DG1 \ 2, D_DimensioneMaxSuGriglia) Then PdVFine = True
             Next k
         Next i
         If Abs(PdVAngolo(Goban(0, DG1), Goban(0, 0), Goban(DG1, DG1), Goban(DG1, 0))) < PI / 90 _
@@ -567,7 +567,6 @@ Partial Public Class frmMain
     End Function
     Private Function PdVGobanDaFrame(ByVal Frame As PointF, ByVal LO As Double) As PointF
         Dim Save As Point
-        Dim Pianta As PointF
         Dim y As Double
         Dim x As Double
         Dim NOrtoSopra As PointF 'Nodo iniziale ortogonale in NodoGeometrico(0)
@@ -589,8 +588,7 @@ Partial Public Class frmMain
         Goban(0, 0) = Save
         ' x and y trade places here, matching PdVGobanDaPianta, which scales Pianta.Y by LO
         ' and Pianta.X by 1.
-        Pianta = New PointF(y, x)
-        Return PdVGobanDaPianta(Pianta, LO) 'Map della pianta
+        Return PdVGobanDaPianta(New PointF(y, x), LO) 'Map della pianta
     End Function
     Private Function PdVGobanDaPianta(ByVal Pianta As PointF, ByVal LO As Double) As PointF
         ' Maps Pianta.Y from -LO..LO and Pianta.X from -1..1 onto 0..DG1. With DG1 = 18, the

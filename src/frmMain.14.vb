@@ -257,7 +257,7 @@ Partial Public Class frmMain
         Partita.Avvisi(Popup.IndicePrimaMossa) = 0
         ' For a move the Tag is the destination point, for a swap the other move's index; warnings
         ' on changed moves are cleared before the rebuild.
-        If Popup.TipoSecondoClick = 0 Then
+        If Popup.TipoSecondoClick = P_Spostare Then
             'Muovi prima mossa
             Partita.Mossa(Popup.IndicePrimaMossa) = CType(CType(sender, ToolStripMenuItem).Tag, Point)
         Else
@@ -316,17 +316,17 @@ Partial Public Class frmMain
 
     Private Sub PopupPausa()
 
-        ' Only a running game (Status 1) is paused. The loop blocks, pumping messages and keeping
-        ' the video timer on, until Status reaches 2; RipartireDaPausa lets PopupAnnulla restart
+        ' Only a running game (S_Run) is paused. The loop blocks, pumping messages and keeping
+        ' the video timer on, until Status reaches S_Pause; RipartireDaPausa lets PopupAnnulla restart
         ' it.
-        If Status = 1 Then
+        If Status = S_Run Then
             Me.Cursor = Cursors.WaitCursor
             'Metto in pausa la partita e dopo aver fatto il popup la rimetto in esecuzione
             cmdElabora_Click(Me, System.EventArgs.Empty)
             Popup.RipartireDaPausa = True
-            Do While Status <> 2
+            Do While Status <> S_Pause
                 Application.DoEvents()
-                Threading.Thread.Sleep(H_PochiCentriTrovati)
+                Threading.Thread.Sleep(Pausa)
                 tmrVideo.Enabled = True
             Loop
             Me.Cursor = Cursors.Default
@@ -386,15 +386,15 @@ Partial Public Class frmMain
     Public Shared Function ProcessIsActiveWindow(ByVal hWnd As Integer) As Boolean
 
         Dim sb As New System.Text.StringBuilder(255)
-        Dim TopLevel As Boolean
+        Dim HasOwner As Boolean
         Dim Styles As Integer
         Dim IsVisible As Boolean
 
         ' The title is read into 255 characters; only whether it is empty matters below.
         GetWindowText(hWnd, sb, 255)
-        ' Command 4 is GW_OWNER, so TopLevel is True when the window has an owner; index -20 reads
+        ' Command 4 is GW_OWNER, so HasOwner is True when the window has an owner; index -20 reads
         ' the extended style.
-        TopLevel = GetWindow(hWnd, 4) <> 0
+        HasOwner = GetWindow(hWnd, 4) <> 0
         Styles = GetWindowLong(hWnd, -20)
         IsVisible = IsWindowVisible(hWnd)
 
@@ -406,10 +406,10 @@ Partial Public Class frmMain
         ElseIf GetParent(hWnd) <> 0 Then
             'Finestra figlia di un'altra finestra (ad es. finestra di messaggio)
             ProcessIsActiveWindow = False
-        ElseIf (Styles And I_PietraDaEliminare) <> 0 And TopLevel = False Then
+        ElseIf (Styles And &H80) <> 0 And HasOwner = False Then
             'Finestre senza bottoni e che non appaiono dalla barra di Windows, ma che non sono figlie (ad es. non sono dialog di attesa)
             ProcessIsActiveWindow = False
-        ElseIf (Styles And I_CoordinataYIllecita) = 0 And TopLevel Then
+        ElseIf (Styles And &H40000) = 0 And HasOwner Then
             'Finestra non visibile dalla barra, ma senza intestazione (ad es è una console Java in esecuzione)
             ProcessIsActiveWindow = False
         Else
@@ -507,7 +507,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Gap-halving exchange sort of columns Start..DG*DG by row Element, ascending; rows
-    ''' 0..H_OrdineVerticiSballato move together so each column stays one record. Each gap repeats
+    ''' 0..12 move together so each column stays one record. Each gap repeats
     ''' until a pass makes no swap, so the final gap of 1 leaves the range sorted.
     ''' </summary>
     Private Sub QuickSortF(ByRef Func(,) As Double, ByVal Element As Integer, ByVal Start As Integer)
@@ -526,7 +526,7 @@ Partial Public Class frmMain
                 k2 = 1
                 For K1 = Start To DG * DG - Delta2
                     If Func(Element, K1) > Func(Element, K1 + Delta2) Then
-                        For Colonna = 0 To H_OrdineVerticiSballato
+                        For Colonna = 0 To 12
                             Temp = Func(Colonna, K1)
                             Func(Colonna, K1) = Func(Colonna, K1 + Delta2)
                             Func(Colonna, K1 + Delta2) = Temp
@@ -553,8 +553,8 @@ Partial Public Class frmMain
         Dim Mt As Integer
         Dim Ord As Integer
         Dim MaxY As Integer = BN.Height - 3
-        Dim Gonna As Integer = 0
-        Dim Gonnb As Integer = 0
+        Dim VuotiFine As Integer = 0
+        Dim VuotiInizio As Integer = 0
         Dim i As Integer
         Dim Asse As Boolean = Math.Abs(P2.X - P1.X) > Math.Abs(P2.Y - P1.Y)
         Dim P As Point = AMRp(DG1 \ 2, Lato, 0)
@@ -580,18 +580,18 @@ Partial Public Class frmMain
                 P = AMRp(i, Lato, 0)
                 PInterno = AMRp(i, Lato, 1)
                 If Partita.Posizione(P.X, P.Y, M2) = 0 And Partita.Posizione(PInterno.X, PInterno.Y, M2) = 0 Then
-                    Gonnb += 1
+                    VuotiInizio += 1
                 End If
                 P = AMRp(DG1 - i, Lato, 0)
                 PInterno = AMRp(DG1 - i, Lato, 1)
                 If Partita.Posizione(P.X, P.Y, M2) = 0 And Partita.Posizione(PInterno.X, PInterno.Y, M2) = 0 Then
-                    Gonna += 1
+                    VuotiFine += 1
                 End If
             Next
             ' Counts, near each end of the side, intersections where both the edge point and the
             ' one inside are empty. When either end has too few, only the edge point needs to be
             ' empty below.
-            If Math.Min(Gonnb, Gonna) <= DG1 \ H_OrdineVerticiSballato Then Vuoto = True
+            If Math.Min(VuotiInizio, VuotiFine) <= DG1 \ 12 Then Vuoto = True
             If Asse Then
                 'retta verticale
                 Mx = P1.X - P2.X
@@ -602,8 +602,8 @@ Partial Public Class frmMain
                         ' M2 serves first as the position index Numero - 1 and then as a pixel
                         ' coordinate in the inner loop, so it is reset for every intersection.
                         M2 = Math.Max(Numero - 1, 0)
-                        Ord = Math.Max(DimensionePietra(P.X, P.Y, 9 - (Lato And 1)) / 4, 2)
-                        Mt = CInt(Math.Max(DimensionePietra(P.X, P.Y, 8 + (Lato And 1)) / 2, 4)) + 1
+                        Ord = Math.Max(DimensionePietra(P.X, P.Y, D_AltezzaSuAsseY - (Lato And 1)) / 4, 2)
+                        Mt = CInt(Math.Max(DimensionePietra(P.X, P.Y, D_LarghezzaSuAsseX + (Lato And 1)) / 2, 4)) + 1
                         If Partita.Posizione(P.X, P.Y, M2) = 0 And (Vuoto Or Partita.Posizione(PInterno.X, PInterno.Y, M2) = 0) Then
                             P = Goban(P.X, P.Y)
                             ' Walks ±Mt pixels around the intersection along the main direction,
@@ -633,8 +633,8 @@ Partial Public Class frmMain
                         P = AMRp(i, Lato, 0)
                         PInterno = AMRp(i, Lato, 1)
                         M2 = Math.Max(Numero - 1, 0)
-                        Ord = Math.Max(DimensionePietra(P.X, P.Y, 9 - (Lato And 1)) / 4, 2)
-                        Mt = CInt(Math.Max(DimensionePietra(P.X, P.Y, 8 + (Lato And 1)) / 2, 4)) + 1
+                        Ord = Math.Max(DimensionePietra(P.X, P.Y, D_AltezzaSuAsseY - (Lato And 1)) / 4, 2)
+                        Mt = CInt(Math.Max(DimensionePietra(P.X, P.Y, D_LarghezzaSuAsseX + (Lato And 1)) / 2, 4)) + 1
                         If Partita.Posizione(P.X, P.Y, M2) = 0 And (Vuoto Or Partita.Posizione(PInterno.X, PInterno.Y, M2) = 0) Then
                             P = Goban(P.X, P.Y)
                             ' Same scan with x and y exchanged; the fit below then gives x as a

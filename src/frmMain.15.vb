@@ -30,8 +30,8 @@ Partial Public Class frmMain
         ' zero times until a board is found.
         DG = -1
         DG1 = -1
-        Fase = 0
-        Analisi = -1
+        Fase = F_RiconoscimentoGriglia
+        Analisi = A_NessunaSorgente
         chkDisableTracking.Checked = False
         Griglia.Dimensione = -1
         Griglia.OK = 0
@@ -93,8 +93,7 @@ Partial Public Class frmMain
         ' Z gets the other three corners in cyclic order after K. Z(1) is the corner opposite K.
         ' For example, K = 2 gives corners 3, 0 and 1.
         For E = 0 To 2
-            Dim N As Integer = (K + E + 1) Mod 4
-            Z(E) = VerticeGobanDaInteger(N)
+            Z(E) = VerticeGobanDaInteger((K + E + 1) Mod 4)
         Next E
 
         ' A product of two Semipiano results that is not negative puts both points on the same
@@ -302,10 +301,10 @@ Partial Public Class frmMain
         ' field it is saved into below. The mean from the last search that saw that colour carries
         ' over.
         If ValoriBianco = 0 Then
-            SumBH = OldMediaBO
-            SumBL = OldMediaBC
-            SumBO = OldMediaBL
-            SumBC = OldMediaBH
+            SumBH = OldMediaBH
+            SumBL = OldMediaBL
+            SumBO = OldMediaBO
+            SumBC = OldMediaBC
             SumBS = OldMediaBS
         Else
             SumBH = SumBH / ValoriBianco
@@ -315,10 +314,10 @@ Partial Public Class frmMain
             SumBS = SumBS / ValoriBianco
         End If
         If ValoriNero = 0 Then
-            SumNH = OldMediaNO
-            SumNL = OldMediaNC
-            SumNO = OldMediaNL
-            SumNC = OldMediaNH
+            SumNH = OldMediaNH
+            SumNL = OldMediaNL
+            SumNO = OldMediaNO
+            SumNC = OldMediaNC
             SumNS = OldMediaNS
         Else
             SumNH = SumNH / ValoriNero
@@ -332,15 +331,15 @@ Partial Public Class frmMain
         SumVO = SumVO / ValoriVuoti
         SumVC = SumVC / ValoriVuoti
         SumVS = SumVS / ValoriVuoti
-        OldMediaBO = SumBH
-        OldMediaBC = SumBL
-        OldMediaBL = SumBO
-        OldMediaBH = SumBC
+        OldMediaBH = SumBH
+        OldMediaBL = SumBL
+        OldMediaBO = SumBO
+        OldMediaBC = SumBC
         OldMediaBS = SumBS
-        OldMediaNO = SumNH
-        OldMediaNC = SumNL
-        OldMediaNL = SumNO
-        OldMediaNH = SumNC
+        OldMediaNH = SumNH
+        OldMediaNL = SumNL
+        OldMediaNO = SumNO
+        OldMediaNC = SumNC
         OldMediaNS = SumNS
 
         N = DG * DG

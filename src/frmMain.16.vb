@@ -121,7 +121,6 @@ Partial Public Class frmMain
         stream.Flush()
         stream.Close()
 
-        ' Turns off the silent error skipping set at the start of the method.
         On Error GoTo 0
 
     End Sub

@@ -22,16 +22,16 @@ Partial Public Class frmMain
         Dim KifuText As String
         Dim KifuLine As String
         Dim MoveCount, Count, X, Y As Integer
-        Dim A1, A2 As Integer
-        Dim C1, C2 As Integer
+        Dim Tratto, A2 As Integer
+        Dim C1, NumeroRipetizioni As Integer
         Dim KifuWidth As Integer
         Dim MargineBordo As Single 'Margine superiore e inferiore e laterale
         Dim PosteriorEstremita As Single
-        Dim Ripetizione(0 To 361, 0 To 1) As Integer '361 punti, 2 informazioni:
+        Dim Passi(0 To 361, 0 To 1) As Integer '361 punti, 2 informazioni:
         'Numero della mossa /
         'Tratto
         Dim Eliminazione(0 To 18, 0 To 18, 0 To 1) As Integer '19x19 intersezioni, 2 informazioni:
-        Dim Cattura(0 To 361, 0 To 3) As Integer  '361 catture, 4 informazioni:
+        Dim Ripetizioni(0 To 361, 0 To 3) As Integer  '361 ripetizioni, 4 informazioni:
         'Numero della mossa /
         'Tratto /
         'Numero della mossa evidenziata /
@@ -68,7 +68,7 @@ Partial Public Class frmMain
         CoordFont = New System.Drawing.Font("Arial", 25 * MargineBordo / 102, System.Drawing.FontStyle.Bold)
 
         BrushLightGrey = New SolidBrush(Color.FromArgb(224, 224, 224))
-        BrushGrey = New SolidBrush(Color.FromArgb(I_PietraDaEliminare, I_PietraDaEliminare, I_PietraDaEliminare))
+        BrushGrey = New SolidBrush(Color.FromArgb(128, 128, 128))
         ' The pen width is margin / 22.5, about 6.58 pixels for a margin of 148.
         PenGrid = New Pen(Color.Black, PosteriorEstremita)
         PenGrid.Alignment = Drawing2D.PenAlignment.Center
@@ -90,7 +90,7 @@ Partial Public Class frmMain
         End If
         'Ripetizioni
         MoveCount = 0
-        C2 = 0
+        NumeroRipetizioni = 0
         Count = 0
         ' The trailing separator lets the last move be cut like the others. With no moves the text
         ' is just ";", InStr finds nothing and the loop ends at once.
@@ -104,15 +104,15 @@ Partial Public Class frmMain
                 KifuText = Strings.Right(KifuText, Len(KifuText) - Len(KifuLine))
                 ' Anything not starting ";B[" is taken as White.
                 If Strings.Left(KifuLine, 3) = ";B[" Then
-                    A1 = 0
+                    Tratto = 0
                 Else
-                    A1 = 1
+                    Tratto = 1
                 End If
-                ' A move with empty coordinates is a pass. Passes go to Ripetizione and still
+                ' A move with empty coordinates is a pass. Passes go to Passi and still
                 ' advance MoveCount, so later move numbers count them.
                 If Strings.Right(KifuLine, 2) = "[]" Then
-                    Ripetizione(Count, 0) = MoveCount + 1
-                    Ripetizione(Count, 1) = A1
+                    Passi(Count, 0) = MoveCount + 1
+                    Passi(Count, 1) = Tratto
                     Count += 1
                 Else
                     ' Coordinates are lowercase letters in the 4th and 5th characters, with "a" as
@@ -122,16 +122,16 @@ Partial Public Class frmMain
                     'Se c'è già una pietra non è possibile una ripetizione: bisogna cancellare prima
                     If Eliminazione(X, Y, 0) = 0 Then
                         Eliminazione(X, Y, 0) = MoveCount + 1
-                        Eliminazione(X, Y, 1) = A1
+                        Eliminazione(X, Y, 1) = Tratto
                     Else
                         ' The point keeps the number of its first stone. Each later play there is
                         ' stored with that first stone's number and colour, to be listed under the
                         ' repetitions.
-                        Cattura(C2, 0) = MoveCount + 1
-                        Cattura(C2, 1) = A1
-                        Cattura(C2, 2) = Eliminazione(X, Y, 0)
-                        Cattura(C2, 3) = Eliminazione(X, Y, 1)
-                        C2 += 1
+                        Ripetizioni(NumeroRipetizioni, 0) = MoveCount + 1
+                        Ripetizioni(NumeroRipetizioni, 1) = Tratto
+                        Ripetizioni(NumeroRipetizioni, 2) = Eliminazione(X, Y, 0)
+                        Ripetizioni(NumeroRipetizioni, 3) = Eliminazione(X, Y, 1)
+                        NumeroRipetizioni += 1
                     End If
                 End If
             Else
@@ -143,16 +143,16 @@ Partial Public Class frmMain
         ' by each section's reserved height; with margin 148 and DG 19 it starts at 3255.
         C1 = MargineBordo * (3 + DG) - 1
         'Altezza dello spazio occupato dalle ripetizioni
-        If C2 <= (DG * DG - 112 * DG + 2127) \ 24 - 5 * Math.Sign(Count) Then
+        If NumeroRipetizioni <= (DG * DG - 112 * DG + 2127) \ 24 - 5 * Math.Sign(Count) Then
             'Spaziatura fissa tra le ripetizioni su 5 colonne
-            AltezzaSpazioRipetizioni = CInt((1.2 + 1.25 * ((C2 - 1) \ 5)) * MargineBordo) * Math.Sign(C2)
+            AltezzaSpazioRipetizioni = CInt((1.2 + 1.25 * ((NumeroRipetizioni - 1) \ 5)) * MargineBordo) * Math.Sign(NumeroRipetizioni)
         Else
             'Spaziatura variabile tra le ripetizioni su 8 colonne
-            AltezzaSpazioRipetizioni = 1.25 * ((C2 - 1) \ 8 + 1.8 + Math.Sign(Count) / 2) * TextRenderer.MeasureText("0,", BoardFont).Height
+            AltezzaSpazioRipetizioni = 1.25 * ((NumeroRipetizioni - 1) \ 8 + 1.8 + Math.Sign(Count) / 2) * TextRenderer.MeasureText("0,", BoardFont).Height
         End If
         ' Passes sit 14 to a row, and Sign(Count) makes the space zero when there are none. 20
         ' passes with margin 148 take (1.5 + 1.25) * 148 = 407 pixels.
-        AltezzaSpazioPass = CInt((1.5 + 1.25 * ((Count - 1) \ H_PochiCerchiTrovati)) * MargineBordo) * Math.Sign(Count)
+        AltezzaSpazioPass = CInt((1.5 + 1.25 * ((Count - 1) \ 14)) * MargineBordo) * Math.Sign(Count)
         'Larghezza del Kifu
         KifuWidth = Int(21.5 * MargineBordo)
         ' Matching parity makes the gap to the requested width even, so the two borders are equal
@@ -181,7 +181,7 @@ Partial Public Class frmMain
             Grafica.DrawLine(PenGrid, (45 - 2 * DG) * MargineBordo / 4, 7 * MargineBordo / 4 + X * MargineBordo, (45 - 2 * DG) * MargineBordo / 4 + DG1 * MargineBordo, 7 * MargineBordo / 4 + X * MargineBordo)
         Next X 'Giro griglia
         ''ELEMENTI DELLA LAVAGNA
-        Raggio = (DG * DG - H_OrdineVerticiSballato * DG + 107) \ 40
+        Raggio = (DG * DG - 12 * DG + 107) \ 40
         ' Raggio is the star-point distance from the centre in grid steps: 6 for DG 19, 3 for 13
         ' and 2 for 9.
         For X = -Raggio To Raggio Step Raggio
@@ -224,42 +224,42 @@ Partial Public Class frmMain
             Next
         Next
         'Ripetizioni
-        If C2 > 0 Then
+        If NumeroRipetizioni > 0 Then
             ' C1 moves to the bottom of the reserved space, and the rows are placed upward from
             ' it.
             C1 = C1 + AltezzaSpazioRipetizioni
             ' This test must stay identical to the one used for AltezzaSpazioRipetizioni, or the
             ' rows no longer fit the reserved height. For DG 19 it allows 15 repetitions, or 10
             ' when there are passes; DG 13 allows 35 and DG 9 allows 50.
-            If C2 <= (DG * DG - 112 * DG + 2127) \ 24 - 5 * Math.Sign(Count) Then
-                Grafica.DrawString(D("Repetitions:", -1), BoardFont, Brushes.Black, 33 * MargineBordo / 32, C1 - ((0.5 + 1.25 * ((C2 - 1) \ 5)) * MargineBordo) - TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height)
-                For X = 0 To C2 - 1
+            If NumeroRipetizioni <= (DG * DG - 112 * DG + 2127) \ 24 - 5 * Math.Sign(Count) Then
+                Grafica.DrawString(D("Repetitions:", -1), BoardFont, Brushes.Black, 33 * MargineBordo / 32, C1 - ((0.5 + 1.25 * ((NumeroRipetizioni - 1) \ 5)) * MargineBordo) - TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height)
+                For X = 0 To NumeroRipetizioni - 1
                     ' Each repetition shows the played stone, an arrow 0.8 margins to the right,
                     ' then the stone first at that point. Entries sit in 3.5-margin columns, five
                     ' to a row.
-                    DisegnaPietra(Grafica, BoardFont, PenGrid, (1.94921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((C2 - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), MargineBordo / 2, Cattura(X, 1), Cattura(X, 0), PosteriorEstremita)
-                    DisegnaPietra(Grafica, BoardFont, PenGrid, (3.54921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((C2 - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), MargineBordo / 2, Cattura(X, 3), Cattura(X, 2), PosteriorEstremita)
-                    DisegnaFrecciaKifu(Grafica, BoardFont, (2.74921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((C2 - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), PosteriorEstremita, False)
+                    DisegnaPietra(Grafica, BoardFont, PenGrid, (1.94921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((NumeroRipetizioni - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), MargineBordo / 2, Ripetizioni(X, 1), Ripetizioni(X, 0), PosteriorEstremita)
+                    DisegnaPietra(Grafica, BoardFont, PenGrid, (3.54921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((NumeroRipetizioni - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), MargineBordo / 2, Ripetizioni(X, 3), Ripetizioni(X, 2), PosteriorEstremita)
+                    DisegnaFrecciaKifu(Grafica, BoardFont, (2.74921875 + (X Mod 5) * 3.5) * MargineBordo + TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((NumeroRipetizioni - 1) \ 5)) * MargineBordo) + 1.25 * (X \ 5) * MargineBordo - (TextRenderer.MeasureText(D("Repetitions:", -1), BoardFont).Height / 2), PosteriorEstremita, False)
                 Next
             Else
-                A2 = C1 - (1.25 * ((C2 - 1) \ 8 + 2 + Math.Sign(Count) / 2) * TextRenderer.MeasureText("0,", BoardFont).Height)
+                A2 = C1 - (1.25 * ((NumeroRipetizioni - 1) \ 8 + 2 + Math.Sign(Count) / 2) * TextRenderer.MeasureText("0,", BoardFont).Height)
                 Grafica.DrawString(D("Repetitions:", -1), BoardFont, Brushes.Black, 33 * MargineBordo / 32, A2)
-                For X = 0 To C2 - 1
+                For X = 0 To NumeroRipetizioni - 1
                     ' Entries are separated by commas, and the last ends with a full stop.
-                    If X < C2 - 1 Then DoveMettoPunto = "," Else DoveMettoPunto = "."
+                    If X < NumeroRipetizioni - 1 Then DoveMettoPunto = "," Else DoveMettoPunto = "."
                     ' X And 7 is the column among eight per row, equal to X Mod 8 for these
                     ' non-negative indices.
-                    DisegnaRipetizioneText(Grafica, BoardFont, (843 * MargineBordo / 512) + 2.3745 * (X And 7) * MargineBordo, A2 + (1.25 * ((X \ 8) + 1) * TextRenderer.MeasureText("0,", BoardFont).Height), Cattura(X, 1), Cattura(X, 0), Cattura(X, 3), Cattura(X, 2), PosteriorEstremita, DoveMettoPunto)
+                    DisegnaRipetizioneText(Grafica, BoardFont, (843 * MargineBordo / 512) + 2.3745 * (X And 7) * MargineBordo, A2 + (1.25 * ((X \ 8) + 1) * TextRenderer.MeasureText("0,", BoardFont).Height), Ripetizioni(X, 1), Ripetizioni(X, 0), Ripetizioni(X, 3), Ripetizioni(X, 2), PosteriorEstremita, DoveMettoPunto)
                 Next
             End If
         End If
         'Pass
         If Count > 0 Then
             C1 = C1 + AltezzaSpazioPass
-            Grafica.DrawString(D("Passes:", -1), BoardFont, Brushes.Black, 33 * MargineBordo / 32, C1 - ((0.5 + 1.25 * ((Count - 1) \ H_PochiCerchiTrovati)) * MargineBordo) - TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Height)
+            Grafica.DrawString(D("Passes:", -1), BoardFont, Brushes.Black, 33 * MargineBordo / 32, C1 - ((0.5 + 1.25 * ((Count - 1) \ 14)) * MargineBordo) - TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Height)
             For X = 0 To Count - 1
                 ' Passes are laid out 14 to a row, 1.2893 margins apart.
-                DisegnaPietra(Grafica, BoardFont, PenGrid, (1.75 + (X Mod H_PochiCerchiTrovati) * 1.2893) * MargineBordo + TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((Count - 1) \ H_PochiCerchiTrovati)) * MargineBordo) + 1.25 * (X \ H_PochiCerchiTrovati) * MargineBordo - (TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Height / 2), MargineBordo / 2, Ripetizione(X, 1), Ripetizione(X, 0), PosteriorEstremita) 'Pass
+                DisegnaPietra(Grafica, BoardFont, PenGrid, (1.75 + (X Mod 14) * 1.2893) * MargineBordo + TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Width, C1 - ((0.5 + 1.25 * ((Count - 1) \ 14)) * MargineBordo) + 1.25 * (X \ 14) * MargineBordo - (TextRenderer.MeasureText(D("Passes:", -1), BoardFont).Height / 2), MargineBordo / 2, Passi(X, 1), Passi(X, 0), PosteriorEstremita) 'Pass
             Next
         End If
         'Linea tra goban e note

@@ -22,15 +22,15 @@ Partial Public Class frmMain
     ''' reused; the two early returns leave it untouched.
     ''' </summary>
     Private Function SaveVK(ByRef Esistente As Boolean) As String
-        Dim S, It, NomeFile, Testa As String
-        Dim L As Double
+        Dim S, TestoVK, NomeFile, Testa As String
+        Dim Valore As Double
         Dim SD As String()
         Dim I, j As Integer
         Dim PT As Point3D
-        Dim file2 As TextWriter
+        Dim NuovoFileVK As TextWriter
         Dim FS As TextReader
 
-        It = "[VideoKifu by GardeVex & Mario Welnoria]" & vbCrLf
+        TestoVK = "[VideoKifu by GardeVex & Mario Welnoria]" & vbCrLf
 
         ' At least two rows are needed; positions are rows 0 to Count-2, and Count-1 is also the
         ' tag that opens the state section.
@@ -49,123 +49,123 @@ Partial Public Class frmMain
         ' versione
         Esistente = False
 
-        It &= D("VK version: ", -1) & Versione
+        TestoVK &= D("VK version: ", -1) & Versione
         If optIT.Checked Then
-            It &= "-IT" & vbCrLf
+            TestoVK &= "-IT" & vbCrLf
         Else
-            It &= "-EN" & vbCrLf
+            TestoVK &= "-EN" & vbCrLf
         End If
-        ' Analisi 0 records the source name; otherwise the name derived for the .mp4.
-        If Analisi = 0 Then
-            It &= D("Video file: ", -1) & NomeSorgenteVideo & vbCrLf
+        ' A file source records the source name; otherwise the name derived for the .mp4.
+        If Analisi = A_File Then
+            TestoVK &= D("Video file: ", -1) & NomeSorgenteVideo & vbCrLf
         Else
-            It &= D("Video file: ", -1) & NomeFileCompleto(".mp4", False) & vbCrLf
+            TestoVK &= D("Video file: ", -1) & NomeFileCompleto(".mp4", False) & vbCrLf
         End If
-        It &= D("Tracking .: ", -1)
+        TestoVK &= D("Tracking .: ", -1)
         If chkDisableTracking.Checked Then
-            It &= D("Manual", -1) & vbCrLf
+            TestoVK &= D("Manual", -1) & vbCrLf
         Else
-            It &= D("Automatic", -1) & vbCrLf
+            TestoVK &= D("Automatic", -1) & vbCrLf
         End If
-        It &= D("Spacing ..: ", -1)
+        TestoVK &= D("Spacing ..: ", -1)
         If SpaziaturaHT Then
-            It = It & D("Computed", -1) & vbCrLf
+            TestoVK = TestoVK & D("Computed", -1) & vbCrLf
         Else
-            It = It & D("Projective", -1) & vbCrLf
+            TestoVK = TestoVK & D("Projective", -1) & vbCrLf
         End If
-        It = It & D("Positions : ", -1) & Format(lstMosse.Rows.Count - 1) & vbCrLf
-        It = It & D("Goban ....: ", -1) & Format(DG) & "×" & Format(DG) & vbCrLf
+        TestoVK = TestoVK & D("Positions : ", -1) & Format(lstMosse.Rows.Count - 1) & vbCrLf
+        TestoVK = TestoVK & D("Goban ....: ", -1) & Format(DG) & "×" & Format(DG) & vbCrLf
 
-        It = It & D("Colour ...: ", -1) & Format(GobanRGB.R, "000") & "-" & Format(GobanRGB.G, "000") & "-" & Format(GobanRGB.B, "000") & vbCrLf
+        TestoVK = TestoVK & D("Colour ...: ", -1) & Format(GobanRGB.R, "000") & "-" & Format(GobanRGB.G, "000") & "-" & Format(GobanRGB.B, "000") & vbCrLf
         ' In screenshot mode or without a capture device, focus and zoom are saved as -1 and the
         ' resolution comes from the window rectangle.
         If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
-            L = -1
+            Valore = -1
         Else
-            L = CaptureZ.GetCaptureProperty(CapProp.Focus)
+            Valore = CaptureZ.GetCaptureProperty(CapProp.Focus)
         End If
-        It = It & D("CamFocus .: ", -1) & Format(L) & vbCrLf
+        TestoVK = TestoVK & D("CamFocus .: ", -1) & Format(Valore) & vbCrLf
         If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
-            L = WinRect.Right - WinRect.Left
+            Valore = WinRect.Right - WinRect.Left
         Else
-            L = CaptureZ.GetCaptureProperty(CapProp.FrameWidth)
+            Valore = CaptureZ.GetCaptureProperty(CapProp.FrameWidth)
         End If
-        It = It & D("CamResH ..: ", -1) & Format(L) & vbCrLf
+        TestoVK = TestoVK & D("CamResH ..: ", -1) & Format(Valore) & vbCrLf
         If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
-            L = WinRect.Bottom - WinRect.Top
+            Valore = WinRect.Bottom - WinRect.Top
         Else
-            L = CaptureZ.GetCaptureProperty(CapProp.FrameHeight)
+            Valore = CaptureZ.GetCaptureProperty(CapProp.FrameHeight)
         End If
-        It = It & D("CamResV ..: ", -1) & Format(L) & vbCrLf
-        It = It & D("CamShiftH : ", -1) & Format(Offset.X) & vbCrLf
-        It = It & D("CamShiftV : ", -1) & Format(Offset.Y) & vbCrLf
-        It = It & D("CamSizeH .: ", -1) & Format(Ritaglio.Width) & vbCrLf
-        It = It & D("CamSizeV .: ", -1) & Format(Ritaglio.Height) & vbCrLf
+        TestoVK = TestoVK & D("CamResV ..: ", -1) & Format(Valore) & vbCrLf
+        TestoVK = TestoVK & D("CamShiftH : ", -1) & Format(Offset.X) & vbCrLf
+        TestoVK = TestoVK & D("CamShiftV : ", -1) & Format(Offset.Y) & vbCrLf
+        TestoVK = TestoVK & D("CamSizeH .: ", -1) & Format(Ritaglio.Width) & vbCrLf
+        TestoVK = TestoVK & D("CamSizeV .: ", -1) & Format(Ritaglio.Height) & vbCrLf
         If (SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) Or IsNothing(CaptureZ) Then
-            L = -1
+            Valore = -1
         Else
-            L = CaptureZ.GetCaptureProperty(CapProp.Zoom)
+            Valore = CaptureZ.GetCaptureProperty(CapProp.Zoom)
         End If
-        It = It & D("CamZoom ..: ", -1) & Format(L) & vbCrLf
-        It = It & D("Rotation .: ", -1) & Format(cboRotazione.SelectedIndex) & vbCrLf
+        TestoVK = TestoVK & D("CamZoom ..: ", -1) & Format(Valore) & vbCrLf
+        TestoVK = TestoVK & D("Rotation .: ", -1) & Format(cboRotazione.SelectedIndex) & vbCrLf
         If chkUSM.Checked Then
-            It = It & D("USMFilter : ", -1) & D("Enabled", -1) & vbCrLf
+            TestoVK = TestoVK & D("USMFilter : ", -1) & D("Enabled", -1) & vbCrLf
         Else
-            It = It & D("USMFilter : ", -1) & D("Disabled", -1) & vbCrLf
+            TestoVK = TestoVK & D("USMFilter : ", -1) & D("Disabled", -1) & vbCrLf
         End If
-        It = It & D("USMAmount : ", -1) & Trim(txtFattore.Text) & vbCrLf
-        It = It & D("USMRadius : ", -1) & Trim(txtRaggio.Text) & vbCrLf
-        It = It & D("USMThrshld: ", -1) & Trim(txtSoglia.Text) & vbCrLf
-        ' Always written as 6, not read from the source.
-        It = It & D("VirtualFPS: ", -1) & Format(6) & vbCrLf
-        It = It & D("VKTV ID ..: ", -1) & VKTV.GameID & vbCrLf & vbCrLf
-        It = It & "[" & D("Game details", -1) & "]" & vbCrLf
-        It = It & D("White ....: ", -1) & txtBianco.Text & vbCrLf
-        It = It & D("White rank: ", -1) & cboRankBianco.Text & vbCrLf
-        It = It & D("White team: ", -1) & txtTeamBianco.Text & vbCrLf
-        It = It & D("Black ....: ", -1) & txtNero.Text & vbCrLf
-        It = It & D("Black rank: ", -1) & cboRankNero.Text & vbCrLf
-        It = It & D("Black team: ", -1) & txtTeamNero.Text & vbCrLf
-        It = It & D("Komi .....: ", -1) & cboKomi.Text & vbCrLf
-        It = It & D("Handicap .: ", -1) & cboHandicap.Text & vbCrLf
-        It = It & D("Rules ....: ", -1) & Regole.Nome & vbCrLf
+        TestoVK = TestoVK & D("USMAmount : ", -1) & Trim(txtFattore.Text) & vbCrLf
+        TestoVK = TestoVK & D("USMRadius : ", -1) & Trim(txtRaggio.Text) & vbCrLf
+        TestoVK = TestoVK & D("USMThrshld: ", -1) & Trim(txtSoglia.Text) & vbCrLf
+        ' Always written as FPSE, not read from the source.
+        TestoVK = TestoVK & D("VirtualFPS: ", -1) & Format(FPSE) & vbCrLf
+        TestoVK = TestoVK & D("VKTV ID ..: ", -1) & VKTV.GameID & vbCrLf & vbCrLf
+        TestoVK = TestoVK & "[" & D("Game details", -1) & "]" & vbCrLf
+        TestoVK = TestoVK & D("White ....: ", -1) & txtBianco.Text & vbCrLf
+        TestoVK = TestoVK & D("White rank: ", -1) & cboRankBianco.Text & vbCrLf
+        TestoVK = TestoVK & D("White team: ", -1) & txtTeamBianco.Text & vbCrLf
+        TestoVK = TestoVK & D("Black ....: ", -1) & txtNero.Text & vbCrLf
+        TestoVK = TestoVK & D("Black rank: ", -1) & cboRankNero.Text & vbCrLf
+        TestoVK = TestoVK & D("Black team: ", -1) & txtTeamNero.Text & vbCrLf
+        TestoVK = TestoVK & D("Komi .....: ", -1) & cboKomi.Text & vbCrLf
+        TestoVK = TestoVK & D("Handicap .: ", -1) & cboHandicap.Text & vbCrLf
+        TestoVK = TestoVK & D("Rules ....: ", -1) & Regole.Nome & vbCrLf
         ' The five values are joined with no separator, so their order is the format.
-        It = It & D("Details ..: ", -1) & Bool01(Regole.ConteggioTerritorio) & Bool01(Regole.SuicidioAmmesso) & Format(Regole.Ko, "00") & Bool01(Regole.HandicapInHoshi) & Bool01(Regole.IllecitoSconfitta) & vbCrLf
-        It = It & D("Main time : ", -1) & txtTempo.Text & vbCrLf
-        It = It & D("Byo-yomi .: ", -1) & txtByoyomi.Text & vbCrLf
-        It = It & D("Result ...: ", -1) & cboEsito.Text & vbCrLf
-        It = It & D("Place ....: ", -1) & txtLuogo.Text & vbCrLf
-        It = It & D("Date .....: ", -1) & txtData.Text & vbCrLf
-        It = It & D("Event ....: ", -1) & txtEvento.Text & vbCrLf
-        It = It & D("Round ....: ", -1) & txtTurno.Text & vbCrLf
-        It = It & D("Game name : ", -1) & txtTitolo.Text & vbCrLf
+        TestoVK = TestoVK & D("Details ..: ", -1) & Bool01(Regole.ConteggioTerritorio) & Bool01(Regole.SuicidioAmmesso) & Format(Regole.Ko, "00") & Bool01(Regole.HandicapInHoshi) & Bool01(Regole.IllecitoSconfitta) & vbCrLf
+        TestoVK = TestoVK & D("Main time : ", -1) & txtTempo.Text & vbCrLf
+        TestoVK = TestoVK & D("Byo-yomi .: ", -1) & txtByoyomi.Text & vbCrLf
+        TestoVK = TestoVK & D("Result ...: ", -1) & cboEsito.Text & vbCrLf
+        TestoVK = TestoVK & D("Place ....: ", -1) & txtLuogo.Text & vbCrLf
+        TestoVK = TestoVK & D("Date .....: ", -1) & txtData.Text & vbCrLf
+        TestoVK = TestoVK & D("Event ....: ", -1) & txtEvento.Text & vbCrLf
+        TestoVK = TestoVK & D("Round ....: ", -1) & txtTurno.Text & vbCrLf
+        TestoVK = TestoVK & D("Game name : ", -1) & txtTitolo.Text & vbCrLf
 
         For I = 0 To lstMosse.Rows.Count - 2
-            It = It & SaveVKNuovoFrame(I) & vbCrLf
+            TestoVK = TestoVK & SaveVKNuovoFrame(I) & vbCrLf
         Next
-        It = It & vbCrLf & vbCrLf & vbCrLf
+        TestoVK = TestoVK & vbCrLf & vbCrLf & vbCrLf
 
         ' pezzi catturati
-        It = It & "[" & Format(lstMosse.Rows.Count - 1) & "]" & vbCrLf
-        It = It & D("Captured .: ", -1)
+        TestoVK = TestoVK & "[" & Format(lstMosse.Rows.Count - 1) & "]" & vbCrLf
+        TestoVK = TestoVK & D("Captured .: ", -1)
         For Each PT In Catturate
-            It = It & Format(PT.P.X, "00") & ";" & Format(PT.P.Y, "00") & "|"
+            TestoVK = TestoVK & Format(PT.P.X, "00") & ";" & Format(PT.P.Y, "00") & "|"
         Next
         ' Drops the trailing separator; with no captures the line ends at the label and is left as
         ' is.
-        If It.EndsWith("|") Then It = Strings.Left(It, Len(It) - 1)
-        It = It & vbCrLf
-        It = It & D("Counting .: ", -1) & Format(Conteggio) & vbCrLf
+        If TestoVK.EndsWith("|") Then TestoVK = Strings.Left(TestoVK, Len(TestoVK) - 1)
+        TestoVK = TestoVK & vbCrLf
+        TestoVK = TestoVK & D("Counting .: ", -1) & Format(Conteggio) & vbCrLf
 
         ' indice fotogrammi
-        It = It & D("Frame ....: ", -1) & Format(Math.Max(OldFrame, IndiceFotogramma())) & vbCrLf
+        TestoVK = TestoVK & D("Frame ....: ", -1) & Format(Math.Max(OldFrame, IndiceFotogramma())) & vbCrLf
 
         ' stato partita
-        It = It & D("Phase ....: ", -1) & Format(Fase) & vbCrLf
-        It = It & D("MoveStatus: ", -1) & StatoMosse & vbCrLf
+        TestoVK = TestoVK & D("Phase ....: ", -1) & Format(Fase) & vbCrLf
+        TestoVK = TestoVK & D("MoveStatus: ", -1) & StatoMosse & vbCrLf
 
         ' tempo di Inizio analisi
-        It = It & D("TotalTime : ", -1) & Format(InizioAnalisi.ToUniversalTime.Year, "0000") & "-" & Format(InizioAnalisi.ToUniversalTime.Month, "00") & "-" &
+        TestoVK = TestoVK & D("TotalTime : ", -1) & Format(InizioAnalisi.ToUniversalTime.Year, "0000") & "-" & Format(InizioAnalisi.ToUniversalTime.Month, "00") & "-" &
                     Format(InizioAnalisi.ToUniversalTime.Day, "00") & "T" & Format(InizioAnalisi.ToUniversalTime.Hour, "00") & ":" &
                     Format(InizioAnalisi.ToUniversalTime.Minute, "00") & ":" & Format(InizioAnalisi.ToUniversalTime.Second, "00") & "Z/" &
                     "PT" & FormattaTempo(Now.Subtract(InizioAnalisi).TotalSeconds, False, True) & vbCrLf
@@ -179,16 +179,16 @@ Partial Public Class frmMain
                 S = S & Format(Goban(i * (DG1), j * (DG1)).X, "0000") & ";" & Format(Goban(i * (DG1), j * (DG1)).Y, "0000") & "|"
             Next
         Next
-        It = It & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
+        TestoVK = TestoVK & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
 
         ' verifica copia esistente
         On Error GoTo 40
 
         ' Testa runs up to and including the "[" of the "[N]" tag, N being the position count;
-        ' InStr is 1-based, so Left keeps that bracket. It covers settings, game details and every
+        ' InStr is 1-based, so Left keeps that bracket. TestoVK covers settings, game details and every
         ' frame block, but not captures, counting, frame, phase, time or vertices, so a file
         ' differing only there still counts as the same game.
-        Testa = Strings.Left(It, InStr(It, "[" & Format(lstMosse.Rows.Count - 1) & "]"))
+        Testa = Strings.Left(TestoVK, InStr(TestoVK, "[" & Format(lstMosse.Rows.Count - 1) & "]"))
         SD = Directory.GetFiles(Path.GetDirectoryName(NomeFileCompleto(".vk", False)), "*.vk")
         ' Exchange sort in the shell's natural string order, so "game2.vk" comes before
         ' "game10.vk" and the first match in that order is the one reused. An empty folder gives
@@ -221,10 +221,10 @@ Partial Public Class frmMain
 
         ' crea file su FS
         If Esistente = False Then
-            file2 = File.CreateText(NomeFile)
-            file2.Write(It)
-            file2.Flush()
-            file2.Close()
+            NuovoFileVK = File.CreateText(NomeFile)
+            NuovoFileVK.Write(TestoVK)
+            NuovoFileVK.Flush()
+            NuovoFileVK.Close()
         End If
 
         ' torna al chiamante
@@ -235,7 +235,7 @@ Partial Public Class frmMain
 40:     S = " " & D("Error", -1) & " " & Err.Number & ":" & vbCrLf & Err.Description & vbCrLf & vbCrLf &
                D("It is impossible to save the analysis of the game.", -1)
         If Not IsNothing(FS) Then FS.Dispose()
-        If Not IsNothing(file2) Then file2.Dispose()
+        If Not IsNothing(NuovoFileVK) Then NuovoFileVK.Dispose()
         If File.Exists(NomeFile) Then Kill(NomeFile)
         On Error GoTo 0
 
@@ -243,17 +243,17 @@ Partial Public Class frmMain
     End Function
 
     Private Function SaveVKNuovoFrame(ByVal n As Integer) As String
-        Dim l, S, It As String
+        Dim l, S, TestoFrame As String
         Dim SH As Boolean = False
         Dim I, j As Integer
 
         S = ""
-        It = "" & vbCrLf & vbCrLf & vbCrLf
+        TestoFrame = "" & vbCrLf & vbCrLf & vbCrLf
 
         ' numero e informazioni sulla mossa corrente
-        It = It & "[" & Format(n) & "]" & vbCrLf
-        It = It & D("Frame ....: ", -1) & Format(Partita.Fotogramma(n)) & vbCrLf
-        It = It & D("Move .....: ", -1) & Format(NumeroMossa(n), "000") & ":" & XY2Go(Partita.Mossa(n).X, Partita.Mossa(n).Y, -1) & " (" & Format(Partita.Mossa(n).X) & ";" & Format(Partita.Mossa(n).Y) & ")" & vbCrLf
+        TestoFrame = TestoFrame & "[" & Format(n) & "]" & vbCrLf
+        TestoFrame = TestoFrame & D("Frame ....: ", -1) & Format(Partita.Fotogramma(n)) & vbCrLf
+        TestoFrame = TestoFrame & D("Move .....: ", -1) & Format(NumeroMossa(n), "000") & ":" & XY2Go(Partita.Mossa(n).X, Partita.Mossa(n).Y, -1) & " (" & Format(Partita.Mossa(n).X) & ";" & Format(Partita.Mossa(n).Y) & ")" & vbCrLf
 
         ' riferimento degli ultimi 4 vertici della griglia
         For j = 0 To 1
@@ -268,11 +268,11 @@ Partial Public Class frmMain
                 S = S & Format(Partita.Vertici(i, j, n).X, "0000") & ";" & Format(Partita.Vertici(i, j, n).Y, "0000") & "|"
             Next
         Next
-        It = It & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
-        It = It & D("Warnings .: ", -1) & Format(Partita.Avvisi(n)) & vbCrLf
+        TestoFrame = TestoFrame & D("Vertices .: ", -1) & Strings.Left(S, Len(S) - 1) & vbCrLf
+        TestoFrame = TestoFrame & D("Warnings .: ", -1) & Format(Partita.Avvisi(n)) & vbCrLf
 
         ' spaziatura solo in caso di tracking automatico
-        It = It & D("Spacings .: ", -1)
+        TestoFrame = TestoFrame & D("Spacings .: ", -1)
 
         ' Exit For leaves only the inner loop; SH stays True anyway.
         If n > 0 Then
@@ -293,16 +293,16 @@ Partial Public Class frmMain
 
         If SH Then
             ' scrive su file solo se il frame possiede spaziatura diversa da quello precedente
-            It = It & vbCrLf
+            TestoFrame = TestoFrame & vbCrLf
             For j = 0 To 3
                 S = "  "
                 For i = 1 To DG1
                     S = S & " " & Format(Partita.SpaziHT(i, j, n), "000000")
                 Next
-                It = It & S & vbCrLf
+                TestoFrame = TestoFrame & S & vbCrLf
             Next
         Else
-            It = It & D("Unchanged", -1) & vbCrLf
+            TestoFrame = TestoFrame & D("Unchanged", -1) & vbCrLf
         End If
 
         ' scrive su file la goKifu
@@ -310,7 +310,7 @@ Partial Public Class frmMain
         For i = 1 To DG
             l = l & " " & Mid(Coordinate, i, 1)
         Next
-        It = It & l & vbCrLf
+        TestoFrame = TestoFrame & l & vbCrLf
         For j = 0 To DG1
             ' Rows are numbered from the top down: on 19×19, j=0 is "19" and j=18 is "01".
             l = Format(DG - j, "00") & " "
@@ -353,29 +353,29 @@ Partial Public Class frmMain
                         End If
                 End Select
             Next i
-            It = It & l & Format(DG - j, "00") & vbCrLf
+            TestoFrame = TestoFrame & l & Format(DG - j, "00") & vbCrLf
         Next j
         l = "  "
         For i = 1 To DG
             l = l & " " & Mid(Coordinate, i, 1)
         Next
-        It = It & l
-        Return It
+        TestoFrame = TestoFrame & l
+        Return TestoFrame
     End Function
 
     Public Function SaveVKTV(ByVal Terminare As Boolean, ByVal Async As Boolean) As String
-        Dim it As String
-        it = ""
+        Dim Esito As String
+        Esito = ""
 
-        ' Finishing, a loaded .vk or Status 4 bypass the minimum-positions check below; Terminare
+        ' Finishing, a loaded .vk or the end of the analysis bypass the minimum-positions check below; Terminare
         ' serves nothing else.
-        Terminare = Terminare Or CaricatoVK Or (Status = 4)
+        Terminare = Terminare Or CaricatoVK Or (Status = S_End)
         If (lstMosse.Rows.Count < 2) And (Terminare = False) Then
-            Return it
+            Return Esito
         End If
 
         If String.IsNullOrEmpty(VKTV.GameID) Then
-            Return it
+            Return Esito
 
         Else
 
@@ -395,8 +395,8 @@ Partial Public Class frmMain
 
             ' Index 5 uses the rule set's own name instead of a translated key; both branches end
             ' with "]".
-            If cboRegoleV.SelectedIndex <> 5 Then
-                VKTVstrings(5) = D(DKey(cboRegoleV.Text, L), 0) & "]"
+            If cboRegoleV.SelectedIndex <> R_Personalizzato Then
+                VKTVstrings(5) = D(DKey(cboRegoleV.Text, L), en) & "]"
             Else
                 VKTVstrings(5) = Regole.Nome & "]"
             End If
@@ -406,13 +406,13 @@ Partial Public Class frmMain
         ' VKTVstarter gives.
         If Async Then
             tmrVKTV.Enabled = True
-            Return it
+            Return Esito
 
         Else
             Cursor = Cursors.WaitCursor
-            it = VKTVstarter()
+            Esito = VKTVstarter()
             Cursor = Cursors.Default
-            Return it
+            Return Esito
         End If
 
     End Function
@@ -423,12 +423,12 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub SceltaPosizioneNero()
         cmdPosizioneNero.Visible = True
-        DisegnaPosN(Status = 4)
+        DisegnaPosN(Status = S_End)
 
         Do While cmdPosizioneNero.Visible
             System.Windows.Forms.Application.DoEvents()
             ' Pause in milliseconds between message pumps.
-            Thread.Sleep(H_PochiCentriTrovati)
+            Thread.Sleep(Pausa)
         Loop
     End Sub
 
@@ -487,9 +487,7 @@ Partial Public Class frmMain
     ''' the two sides. P1=(0,0), P2=(1,0), P=(0,1) gives 1.
     ''' </summary>
     Private Function Semipiano(ByVal P1 As Drawing.PointF, ByVal P2 As Drawing.PointF, ByVal P As Drawing.PointF) As Integer
-        Dim s As Integer
-        s = Math.Sign((P2.X - P1.X) * (P.Y - P1.Y) - (P2.Y - P1.Y) * (P.X - P1.X))
-        Return s
+        Return Math.Sign((P2.X - P1.X) * (P.Y - P1.Y) - (P2.Y - P1.Y) * (P.X - P1.X))
     End Function
 
     ''' <summary>

@@ -14,9 +14,6 @@ Partial Public Class frmMain
  Private Const LatoTachimetroMinimo As Integer = 164         'Larghezza minima dell'icona per visualizzare il tachimetro.
  Private Const I_MascheraBitAvvisi As Integer = 923
 
-'                                             '-1 = Disattivato
-'                                             ' 0 = Video da file
-'                                             ' 1 = Video live
 
  Private Sub SorgenteVideo(AttivaVideo As Boolean)
   If CaptureZ IsNot Nothing Then
@@ -31,14 +28,13 @@ Partial Public Class frmMain
     NomeSorgenteVideo = txtFile.Text
     ' The last frame index is floored at 0. For example, 300 frames gives "/299", and a count of 0
     ' or 1 gives "/0".
-    Dim V As Integer = Max(CInt(CaptureZ.GetCaptureProperty(CapProp.FrameCount)) - 1, 0)
-    FrameTotali = "/" & Format(V, "#,###,###,##0")
+    FrameTotali = "/" & Format(Max(CInt(CaptureZ.GetCaptureProperty(CapProp.FrameCount)) - 1, 0), "#,###,###,##0")
     ' A file reporting at most one frame is treated as having no usable video, and the source is
     ' deactivated.
     If FrameTotali = "/0" Then   'Forse è un m4a ?
      AttivaVideo = SorgenteVideoDisattiva(False)
     Else
-     Analisi = 0
+     Analisi = A_File
      Text = NomeSorgenteVideo & " - VideoKifu by Luca Rossi & Paolo Bruni"
      ' After a .vk load, the timer stays off and the frame counter is kept.
      If Not CaricatoVK Then
@@ -79,7 +75,7 @@ Partial Public Class frmMain
       End If
       NomeSorgenteVideo = SelectedWebcam
       If (SelectedWebcam = D("IP camera", -1) Or SelectedWebcam = D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1)) And CBool(txtWebcam.Tag) Then NomeSorgenteVideo &= " (" & txtWebcam.Text & ")"
-      Analisi = 1
+      Analisi = A_Stream
       tmrVideo.Enabled = True
       CalcolaRitaglio()
      End If
@@ -102,19 +98,19 @@ Partial Public Class frmMain
     picIcona.Image = picIcona.InitialImage
    End If
   End If
-  If AttivaVideo AndAlso Fase = 0 AndAlso DR(0) > 0 Then BarraDiStato(D("Looking for goban position.", -1), False, False)
+  If AttivaVideo AndAlso Fase = F_RiconoscimentoGriglia AndAlso DR(0) > 0 Then BarraDiStato(D("Looking for goban position.", -1), False, False)
   ' And binds tighter than Or. This reads (CaricatoVK And file) Or (CaricatoVK And webcam And
   ' AttivaVideo).
   cmdElabora.Enabled = CaricatoVK And optFile.Checked Or CaricatoVK And optWebcam.Checked And AttivaVideo
   cmdArresta.Enabled = cmdElabora.Enabled
-  cmdGriglia.Enabled = AttivaVideo And Status < 3
-  If Status = 0 Then OldFrame = -1
-  If Fase = 0 Then FrameEsaminati = 0
+  cmdGriglia.Enabled = AttivaVideo And Status < S_Kifu
+  If Status = S_Start Then OldFrame = -1
+  If Fase = F_RiconoscimentoGriglia Then FrameEsaminati = 0
   InizioAnalisi = Now
  End Sub
 
  Private Function SorgenteVideoDisattiva(LiveFeed As Boolean) As Boolean
-  Analisi = -1
+  Analisi = A_NessunaSorgente
   FrameTotali = ""
   Text = "VideoKifu by Luca Rossi & Paolo Bruni"
   If LiveFeed Then
@@ -125,7 +121,7 @@ Partial Public Class frmMain
    optFile.Tag = ":"
    optFile.Text = D("&Video file:", -1)
   End If
-  If Fase = 0 AndAlso DR(0) > 0 Then BarraDiStato(D("Data entry and initialisations.", -1), False, False)
+  If Fase = F_RiconoscimentoGriglia AndAlso DR(0) > 0 Then BarraDiStato(D("Data entry and initialisations.", -1), False, False)
   picFrame.Image = picFrame.InitialImage
   ' This always returns False, so callers assign it to AttivaVideo.
   SorgenteVideoDisattiva = False
@@ -162,7 +158,7 @@ Partial Public Class frmMain
    bgwSalvaFrame.CancelAsync()
    Do While bgwSalvaFrame.IsBusy
     Application.DoEvents()
-    Thread.Sleep(H_PochiCentriTrovati)
+    Thread.Sleep(Pausa)
    Loop
   End If
   'Eliminazione del file temporaneo con la video registrazione della partita, se richiesta.
@@ -190,7 +186,7 @@ Partial Public Class frmMain
    ' Waits at most about 4 seconds, then continues closing even if the worker is still busy.
    Do While bgwSuperFunzione.IsBusy And Now.Subtract(Cronometro).Seconds < 4
     Application.DoEvents()
-    Thread.Sleep(H_PochiCentriTrovati)
+    Thread.Sleep(Pausa)
    Loop
   End If
   If bgwGrigliaAsincrona.IsBusy Then
@@ -198,10 +194,10 @@ Partial Public Class frmMain
    bgwGrigliaAsincrona.CancelAsync()
    Do While bgwGrigliaAsincrona.IsBusy And Now.Subtract(Cronometro).Seconds < 4
     Application.DoEvents()
-    Thread.Sleep(H_PochiCentriTrovati)
+    Thread.Sleep(Pausa)
    Loop
   End If
-  Status = 4
+  Status = S_End
   If VKTV.OGSGameID <> "" Then
    cmdScambiaPietre.Visible = False
    ' If the last chat message was already sent it is replaced. Otherwise the closing notice is
@@ -216,7 +212,7 @@ Partial Public Class frmMain
    ' keep being pumped.
    Do Until T.IsCompleted
     Application.DoEvents()
-    Thread.Sleep(H_PochiCentriTrovati)
+    Thread.Sleep(Pausa)
    Loop
   End If
   ChiusuraEffettuata = True
