@@ -262,13 +262,13 @@ Partial Public Class frmMain
         P0 = New Point(3, 3)
         r2MIN = -81
         r2MAX = 144
-        q = New Point(H_GobanFuoriDalFrame, H_GobanFuoriDalFrame)
+        q = New Point(13, 13)
 
-        ' Shift 1..8 moves the centre by DQ/8 toward one of the eight neighbours, e.g. DQ 40, x 2,
-        ' Shift 3 gives XCENTRO 3*40 + 5 = 125. Any other Shift leaves dx and dy at 0.
+        ' Shift 1..8 moves the centre by DQ/8 toward one of the eight neighbours, e.g. x 2 and
+        ' Shift 3 give XCENTRO 3*25 + 3 = 78. Any other Shift leaves dx and dy at 0.
         XCENTRO = (x + 1) * DQ + (dx * DQ) \ 8
         YCENTRO = (y + 1) * DQ + (dy * DQ) \ 8
-        ' On the top row, shift 1 moves by DQ/6 instead, e.g. DQ 40 gives (-40)\6 = -6.
+        ' On the top row, shift 1 moves by DQ/6 instead: (-25)\6 = -4.
         If y = 0 And Shift = 1 Then
             XCENTRO = (x + 1) * DQ + (dx * DQ) \ 6
             YCENTRO = (y + 1) * DQ + (dy * DQ) \ 6
@@ -291,11 +291,11 @@ Partial Public Class frmMain
 
         For l = YCENTRO - P0.Y To YCENTRO + P0.Y
             For k = XCENTRO - P0.X To XCENTRO + P0.X
-                For lMAX = Math.Max(0, l - H_OrdineVerticiSballato - 1) To Math.Min(l + H_OrdineVerticiSballato + 1, DQ * (DG + 1) - 1)
-                    For kMAX = Math.Max(0, k - H_OrdineVerticiSballato - 1) To Math.Min(k + H_OrdineVerticiSballato + 1, DQ * (DG + 1) - 1)
+                For lMAX = Math.Max(0, l - 12 - 1) To Math.Min(l + 12 + 1, DQ * (DG + 1) - 1)
+                    For kMAX = Math.Max(0, k - 12 - 1) To Math.Min(k + 12 + 1, DQ * (DG + 1) - 1)
                         ' The r2MIN offset and r2MAX keep only edge pixels whose squared distance
                         ' is between 81 and 225, a ring 9 to 15 pixels from the candidate centre.
-                        ' The search is also clipped to H_OrdineVerticiSballato + 1 on each side.
+                        ' The search is also clipped to 13 on each side.
                         r2 = (kMAX - k) * (kMAX - k) + (lMAX - l) * (lMAX - l) + r2MIN
                         If r2 >= 0 AndAlso r2 <= r2MAX AndAlso ImageBN.Data(lMAX, kMAX, 0) = 255 Then
                             ' Each of the 7x7 candidate centres around (XCENTRO, YCENTRO) maps to
@@ -322,17 +322,16 @@ Partial Public Class frmMain
 
         ' Coordinates here are in Hough-index space. The image is read at minus DQ2, and the lower
         ' bounds DQ2.X/DQ2.Y map to image column/row 0.
-        For lMAX = Math.Max(DQ2.Y, PuntoBest.Y - H_OrdineVerticiSballato - 1) To Math.Min(DQ * (DG + 1) - 1 + DQ2.Y, PuntoBest.Y + H_OrdineVerticiSballato + 1)
-            For kMAX = Math.Max(DQ2.X, PuntoBest.X - H_OrdineVerticiSballato - 1) To Math.Min(DQ * (DG + 1) - 1 + DQ2.X, PuntoBest.X + H_OrdineVerticiSballato + 1)
+        For lMAX = Math.Max(DQ2.Y, PuntoBest.Y - 12 - 1) To Math.Min(DQ * (DG + 1) - 1 + DQ2.Y, PuntoBest.Y + 12 + 1)
+            For kMAX = Math.Max(DQ2.X, PuntoBest.X - 12 - 1) To Math.Min(DQ * (DG + 1) - 1 + DQ2.X, PuntoBest.X + 12 + 1)
                 r2 = (kMAX - PuntoBest.X) * (kMAX - PuntoBest.X) + (lMAX - PuntoBest.Y) * (lMAX - PuntoBest.Y) + r2MIN
                 If r2 >= 0 And r2 <= r2MAX Then 'angolo interno
                     If ImageBN.Data(lMAX - DQ2.Y, kMAX - DQ2.X, 0) = 255 Then
-                        ' Indices run from 0 to 2*(H_OrdineVerticiSballato + 1), so the 0..26
-                        ' arrays hold them only while H_OrdineVerticiSballato is at most 12.
-                        YTriangolo(kMAX + H_OrdineVerticiSballato + 1 - PuntoBest.X, lMAX + H_OrdineVerticiSballato + 1 - PuntoBest.Y) = 1
+                        ' Indices run from 0 to 26, as the arrays do.
+                        YTriangolo(kMAX + 12 + 1 - PuntoBest.X, lMAX + 12 + 1 - PuntoBest.Y) = 1
                     End If
                 Else
-                    YTriangolo(kMAX + H_OrdineVerticiSballato + 1 - PuntoBest.X, lMAX + H_OrdineVerticiSballato + 1 - PuntoBest.Y) = -1
+                    YTriangolo(kMAX + 12 + 1 - PuntoBest.X, lMAX + 12 + 1 - PuntoBest.Y) = -1
                 End If
             Next
         Next
@@ -444,7 +443,7 @@ Partial Public Class frmMain
         CvInvoke.Line(Tach, CentroTach - AngoloTachimetro(Valore, 32), CentroTach + AngoloTachimetro(Valore, 171), New MCvScalar(0, 0, 255), 8, LineType.EightConnected)
         ' A zero-sized rectangle draws only a hub at the centre, whose size comes from the
         ' thickness argument.
-        CvInvoke.Rectangle(Tach, New Rectangle(CentroTach, New Size(0, 0)), New MCvScalar(64, 64, 64), I_SuicidioIllecito)
+        CvInvoke.Rectangle(Tach, New Rectangle(CentroTach, New Size(0, 0)), New MCvScalar(64, 64, 64), 32)
         picIcona.Image = Tach.ToBitmap()
         Tach.Dispose()
 
@@ -482,9 +481,9 @@ Partial Public Class frmMain
     Private Function VRead(ByVal line As String, ByVal head As String, ByVal def As Object, ByRef IniOK As Boolean, Optional ByVal min As Integer = Integer.MinValue, Optional ByVal max As Integer = Integer.MinValue) As Object
 
         If TypeOf def Is Integer Then
-            ' A value must be non-empty and shorter than H_AreaTroppoGrande characters.
+            ' A value must be non-empty and shorter than 10 characters.
             ' Non-numeric text after the head throws from CInt.
-            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < Len(head) + H_AreaTroppoGrande Then
+            If Strings.Left(line, Len(head)) = head And Len(line) > Len(head) And Len(line) < Len(head) + 10 Then
                 VRead = CInt(Strings.Right(line, Len(line) - Len(head)))
                 ' Integer.MinValue means no bound. An out-of-range value falls back to def.
                 If min > Integer.MinValue And CInt(VRead) < min Then VRead = def : IniOK = False

@@ -34,11 +34,10 @@ Partial Public Class frmMain
         Dim DistAA As Double = Double.PositiveInfinity
         Dim P(2, 2) As Double
         Dim MaxVal As PuntoValore
-        ' Ciucule unna miria di variabili temporanee
         Dim Ris As Integer = -1
         Dim S As String = Format(IndiceFotogramma(), "000,000")
         Dim I As Integer, J As Integer, Q As Integer
-        Dim [IF] As String
+        Dim TestoDiagnostica As String
         Dim FrazGoban As Double = FrazioneGobanCoperto(Numero)
         Dim NuovoFA As Image(Of Bgr, Byte) = FileAttualeAsync.Clone()
         Dim GEI1(DG1 + 2, DG1 + 2) As Point
@@ -67,14 +66,14 @@ Partial Public Class frmMain
         Else
             ' lavora con HC
             Ris = HCCercaPietre(GobanAsync, SGAsync, Goban, SG, FrameBNAsync, NumLoc, CInt(FrazGoban * DG * DG))
-            If Ris = 0 And CheckSpostamentoGriglia(0.15, GobanAsync, GobanAsyncVecchio, False) Then ' nessuno spostamento rilevante medio
+            If Ris = H_OK And CheckSpostamentoGriglia(0.15, GobanAsync, GobanAsyncVecchio, False) Then ' nessuno spostamento rilevante medio
                 GrigliaAsyncStabile = Math.Min(GrigliaAsyncStabile + 1, 3)
             Else
                 GrigliaAsyncStabile = 1
             End If
         End If
 
-        If (BirapportoVerticiConfermato.Magnitude > 0) And (Ris = 0) Then
+        If (BirapportoVerticiConfermato.Magnitude > 0) And (Ris = H_OK) Then
             DistAA = (BirapportoVerticiConfermato - AMRBirapporto(GobanAsync(0, 0), GobanAsync(DG1, 0), GobanAsync(DG1, DG1), GobanAsync(0, DG1))).Magnitude / BVToll
         End If
 
@@ -148,11 +147,11 @@ Partial Public Class frmMain
             Else
                 Ris = -1
             End If
-        ElseIf Ris = 0 Then
+        ElseIf Ris = H_OK Then
             CalcolaGrigliaDaVertici(GobanAsync, True, False)
         End If
 
-        If Ris = 0 Then
+        If Ris = H_OK Then
             frpt(0) = CType(GobanAsync(0, 0) + SGAsync(0, 0), PointF)
             frpt(1) = CType(GobanAsync(DG1, 0) + SGAsync(DG1, 0), PointF)
             frpt(2) = CType(GobanAsync(DG1, DG1) + SGAsync(DG1, DG1), PointF)
@@ -163,8 +162,8 @@ Partial Public Class frmMain
             ' shifted by whole cells.
             frpt = CvInvoke.PerspectiveTransform(frpt, TempMat)
             For J = 0 To 3
-                pts(J).X = CInt(frpt(J).X / 25)
-                pts(J).Y = CInt(frpt(J).Y / 25)
+                pts(J).X = CInt(frpt(J).X / DQ)
+                pts(J).Y = CInt(frpt(J).Y / DQ)
             Next
             ' quadrato = 25x25, altrimenti tutte le proiezioni nel piano della rototraslazione non mantengono l'angolo retto
             If (pts(0) - New Size(1, 1) = pts(1) - New Size(DG, 1)) And
@@ -172,25 +171,25 @@ Partial Public Class frmMain
                     (pts(2) - New Size(DG, DG) = pts(3) - New Size(1, DG)) And
                     (pts(3) - New Size(1, DG) = pts(0) - New Size(1, 1)) And
                     (pts(0) <> New Point(1, 1)) Then
-                [IF] = Format(IndiceFotogramma(), "000,000") & ": " & (pts(0) - New Size(1, 1)).ToString()
+                TestoDiagnostica = Format(IndiceFotogramma(), "000,000") & ": " & (pts(0) - New Size(1, 1)).ToString()
                 For J = 0 To 3
-                    pts(J).X *= 25
-                    pts(J).Y *= 25
+                    pts(J).X *= DQ
+                    pts(J).Y *= DQ
                     ' The shift counts only if every corner lies under 6 pixels from its cell
                     ' point. For example, 50.2 / 25 rounds to cell 2, which maps back to 50, a
                     ' distance of 0.2.
                     If Modulo(frpt(J), pts(J)) >= 6 Then CambioOK = False
-                    [IF] = [IF] & " " & Format(Modulo(frpt(J), pts(J)), "0.0")
+                    TestoDiagnostica = TestoDiagnostica & " " & Format(Modulo(frpt(J), pts(J)), "0.0")
                 Next
                 If CambioOK Then
                     ' This only lowers the stability, never below 1. Ris stays 0.
                     GrigliaAsyncStabile = Math.Max(GrigliaAsyncStabile - 1, 1)
-                    [IF] = [IF] & "  griglia SCARTATA per probabile shift!"
+                    TestoDiagnostica = TestoDiagnostica & "  griglia SCARTATA per probabile shift!"
                 End If
             End If
         End If
 
-        If Ris <> 0 Then
+        If Ris <> H_OK Then
             GrigliaAsyncStabile = 0
             CopiaGoban(Goban, GobanAsync)
         End If
@@ -228,8 +227,8 @@ Partial Public Class frmMain
                     ' One current frame is written for each request.
                     Salva = False
                 End If
-                ' The flag is polled every H_PochiCentriTrovati milliseconds, which is 15.
-                Threading.Thread.Sleep(H_PochiCentriTrovati)
+                ' The flag is polled every Pausa milliseconds.
+                Threading.Thread.Sleep(Pausa)
             Loop
         Catch ex As Exception
 

@@ -85,7 +85,7 @@ Partial Public Class frmMain
                 ' fewer than DG/2 doubtful points, fewer than DG with Numero below 10, or NB or NN
                 ' below 3. The notice expiry at the end runs only inside this branch, so notices
                 ' do not expire while no frame passes.
-                If IndiceLocale <> IndiceLocaleOld And (NumeroDubbi < DG / 2 Or (NumeroDubbi < DG And Numero < H_AreaTroppoGrande Or NB < 3 Or NN < 3)) Then
+                If IndiceLocale <> IndiceLocaleOld And (NumeroDubbi < DG / 2 Or (NumeroDubbi < DG And Numero < 10 Or NB < 3 Or NN < 3)) Then
                     'timer segnalazione pietre mangiate
                     TimerSuper = Now
                     IndiceLocaleOld = IndiceLocale
@@ -99,14 +99,14 @@ Partial Public Class frmMain
                     NeroSopra = ValoriLocali(7)
                     NeroSotto = ValoriLocali(8)
                     MercatoSopra = ValoriLocali(9)
-                    LarghezzaMercato = ValoriLocali(H_AreaTroppoGrande)
-                    LarghezzaI = ValoriLocali(H_GrigliaNonConvessa)
-                    LarghezzaI1 = ValoriLocali(H_OrdineVerticiSballato)
-                    LarghezzaI2 = ValoriLocali(H_GobanFuoriDalFrame)
-                    Larghezza = ValoriLocali(H_PochiCerchiTrovati)
-                    Avanzamento = ValoriLocali(H_PochiCentriTrovati)
+                    LarghezzaMercato = ValoriLocali(10)
+                    LarghezzaI = ValoriLocali(11)
+                    LarghezzaI1 = ValoriLocali(12)
+                    LarghezzaI2 = ValoriLocali(13)
+                    Larghezza = ValoriLocali(14)
+                    Avanzamento = ValoriLocali(15)
                     Ho = ValoriLocali(16)
-                    func = ValoriLocali(H_QuadrilateroCasualeNonTrovato)
+                    func = ValoriLocali(17)
 
                     NumeroCandidati = 0
                     NRelativo = 0
@@ -115,10 +115,10 @@ Partial Public Class frmMain
                     For NI = 1 To DG * DG
                         If Funzione(7, NI) <> 0 Then
                             NumeroCandidati += 1
-                            MediaCandidati = MediaCandidati + Funzione(H_AreaTroppoGrande, NI)
+                            MediaCandidati = MediaCandidati + Funzione(10, NI)
                         Else
                             NRelativo += 1
-                            Verifica = Verifica + Funzione(H_AreaTroppoGrande, NI)
+                            Verifica = Verifica + Funzione(10, NI)
                         End If
                     Next
                     ' With no candidates the loop below does nothing. With no non-candidates,
@@ -141,7 +141,7 @@ Partial Public Class frmMain
                         ' A stone recorded at (I, J) counts as missing when its circle response is
                         ' below 0.75 × Between (3 to 3.75) and its row-10 value is low against
                         ' either average.
-                        If Cerchio < 0.75 * Between AndAlso PartitaLocale.Posizione(I, J, NumeroFunzione) <> 0 AndAlso (Funzione(H_AreaTroppoGrande, NI) < MediaCandidati / 1.5 Or Funzione(H_AreaTroppoGrande, NI) < 1.5 * Verifica) Then
+                        If Cerchio < 0.75 * Between AndAlso PartitaLocale.Posizione(I, J, NumeroFunzione) <> 0 AndAlso (Funzione(10, NI) < MediaCandidati / 1.5 Or Funzione(10, NI) < 1.5 * Verifica) Then
                             AreaA(I, J) -= 1
                             If Not TrovateV.Contains(Format(I, "00") & Format(J, "00")) Then TrovateV.Add(PietraNera, Format(I, "00") & Format(J, "00"))
                         Else
@@ -153,7 +153,7 @@ Partial Public Class frmMain
                         ' and restart the count.
                         If AreaA(I, J) = -10 And PartitaLocale.Posizione(I, J, NumeroFunzione) <> 0 Then
                             While SemaforoWarning <> 1
-                                Application.DoEvents() : Thread.Sleep(H_PochiCentriTrovati)
+                                Application.DoEvents() : Thread.Sleep(Pausa)
                             End While
                             ' SemaforoWarning is set to -1 last, after IncrocioSup and Warning, to
                             ' mark a pending warning. This routine waits for it to return to 1
@@ -178,7 +178,7 @@ Partial Public Class frmMain
                         ' White needs row 11 under 2 and row 3 strictly nearer NL than NeroSotto.
                         ' The black pass uses the reverse strict test, so an exact tie is neither
                         ' colour.
-                        If Funzione(H_GrigliaNonConvessa, NumeroCandidati + NI) < 2 AndAlso Math.Abs(Funzione(3, NumeroCandidati + NI) - NL) < Math.Abs(Funzione(3, NumeroCandidati + NI) - NeroSotto) Then
+                        If Funzione(11, NumeroCandidati + NI) < 2 AndAlso Math.Abs(Funzione(3, NumeroCandidati + NI) - NL) < Math.Abs(Funzione(3, NumeroCandidati + NI) - NeroSotto) Then
 
 
                             'bianco
@@ -195,7 +195,7 @@ Partial Public Class frmMain
                             ' point.
                             PietraNera = 10 - ((Funzione(8, NumeroCandidati + NI) / Avanzamento) - (1 / 3)) * 12
                             PietraNera += 10 / 3 + (Funzione(8, NumeroCandidati + NI + 1) - Funzione(8, NumeroCandidati + NI)) / Larghezza * 4 / 9
-                            PietraNera += 10 - ((Funzione(8, NumeroCandidati + NI) / Funzione(H_AreaTroppoGrande, NumeroCandidati + NI)) - (1 / 3)) * 12
+                            PietraNera += 10 - ((Funzione(8, NumeroCandidati + NI) / Funzione(10, NumeroCandidati + NI)) - (1 / 3)) * 12
                             Between = Math.Min(5, 4 + Math.Max(0, Math.Min(10, AngoloDiVista(New Point(I, J)) - 35)) * 0.1)
                             Dim Cerchio1 As Tuple(Of Double, Point) = ValoreHoughQ(CannyQ, I, J, 0)
                             ' A strong circle alone (over 4/3 × Between, 5.33 when Between is 4)
@@ -212,19 +212,19 @@ Partial Public Class frmMain
                                 QuantoManca = 0
 
                                 If Cambio = 1 And J = 0 Then
-                                    QuantoManca = CInt(DimensionePietra(I, J, 4) / 3)
+                                    QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 3)
                                 End If
                                 If Cambio = 1 And J <> 0 Then
-                                    If PartitaLocale.Posizione(I, J - 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I, J - 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 3 And I <> DG1 Then
-                                    If PartitaLocale.Posizione(I + 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I + 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 5 And J <> DG1 Then
-                                    If PartitaLocale.Posizione(I, J + 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I, J + 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 7 And I <> 0 Then
-                                    If PartitaLocale.Posizione(I - 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I - 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
 
                                 ' The point is set back from Goban after the analysis, so the
@@ -291,11 +291,11 @@ Partial Public Class frmMain
                                 ' third.
                                 ValoriIncrocio(8) = Math.Sqrt(DeltaVT * DeltaVT + DeltaNL * DeltaNL + DeltaLM * DeltaLM + DeltaBiancoSopra * DeltaBiancoSopra)
                                 ValoriIncrocio(9) = Math.Sqrt(DeltaBiancoSotto * DeltaBiancoSotto + DeltaNeroSotto * DeltaNeroSotto + DeltaNeroSopra * DeltaNeroSopra + DeltaMercatoSopra * DeltaMercatoSopra)
-                                ValoriIncrocio(H_AreaTroppoGrande) = Math.Sqrt(DeltaLarghezzaMercato * DeltaLarghezzaMercato + DeltaLarghezzaI1 * DeltaLarghezzaI1 + DeltaLarghezzaI * DeltaLarghezzaI + DeltaLarghezzaI2 * DeltaLarghezzaI2)
+                                ValoriIncrocio(10) = Math.Sqrt(DeltaLarghezzaMercato * DeltaLarghezzaMercato + DeltaLarghezzaI1 * DeltaLarghezzaI1 + DeltaLarghezzaI * DeltaLarghezzaI + DeltaLarghezzaI2 * DeltaLarghezzaI2)
 
                                 PietraConferma = 10 - ((ValoriIncrocio(8) / Avanzamento) - (1 / 3)) * 12
                                 PietraConferma += 10 / 3 + (Funzione(8, NumeroCandidati + NI + 1) - ValoriIncrocio(8)) / Larghezza * 4 / 9
-                                PietraConferma += 10 - ((ValoriIncrocio(8) / ValoriIncrocio(H_AreaTroppoGrande)) - (1 / 3)) * 12
+                                PietraConferma += 10 - ((ValoriIncrocio(8) / ValoriIncrocio(10)) - (1 / 3)) * 12
 
                                 ' White is confirmed only when ValoriIncrocio(3) is above MediaL,
                                 ' and black only when it is below. A value equal to MediaL
@@ -315,7 +315,7 @@ Partial Public Class frmMain
                     QuickSortF(Funzione, 9, NumeroCandidati + 1)
                     For NI = 1 To 10
 
-                        If Funzione(H_OrdineVerticiSballato, NumeroCandidati + NI) < 2 AndAlso Math.Abs(Funzione(3, NumeroCandidati + NI) - NeroSotto) < Math.Abs(Funzione(3, NumeroCandidati + NI) - NL) Then
+                        If Funzione(12, NumeroCandidati + NI) < 2 AndAlso Math.Abs(Funzione(3, NumeroCandidati + NI) - NeroSotto) < Math.Abs(Funzione(3, NumeroCandidati + NI) - NL) Then
 
 
                             Cambio = 0
@@ -325,29 +325,29 @@ Partial Public Class frmMain
 
                             PietraNera = 10 - ((Funzione(9, NumeroCandidati + NI) / func) - (1 / 3)) * 12
                             PietraNera += 10 / 3 + (Funzione(9, NumeroCandidati + NI + 1) - Funzione(9, NumeroCandidati + NI)) / Ho * 4 / 9
-                            PietraNera += 10 - ((Funzione(9, NumeroCandidati + NI) / Funzione(H_AreaTroppoGrande, NumeroCandidati + NI)) - (1 / 3)) * 12
+                            PietraNera += 10 - ((Funzione(9, NumeroCandidati + NI) / Funzione(10, NumeroCandidati + NI)) - (1 / 3)) * 12
                             Between = Math.Min(5, 4 + Math.Max(0, Math.Min(10, AngoloDiVista(New Point(I, J)) - 35)) * 0.1)
                             Dim Cerchio1 As Tuple(Of Double, Point) = ValoreHoughQ(CannyQ, I, J, 0)
                             If Cerchio1.Item1 > 4 * Between / 3 OrElse (Cerchio1.Item1 > Between AndAlso PietraNera > 23) Then
-                                QuantoManca = CInt(DimensionePietra(I, J, 4) / 4)
+                                QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 4)
                                 XCerchio = Cerchio1.Item2.X
                                 YCerchio = Cerchio1.Item2.Y
                                 Cambio = Direzione(YCerchio, XCerchio)
 
                                 If Cambio = 1 And J = 0 Then
-                                    QuantoManca = CInt(DimensionePietra(I, J, 4) / 3)
+                                    QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 3)
                                 End If
                                 If Cambio = 1 And J <> 0 Then
-                                    If PartitaLocale.Posizione(I, J - 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I, J - 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 3 And I <> DG1 Then
-                                    If PartitaLocale.Posizione(I + 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I + 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 5 And J <> DG1 Then
-                                    If PartitaLocale.Posizione(I, J + 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I, J + 1, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
                                 If Cambio = 7 And I <> 0 Then
-                                    If PartitaLocale.Posizione(I - 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, 4) / 6)
+                                    If PartitaLocale.Posizione(I - 1, J, NumeroFunzione) <> 0 Then QuantoManca = CInt(DimensionePietra(I, J, D_LarghezzaEllittica) / 6)
                                 End If
 
                                 CoordCentro = Goban(I, J)
@@ -405,11 +405,11 @@ Partial Public Class frmMain
 
                                 ValoriIncrocio(8) = Math.Sqrt(DeltaVT * DeltaVT + DeltaNL * DeltaNL + DeltaLM * DeltaLM + DeltaBiancoSopra * DeltaBiancoSopra)
                                 ValoriIncrocio(9) = Math.Sqrt(DeltaBiancoSotto * DeltaBiancoSotto + DeltaNeroSotto * DeltaNeroSotto + DeltaNeroSopra * DeltaNeroSopra + DeltaMercatoSopra * DeltaMercatoSopra)
-                                ValoriIncrocio(H_AreaTroppoGrande) = Math.Sqrt(DeltaLarghezzaMercato * DeltaLarghezzaMercato + DeltaLarghezzaI1 * DeltaLarghezzaI1 + DeltaLarghezzaI * DeltaLarghezzaI + DeltaLarghezzaI2 * DeltaLarghezzaI2)
+                                ValoriIncrocio(10) = Math.Sqrt(DeltaLarghezzaMercato * DeltaLarghezzaMercato + DeltaLarghezzaI1 * DeltaLarghezzaI1 + DeltaLarghezzaI * DeltaLarghezzaI + DeltaLarghezzaI2 * DeltaLarghezzaI2)
 
                                 PietraConferma = 10 - ((ValoriIncrocio(9) / func) - (1 / 3)) * 12
                                 PietraConferma += 10 / 3 + (Funzione(9, NumeroCandidati + NI + 1) - ValoriIncrocio(9)) / Ho * 4 / 9
-                                PietraConferma += 10 - ((ValoriIncrocio(9) / ValoriIncrocio(H_AreaTroppoGrande)) - (1 / 3)) * 12
+                                PietraConferma += 10 - ((ValoriIncrocio(9) / ValoriIncrocio(10)) - (1 / 3)) * 12
 
                                 If Math.Max(PietraConferma, PietraNera) > 23 And PietraConferma > 0 And ValoriIncrocio(3) < MediaL Then
                                     AreaS(I, J) += 1000
@@ -435,7 +435,7 @@ Partial Public Class frmMain
                             ' stays 0. AreaS and NJ use the same packing.
                             If AreaH(I, J) < 1000 Or AreaH(I, J) Mod 1000 = 0 Then NI = 0 Else NI = CInt(CInt(AreaH(I, J)) \ 1000 + AreaH(I, J) Mod 1000)
                             If AreaS(I, J) < 1000 Or AreaS(I, J) Mod 1000 = 0 Then NJ = 0 Else NJ = CInt(CInt(AreaS(I, J)) \ 1000 + AreaS(I, J) Mod 1000)
-                            If NI >= H_AreaTroppoGrande And NJ >= H_AreaTroppoGrande Then
+                            If NI >= 10 And NJ >= 10 Then
                                 ' Both keys exist here, because any cell missing from TrovateB or
                                 ' TrovateN this frame was zeroed above and cannot reach 10. The
                                 ' colour with the larger stored PietraNera score keeps its count.
@@ -444,9 +444,9 @@ Partial Public Class frmMain
                                 If Val(TrovateB(Format(I, "00") & Format(J, "00"))) > Val(TrovateN(Format(I, "00") & Format(J, "00"))) Then AreaS(I, J) = 0 : NJ = 0 Else AreaH(I, J) = 0 : NI = 0
                             End If
 
-                            If NI >= H_AreaTroppoGrande Then
+                            If NI >= 10 Then
                                 While SemaforoWarning <> 1
-                                    Application.DoEvents() : Thread.Sleep(H_PochiCentriTrovati)
+                                    Application.DoEvents() : Thread.Sleep(Pausa)
                                 End While
                                 ' Setting the other colour's count to negative infinity blocks it.
                                 ' Adding 1 or 1000 leaves it infinite and below 1000, so that
@@ -454,9 +454,9 @@ Partial Public Class frmMain
                                 ' not found for it resets the count to 0 in the loop above.
                                 IncrocioSup = New Point(I, J) : Warning = -1 : AreaH(I, J) = 0 : AreaS(I, J) = Double.NegativeInfinity : SemaforoWarning = -1
                             End If
-                            If NJ >= H_AreaTroppoGrande Then
+                            If NJ >= 10 Then
                                 While SemaforoWarning <> 1
-                                    Application.DoEvents() : Thread.Sleep(H_PochiCentriTrovati)
+                                    Application.DoEvents() : Thread.Sleep(Pausa)
                                 End While
                                 IncrocioSup = New Point(I, J) : Warning = 1 : AreaH(I, J) = Double.NegativeInfinity : AreaS(I, J) = 0 : SemaforoWarning = -1
                             End If
@@ -468,7 +468,7 @@ Partial Public Class frmMain
                     For I = 0 To 1000
                         If NumeroAvvisi(I) = 1 Then SogliaAvviso = 60
                         If NumeroAvvisi(I) > 1 Then SogliaAvviso = 20
-                        If NumeroAvvisi(I) > H_AreaTroppoGrande Then SogliaAvviso = H_OrdineVerticiSballato
+                        If NumeroAvvisi(I) > 10 Then SogliaAvviso = 12
                         If NumeroAvvisi(I) > 20 Then SogliaAvviso = 6
 
                         If (Partita.Avvisi(I) And I_PietraDaEliminare) = I_PietraDaEliminare Then
@@ -476,9 +476,9 @@ Partial Public Class frmMain
                                 NumeroAvvisi(I) -= 1
                                 TimerAvvisi(I) = Now
                                 If NumeroAvvisi(I) = 0 Then
-                                    ' The mask clears bit 7 (128, I_PietraDaEliminare) and bit 31
-                                    ' and keeps all other bits.
-                                    Partita.Avvisi(I) = Partita.Avvisi(I) And &H7FFFFF7F
+                                    ' The mask clears I_PietraDaEliminare and the sign bit and keeps
+                                    ' all other bits.
+                                    Partita.Avvisi(I) = Partita.Avvisi(I) And (I_MascheraTotale And Not I_PietraDaEliminare)
                                     RicoloraLista(False)
                                 End If
                             End If
@@ -488,7 +488,7 @@ Partial Public Class frmMain
 
             Else
                 ' Nothing is published yet, so wait 15 ms and poll again.
-                Application.DoEvents() : Thread.Sleep(H_PochiCentriTrovati)
+                Application.DoEvents() : Thread.Sleep(Pausa)
             End If
         End While
     End Sub

@@ -160,39 +160,39 @@ Partial Public Class frmMain
         ' Each index sets a complete rule set, named as the combo lists it: a language switch
         ' refills the combo before L changes. Any index past the fixed ones takes the custom rules.
         Select Case cboRegoleV.SelectedIndex
-            Case 0
+            Case R_AGA
                 Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = False
-                Regole.Ko = 2
+                Regole.Ko = K_SuperSituazionale
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = False
-            Case 1
+            Case R_Cinese
                 Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = False
-                Regole.Ko = 1
+                Regole.Ko = K_SuperPosizionale
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = False
-            Case 2
+            Case R_Giapponese
                 Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = True
                 Regole.SuicidioAmmesso = False
-                Regole.Ko = 0
+                Regole.Ko = K_Giapponese
                 Regole.HandicapInHoshi = True
                 Regole.IllecitoSconfitta = True
-            Case 3
+            Case R_GOE
                 Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = True
-                Regole.Ko = 4
+                Regole.Ko = K_Ing
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = True
-            Case 4
+            Case R_NZ
                 Regole.Nome = cboRegoleV.Text
                 Regole.ConteggioTerritorio = False
                 Regole.SuicidioAmmesso = True
-                Regole.Ko = 2
+                Regole.Ko = K_SuperSituazionale
                 Regole.HandicapInHoshi = False
                 Regole.IllecitoSconfitta = False
             Case Else
@@ -268,11 +268,11 @@ Partial Public Class frmMain
 
         ' Create is enabled only after phase 2 with a finished or recorded game, and only when no
         ' row carries a warning above the mask. The last grid row is not checked.
-        Dim Errore As Boolean = Fase > 2 And (Status = S_End Or Status = S_Pause)
+        Dim CreazioneAmmessa As Boolean = Fase > F_AttesaPrimaBianca And (Status = S_End Or Status = S_Pause)
         For I = 0 To lstMosse.Rows.Count - 2
-            If Partita.Avvisi(I) > I_MascheraBitAvvisi Then Errore = False
+            If Partita.Avvisi(I) > I_MascheraBitAvvisi Then CreazioneAmmessa = False
         Next
-        cmdCreate.Enabled = Errore
+        cmdCreate.Enabled = CreazioneAmmessa
 
     End Sub
 
@@ -316,7 +316,7 @@ Partial Public Class frmMain
         Dim W As String = ""
 
         Cursor = Cursors.WaitCursor
-        Analisi = 1
+        Analisi = A_Stream
         cmdAggiornaElencoWebcam.Enabled = False
         ' The selected name is remembered so it can be selected again after the list is rebuilt.
         If cboWebcam.SelectedIndex >= 0 Then W = cboWebcam.SelectedItem.ToString
@@ -366,7 +366,7 @@ Partial Public Class frmMain
         I = lstMosse.CurrentCell.RowIndex
         ' At most 999 rows are allowed, matching the three-digit move numbers.
         If I < 0 Or lstMosse.Rows.Count < 1 Or lstMosse.Rows.Count > 999 Then Exit Sub
-        If IndicePrimaBianca() < 0 And ColoreMossa(NumeroMossa(I)) = D("W", -1) And Fase = 2 Then Fase = 3
+        If IndicePrimaBianca() < 0 And ColoreMossa(NumeroMossa(I)) = D("W", -1) And Fase = F_AttesaPrimaBianca Then Fase = F_RicercaPietre
         ' Entries are shifted down starting from the end, so each one is copied before it is
         ' overwritten.
         For J = lstMosse.Rows.Count - 1 To I + 1 Step -1
@@ -376,7 +376,7 @@ Partial Public Class frmMain
         If I = lstMosse.Rows.Count - 1 Then CopiaPartitaSenzaPosizione(Math.Max(0, I - 1), I)
         If Popup.CoordinatePietra = Passo Then
             ' A pass is stored with warning value 8. Any other move is marked reliable.
-            Partita.Avvisi(I) = 8
+            Partita.Avvisi(I) = I_PassoDaVerificare
         Else
             Partita.Avvisi(I) = I_MossaAffidabile
         End If
@@ -443,8 +443,8 @@ Partial Public Class frmMain
     Private Sub cmdBroadcast_Click(sender As Object, e As EventArgs) Handles lblBroadcast.Click, cmdBroadcast.Click
 
         If sender.ToString = D("Broadcast:", -1) Then
-            frmBroadcast.Left = Left + stsStatus.Width - frmBroadcast.Width + H_AreaTroppoGrande
-            frmBroadcast.Top = Top + Height - DQ
+            frmBroadcast.Left = Left + stsStatus.Width - frmBroadcast.Width + 10
+            frmBroadcast.Top = Top + Height - 25
         Else
             frmBroadcast.Left = Left + tabContenitore.Left + cmdBroadcast.Left + 18
             frmBroadcast.Top = Top + tabContenitore.Top + cmdBroadcast.Top + 58
@@ -468,7 +468,7 @@ Partial Public Class frmMain
         cmdAggiungi.Enabled = True
         cmdTogli.Enabled = True
         cmdScambiaPietre.Enabled = True
-        cmdCreate.Enabled = Fase > 2
+        cmdCreate.Enabled = Fase > F_AttesaPrimaBianca
         fraFlusso.Enabled = True
         InizializzaRitagli()
         RipristinaMiniGoban()
@@ -489,13 +489,13 @@ Partial Public Class frmMain
 
     Private Sub cmdCreate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCreate.Click
 
-        Dim A As Boolean
+        Dim GrigliaAbilitata As Boolean
         Dim Avvisi() As String
 
         Avvisi = CreazioneElencoAvvisi("")
         ' The grid button state is saved so it can be disabled while the dialogs are open and then
         ' restored.
-        A = cmdGriglia.Enabled
+        GrigliaAbilitata = cmdGriglia.Enabled
         cmdMiniGoban_Click(cmd0, EventArgs.Empty)
         ' The tooltip tag is cleared during creation and set to "Show" at the end.
         lblToolTip.Tag = ""
@@ -509,7 +509,7 @@ Partial Public Class frmMain
         End If
         If Status <> S_Pause And Not IsNothing(FrameTemporaneo) Then picFrame.Image = FrameTemporaneo.ToBitmap
         If picEquazione.Visible Then picEquazione.Visible = False
-        cmdGriglia.Enabled = A
+        cmdGriglia.Enabled = GrigliaAbilitata
         lblToolTip.Tag = "Show"
 
     End Sub
@@ -549,10 +549,10 @@ Partial Public Class frmMain
                 PdV7D = PdV()
                 FileAttualeQ = New Image(Of Bgr, Byte)((DG + 1) * DQ, (DG + 1) * DQ)
                 InizioAnalisi = Now
-                Fase = 1
+                Fase = F_Inizializzazioni
                 Status = S_Run
                 OGSTimersManagement()
-                If Analisi = 1 AndAlso Not bgwSalvaFrame.IsBusy Then bgwSalvaFrame.RunWorkerAsync()
+                If Analisi = A_Stream AndAlso Not bgwSalvaFrame.IsBusy Then bgwSalvaFrame.RunWorkerAsync()
                 cboRotazione.Enabled = False
                 lblRegole.Enabled = False
                 cboRegoleV.Enabled = False
@@ -622,7 +622,7 @@ Partial Public Class frmMain
         If Status = S_Start Then cmdElabora.Enabled = txtDestinazione.BackColor = SystemColors.Control
         ' Before the analysis <Esc> changes the size and restores the corners of this position,
         ' which are stored here; afterwards it changes the spacing type.
-        If Fase = 0 Then
+        If Fase = F_RiconoscimentoGriglia Then
             For x As Integer = 0 To 1
                 For y As Integer = 0 To 1
                     Partita.Vertici(x, y, Numero) = Goban(x * DG1, y * DG1)
@@ -655,7 +655,7 @@ Partial Public Class frmMain
         ' through the slider) and to the slot the analysis goes on from, showing the last move.
         ' cmdSX and cmdDX step the mini-board one move back or on, which opens the way back.
         If sender Is cmd0 Then
-            If Analisi = 0 And (Status = S_Pause Or Status = S_End) Then
+            If Analisi = A_File And (Status = S_Pause Or Status = S_End) Then
                 trbMosse.Value = Math.Min(Math.Max(OldFrame, trbMosse.Minimum), trbMosse.Maximum)
                 trbMosse_Scroll(trbMosse, EventArgs.Empty)
             End If

@@ -41,8 +41,8 @@ Partial Public Class frmMain
                 RicostruzionePosizioneELista(True)
 
                 ' With no white move left, the phase cannot stay at 3 or more.
-                If IndicePrimaBianca() < 0 And Fase >= 3 Then
-                    Fase = 2
+                If IndicePrimaBianca() < 0 And Fase >= F_RicercaPietre Then
+                    Fase = F_AttesaPrimaBianca
                 End If
 
                 If Not sender.ToString.StartsWith("VideoKifu") Then
@@ -57,7 +57,7 @@ Partial Public Class frmMain
 
     Private Sub cmdWebcam_Click(sender As Object, e As EventArgs) Handles cmdWebcam.Click
 
-        If Analisi = -1 Then
+        If Analisi = A_NessunaSorgente Then
             Beep()
         Else
             tabContenitore.Enabled = False
@@ -90,17 +90,13 @@ Partial Public Class frmMain
 
     Private Sub fraFlusso_Paint(sender As Object, e As PaintEventArgs) Handles fraFlusso.Paint
 
-        Dim g As Drawing.Graphics = e.Graphics
-
-        DrawFlattedGroupBox(g, fraFlusso, Color.Black, 1)
+        DrawFlattedGroupBox(e.Graphics, fraFlusso, Color.Black, 1)
 
     End Sub
 
     Private Sub fraFrame_Paint(sender As Object, e As PaintEventArgs) Handles fraFrame.Paint
 
-        Dim g As Drawing.Graphics = e.Graphics
-
-        DrawFlattedGroupBox(g, fraFrame, Color.Black, 1)
+        DrawFlattedGroupBox(e.Graphics, fraFrame, Color.Black, 1)
 
     End Sub
 
@@ -138,27 +134,27 @@ Partial Public Class frmMain
         txtNero.Width = DR(7) + Larghezze(2)
         lblNero.Left = txtNero.Left + DR(1)
         cboRankNero.Left = DR(9) + Larghezze(0) + Larghezze(1) + Larghezze(2)
-        txtTeamNero.Left = DR(H_GrigliaNonConvessa) + Larghezze(0) + Larghezze(1) + Larghezze(2)
-        txtTeamNero.Width = DR(H_AreaTroppoGrande) + Larghezze(3)
+        txtTeamNero.Left = DR(11) + Larghezze(0) + Larghezze(1) + Larghezze(2)
+        txtTeamNero.Width = DR(10) + Larghezze(3)
         lblTeamNero.Left = txtTeamNero.Left + DR(1)
 
-        Larghezze(0) = S \ H_AreaTroppoGrande
-        Larghezze(1) = S \ H_AreaTroppoGrande
+        Larghezze(0) = S \ 10
+        Larghezze(1) = S \ 10
         Larghezze(2) = S \ 5
-        Larghezze(4) = S \ H_AreaTroppoGrande
+        Larghezze(4) = S \ 10
         Larghezze(3) = S - Larghezze(0) - Larghezze(1) - Larghezze(2) - Larghezze(4)
-        cboKomi.Left = DR(H_OrdineVerticiSballato)
-        cboKomi.Width = DR(H_GobanFuoriDalFrame) + Larghezze(0)
+        cboKomi.Left = DR(12)
+        cboKomi.Width = DR(13) + Larghezze(0)
         lblKomi.Left = cboKomi.Left + DR(1)
 
-        cboHandicap.Left = DR(H_PochiCerchiTrovati) + Larghezze(0)
+        cboHandicap.Left = DR(14) + Larghezze(0)
         lblHandicap.Left = cboHandicap.Left + DR(1)
 
-        cmdRegole.Left = DR(H_PochiCentriTrovati) + Larghezze(0)
+        cmdRegole.Left = DR(15) + Larghezze(0)
         cmdRegole.Width = DR(16) + Larghezze(1)
         lblRegole.Left = cmdRegole.Left + DR(1)
 
-        txtTempo.Left = DR(H_QuadrilateroCasualeNonTrovato) + Larghezze(0) + Larghezze(1)
+        txtTempo.Left = DR(17) + Larghezze(0) + Larghezze(1)
         txtTempo.Width = DR(18) + Larghezze(2)
         lblTempo.Left = txtTempo.Left + DR(1)
 
@@ -170,16 +166,16 @@ Partial Public Class frmMain
         cboEsito.Width = DR(22) + Larghezze(4)
         lblEsito.Left = cboEsito.Left + DR(1)
 
-        Larghezze(0) = S \ H_AreaTroppoGrande
+        Larghezze(0) = S \ 10
         Larghezze(1) = S \ 5
         Larghezze(2) = S \ 5
-        Larghezze(3) = S \ H_AreaTroppoGrande
+        Larghezze(3) = S \ 10
         Larghezze(4) = S - Larghezze(0) - Larghezze(1) - Larghezze(2) - Larghezze(3)
         txtLuogo.Left = DR(23)
         txtLuogo.Width = DR(24) + Larghezze(0)
         lblLuogo.Left = txtLuogo.Left + DR(1)
 
-        txtData.Left = DR(DQ) + Larghezze(0)
+        txtData.Left = DR(25) + Larghezze(0)
         txtData.Width = DR(26) + Larghezze(1)
         lblData.Left = txtData.Left + DR(1)
 
@@ -192,16 +188,14 @@ Partial Public Class frmMain
         lblTurno.Left = txtTurno.Left + DR(1)
 
         txtTitolo.Left = DR(31) + Larghezze(0) + Larghezze(1) + Larghezze(2) + Larghezze(3)
-        txtTitolo.Width = DR(I_SuicidioIllecito) + Larghezze(4)
+        txtTitolo.Width = DR(32) + Larghezze(4)
         lblTitolo.Left = txtTitolo.Left + DR(1)
 
     End Sub
 
     Private Sub fraPartita_Paint(sender As Object, e As PaintEventArgs) Handles fraPartita.Paint
 
-        Dim g As Drawing.Graphics = e.Graphics
-
-        DrawFlattedGroupBox(g, fraPartita, Color.Black, 1)
+        DrawFlattedGroupBox(e.Graphics, fraPartita, Color.Black, 1)
 
     End Sub
 
@@ -213,7 +207,7 @@ Partial Public Class frmMain
 
     Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
-        Dim ERR As Boolean = False
+        Dim Esistente As Boolean = False
 
         ' Only a user-initiated close asks for confirmation and runs the cleanup. Other close
         ' reasons skip all of it.
@@ -229,15 +223,15 @@ Partial Public Class frmMain
 
                 ' Auto-save only while Status is 1..3, and not for a record that was loaded from a
                 ' .vk file.
-                If Status > 0 And Status < 4 And Not CaricatoVK Then
-                    SaveVK(ERR)
+                If Status > S_Start And Status < S_End And Not CaricatoVK Then
+                    SaveVK(Esistente)
                 End If
 
                 PuliziaFile(False)
                 SaveINI()
                 If VKTV.FTPEnabled Then
                     ' The final broadcast save is written with Status already set to 4.
-                    Status = 4
+                    Status = S_End
                     SaveVKTV(True, False)
                 End If
                 PuliziaControlli()
@@ -278,12 +272,12 @@ Partial Public Class frmMain
             If cmdConfermaGriglia.Visible Then
                 RipristinaMiniGoban()
 
-                If Fase = 0 Then
+                If Fase = F_RiconoscimentoGriglia Then
                     ' Each <Esc> in phase 0 steps the grid size through a fixed cycle. Any size
                     ' outside it restarts at 19.
                     Select Case DG
                         Case 9
-                            DG = H_GobanFuoriDalFrame
+                            DG = 13
                         Case 13
                             DG = 19
                         Case 19
@@ -441,7 +435,7 @@ Partial Public Class frmMain
             Try
                 ' Saving is refused while Status is 3. Save errors are ignored, and the cursor is
                 ' restored either way.
-                If Status <> 3 Then
+                If Status <> S_Kifu Then
                     Cursor = Cursors.WaitCursor
                     ' Through a FileStream, whose path Mono maps as the other files' ("\" into "/").
                     Using F As FileStream = File.Create(NomeFileCompleto("." + D("Frame", -1) + Format(IndiceFotogramma()) + ".png", True))
@@ -489,9 +483,9 @@ Partial Public Class frmMain
         cboFPS.SelectedIndex = Math.Max(0, Math.Min(VFPindex, cboFPS.Items.Count - 1))
 
         ' Tables for whole degrees 0..360 inclusive, so 360 needs no wrap to 0.
-        For mpi As Int32 = 0 To 360
-            Cos(mpi) = Math.Cos(mpi / RadToDeg)
-            Sin(mpi) = Math.Sin(mpi / RadToDeg)
+        For Grado As Int32 = 0 To 360
+            Cos(Grado) = Math.Cos(Grado / RadToDeg)
+            Sin(Grado) = Math.Sin(Grado / RadToDeg)
         Next
 
         picStones.Image = New Bitmap(287, 287)
@@ -541,13 +535,13 @@ Partial Public Class frmMain
 
         ' Stores each control's design size as "width-height". Controls inside a GroupBox are
         ' stored one level deep.
-        For Each obj As Control In Me.Controls
-            If TypeOf obj Is GroupBox Then
-                For Each ctr As Control In obj.Controls
+        For Each Controllo As Control In Me.Controls
+            If TypeOf Controllo Is GroupBox Then
+                For Each ctr As Control In Controllo.Controls
                     ctr.Tag = Format(ctr.Width) + "-" + Format(ctr.Height)
                 Next
             Else
-                obj.Tag = Format(obj.Width) + "-" + Format(obj.Height)
+                Controllo.Tag = Format(Controllo.Width) + "-" + Format(Controllo.Height)
             End If
         Next
 
@@ -574,17 +568,17 @@ Partial Public Class frmMain
         DR(7) = txtNero.Width
         DR(8) = txtNero.Left
         DR(9) = cboRankNero.Left
-        DR(H_AreaTroppoGrande) = txtTeamNero.Width
-        DR(H_GrigliaNonConvessa) = txtTeamNero.Left
+        DR(10) = txtTeamNero.Width
+        DR(11) = txtTeamNero.Left
 
-        DR(H_OrdineVerticiSballato) = cboKomi.Left
-        DR(H_GobanFuoriDalFrame) = cboKomi.Width
+        DR(12) = cboKomi.Left
+        DR(13) = cboKomi.Width
 
-        DR(H_PochiCerchiTrovati) = cboHandicap.Left
-        DR(H_PochiCentriTrovati) = cmdRegole.Left
+        DR(14) = cboHandicap.Left
+        DR(15) = cmdRegole.Left
         DR(16) = cmdRegole.Width
 
-        DR(H_QuadrilateroCasualeNonTrovato) = txtTempo.Left
+        DR(17) = txtTempo.Left
         DR(18) = txtTempo.Width
 
         DR(19) = txtByoyomi.Left
@@ -596,7 +590,7 @@ Partial Public Class frmMain
         DR(23) = txtLuogo.Left
         DR(24) = txtLuogo.Width
 
-        DR(DQ) = txtData.Left
+        DR(25) = txtData.Left
         DR(26) = txtData.Width
 
         DR(27) = txtEvento.Left
@@ -606,7 +600,7 @@ Partial Public Class frmMain
         DR(30) = txtTurno.Width
 
         DR(31) = txtTitolo.Left
-        DR(I_SuicidioIllecito) = txtTitolo.Width
+        DR(32) = txtTitolo.Width
 
         MG(0) = New Emgu.CV.Image(Of Bgr, Byte)(picStones.Width, picStones.Height, New Bgr(Color.Black))
         MG(1) = New Emgu.CV.Image(Of Bgr, Byte)(picStones.Width, picStones.Height, New Bgr(Color.Black))
@@ -622,7 +616,7 @@ Partial Public Class frmMain
         Regole.Nome = D("Japanese", -1)
         Regole.ConteggioTerritorio = True
         Regole.SuicidioAmmesso = False
-        Regole.Ko = 0
+        Regole.Ko = K_Giapponese
         Regole.HandicapInHoshi = True
         Regole.IllecitoSconfitta = True
         RegolePersonalizzate = Regole
@@ -668,8 +662,7 @@ Partial Public Class frmMain
 
         ' Only the first existing file argument other than the executable is opened. .vk files
         ' (any case) load as a record, and anything else opens as a video source.
-        Dim args As String() = System.Environment.GetCommandLineArgs()
-        For Each arg As String In args
+        For Each arg As String In System.Environment.GetCommandLineArgs()
             If Not arg.Contains("VideoKifu.exe") And File.Exists(arg) Then
                 txtFile.Text = arg
                 NomeSorgenteVideo = arg

@@ -20,9 +20,9 @@ Partial Public Class frmMain
 
     Private Sub frmMain_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
 
-        Dim TimerSingolo As Integer = 0
+        Dim SollevamentoIcona As Integer = 0
 
-        If Me.WindowState <> FormWindowState.Minimized And (Status = 1 Or Status = 2 Or Status = 4) Then
+        If Me.WindowState <> FormWindowState.Minimized And (Status = S_Run Or Status = S_Pause Or Status = S_End) Then
             ' The scale grows with picFrame height. It is clamped to 0.6 at 333 pixels or less and
             ' to 1 at 686 or more. At 507 it is 1407/1765, about 0.80, times 1.6 gives about 1.28,
             ' then it is converted to image pixels.
@@ -36,12 +36,12 @@ Partial Public Class frmMain
         If LatoIcona > 24 Then
             ' Above 96 pixels, and with Analisi not negative, the icon grows by 2 more pixels and
             ' moves up 1.
-            If LatoIcona > 96 And Analisi >= 0 Then TimerSingolo = 1 : LatoIcona += 2
+            If LatoIcona > 96 And Analisi >= 0 Then SollevamentoIcona = 1 : LatoIcona += 2
             picIcona.Width = LatoIcona : picIcona.Height = LatoIcona
             picIcona.Left = fraPartita.Left + (fraPartita.Width - picIcona.Width) \ 2 - 1
             ' The middle term is zero unless the control clamped Width or Height to its
-            ' MinimumSize or MaximumSize. TimerSingolo lifts the enlarged icon by one pixel.
-            picIcona.Top = fraPartita.Top + fraPartita.Height + (LatoIcona - picIcona.Height) \ 2 + picIcona.MinimumSize.Height - TimerSingolo
+            ' MinimumSize or MaximumSize. SollevamentoIcona lifts the enlarged icon by one pixel.
+            picIcona.Top = fraPartita.Top + fraPartita.Height + (LatoIcona - picIcona.Height) \ 2 + picIcona.MinimumSize.Height - SollevamentoIcona
             ' When the icon is too small for the tachometer, the static InitialImage is shown.
             If picIcona.Width >= LatoTachimetroMinimo Then
                 VisualizzaTachimetro(0)
@@ -102,8 +102,7 @@ Partial Public Class frmMain
 
     Private Sub lblIngrandimento_MouseEnter(sender As Object, e As EventArgs) Handles lblIngrandimento.MouseEnter
         ' An unset Tag converts to 0. Below 2 the "+" icon shows, otherwise the "-" icon.
-        Dim Versione As Integer = fraFrame.Tag
-        If Versione < 2 Then
+        If CInt(fraFrame.Tag) < 2 Then
             lblIngrandimento.Image = imlIcone.Images("lblIngrandimentoBlu+.png")
         Else
             lblIngrandimento.Image = imlIcone.Images("lblIngrandimentoBlu-.png")
@@ -112,8 +111,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub lblIngrandimento_MouseLeave(sender As Object, e As EventArgs) Handles lblIngrandimento.MouseLeave
-        Dim Versione As Integer = fraFrame.Tag
-        If Versione < 2 Then
+        If CInt(fraFrame.Tag) < 2 Then
             lblIngrandimento.Image = imlIcone.Images("lblIngrandimentoNero+.png")
         Else
             lblIngrandimento.Image = imlIcone.Images("lblIngrandimentoNero-.png")
@@ -154,9 +152,9 @@ Partial Public Class frmMain
             Exit Sub
         End If
 
-        If e.RowIndex = lstMosse.Rows.Count - 1 Or (Status <> 2 And Status <> 4) Then Exit Sub
+        If e.RowIndex = lstMosse.Rows.Count - 1 Or (Status <> S_Pause And Status <> S_End) Then Exit Sub
 
-        If e.ColumnIndex = 0 And Analisi = 0 Then
+        If e.ColumnIndex = 0 And Analisi = A_File Then
             Numero = e.RowIndex
             If Not LoadFrame(Partita.Fotogramma(Numero)) Then Beep()
             ' TrackBar.Value throws outside Minimum..Maximum, so the frame index is clamped first.
@@ -194,7 +192,7 @@ Partial Public Class frmMain
         If sender Is lstMosse AndAlso Equals(lstMosse.Tag, MouseButtons.Right) Then Exit Sub
 
         ' Column 0 never opens for editing, and BeginEdit(True) selects the whole text.
-        If (Status = 2 Or Status = 4) Then
+        If (Status = S_Pause Or Status = S_End) Then
             lstMosse.Item(e.ColumnIndex, e.RowIndex).ReadOnly = False
             lstMosse.BeginEdit(True)
         End If
@@ -207,7 +205,7 @@ Partial Public Class frmMain
         ' bits, including the certain-move flag I_MossaAffidabile.
         If String.IsNullOrEmpty(Trim(lstMosse.Item(e.ColumnIndex, e.RowIndex).Value)) Then
             lstMosse.Item(e.ColumnIndex, e.RowIndex).Value = " " & ColoreMossa(NumeroMossa(e.RowIndex)) & ": " & D("Pass", -1)
-            Partita.Avvisi(e.RowIndex) = 8
+            Partita.Avvisi(e.RowIndex) = I_PassoDaVerificare
         Else
             Partita.Avvisi(e.RowIndex) = 0
         End If
@@ -238,13 +236,13 @@ Partial Public Class frmMain
 
     Private Sub lstMosse_CellEnter(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellEnter
 
-        If (Status = 2 Or Status = 4) AndAlso Evidenzia Then EvidenziaCella(e.RowIndex, True)
+        If (Status = S_Pause Or Status = S_End) AndAlso Evidenzia Then EvidenziaCella(e.RowIndex, True)
 
     End Sub
 
     Private Sub lstMosse_CellLeave(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellLeave
 
-        If (Status = 2 Or Status = 4) Then EvidenziaCella(e.RowIndex, False)
+        If (Status = S_Pause Or Status = S_End) Then EvidenziaCella(e.RowIndex, False)
 
     End Sub
 
@@ -294,7 +292,7 @@ Partial Public Class frmMain
 
         ' Fewer than 2 rows means there are no move rows.
         If (e.RowIndex < 0) Or (lstMosse.Rows.Count() < 2) Then Exit Sub
-        If Evidenzia And (Status = 2 Or Status = 4) Then EvidenziaCella(e.RowIndex, True)
+        If Evidenzia And (Status = S_Pause Or Status = S_End) Then EvidenziaCella(e.RowIndex, True)
         Dim Avviso As Integer = Partita.Avvisi(e.RowIndex)
         If Avviso <> 0 Then
             Dim S As String = Trim(CStr(lstMosse.Rows(e.RowIndex).Cells(0).Value) & CStr(lstMosse.Rows(e.RowIndex).Cells(1).Value))
@@ -320,7 +318,7 @@ Partial Public Class frmMain
 
     Private Sub lstMosse_CellMouseLeave(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstMosse.CellMouseLeave
 
-        If Status = 2 Or Status = 4 Then EvidenziaCella(e.RowIndex, False)
+        If Status = S_Pause Or Status = S_End Then EvidenziaCella(e.RowIndex, False)
 
         If lblToolTip.Visible Then
             lblToolTip.Visible = False
@@ -455,7 +453,7 @@ Partial Public Class frmMain
         If Me.Cursor = Cursors.WaitCursor Or Object.Equals(picFrame.Image, Nothing) Or DG < 0 Then Exit Sub
         Pframe.X = e.X * picFrame.Image.Width / picFrame.Width
         Pframe.Y = e.Y * picFrame.Image.Height / picFrame.Height
-        If Status = 3 Or CStr(Me.picFrame.Tag) = "Kifu" Then Exit Sub
+        If Status = S_Kifu Or CStr(Me.picFrame.Tag) = "Kifu" Then Exit Sub
 
         ' The zoom is drawn only when a grid exists and the pointer is inside the control width.
         If cmdConfermaGriglia.Visible AndAlso (DG > 0 And e.X < picFrame.Width) Then DisegnaZoom(New Point(e.X, e.Y), False, False)
@@ -514,8 +512,8 @@ Partial Public Class frmMain
             ' The zoom box shows the image at five times its size. A click 25 pixels right of its
             ' centre moves the vertex 5 image pixels right of where it is now, clamped inside the
             ' 8-bit frame.
-            PZG.X = Math.Max(0, Math.Min(CType(FileAttuale, CvArray(Of Byte)).Width - 1, CInt((e.X - picStones.Width \ 2) / 5 + VerticeGobanDaInteger(ADG).X)))
-            PZG.Y = Math.Max(0, Math.Min(CType(FileAttuale, CvArray(Of Byte)).Height - 1, CInt((e.Y - picStones.Height \ 2) / 5 + VerticeGobanDaInteger(ADG).Y)))
+            PZG.X = Math.Max(0, Math.Min(CType(FileAttuale, CvArray(Of Byte)).Width - 1, CInt((e.X - picStones.Width \ 2) / Zoom + VerticeGobanDaInteger(ADG).X)))
+            PZG.Y = Math.Max(0, Math.Min(CType(FileAttuale, CvArray(Of Byte)).Height - 1, CInt((e.Y - picStones.Height \ 2) / Zoom + VerticeGobanDaInteger(ADG).Y)))
             Ricalibra(PZG)
             DisegnaZoom(New PointF(PZG.X * picFrame.Width / picFrame.Image.Width,
                                    PZG.Y * picFrame.Height / picFrame.Image.Height), True, True)
@@ -562,10 +560,10 @@ Partial Public Class frmMain
             tmrArresta.Enabled = False : cmdArresta.Enabled = False : cmdArresta.Text = ""
             ' The timer is already disabled, so DoEvents in this loop cannot re-enter this
             ' handler. Semaforo is released only after Status leaves 3.
-            If Status = 3 Then
-                While Status = 3
+            If Status = S_Kifu Then
+                While Status = S_Kifu
                     Application.DoEvents()
-                    Thread.Sleep(H_PochiCentriTrovati)
+                    Thread.Sleep(Pausa)
                 End While
             End If
             Semaforo = -1

@@ -12,26 +12,26 @@ Partial Public Class frmMain
 
         Dim Carattere As Integer, Dirittura As Integer, Novero As Integer, Riga As Integer, Colonna As Integer
         Dim Elemento As Integer, ColoreGrid As MCvScalar
-        Dim OldStoneX As Boolean
+        Dim Esistente As Boolean
         Dim StringaStati As String, UltimoFile As String
         Dim GobanOld(0 To 18, 0 To 18) As Point
-        Dim W1 As Integer = 0
+        Dim AvvisiMossa As Integer = 0
 
         ' For a loaded VK on webcam, the rectified image is reallocated every tick at (DG + 1) *
-        ' DQ square. DG 19 with DQ 20 gives 400 x 400.
+        ' DQ square. DG 19 gives 500 x 500.
         If CaricatoVK And optWebcam.Checked Then FileAttualeQ = New Image(Of Bgr, Byte)((DG + 1) * DQ, (DG + 1) * DQ)
-        If CaricatoVK AndAlso Status = 0 Then
+        If CaricatoVK AndAlso Status = S_Start Then
             tmrVideo.Enabled = False
             Exit Sub
         End If
         ' And binds tighter than Or here, so this reads: unless a loaded VK is playing from a
         ' webcam, exit when Status > 1, or when the source is not the screenshot entry and
         ' CaptureZ is Nothing, or when no source name is set.
-        If Not (CaricatoVK And optWebcam.Checked) And (Status > 1 Or SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1) And IsNothing(CaptureZ) Or String.IsNullOrEmpty(NomeSorgenteVideo)) Then
+        If Not (CaricatoVK And optWebcam.Checked) And (Status > S_Run Or SelectedWebcam <> D("Screenshot (at least a portion of the window to be captured MUST be visible on the screen)", -1) And IsNothing(CaptureZ) Or String.IsNullOrEmpty(NomeSorgenteVideo)) Then
             Exit Sub
         End If
 
-        If Status = 0 Then
+        If Status = S_Start Then
             If optFile.Checked Then
                 If Not File.Exists(NomeSorgenteVideo) Then
                     tmrVideo.Enabled = False
@@ -45,7 +45,7 @@ Partial Public Class frmMain
         ' Warning 9, or Semaforo = 1 at the end.
         tmrVideo.Enabled = False
 
-        If Analisi = 0 Then
+        If Analisi = A_File Then
             ' Analysis ends when the frame index moves backwards or reaches the total. The total
             ' text loses its first character and its '.' and ',' separators, so "x1,234" gives
             ' 1234.
@@ -70,7 +70,7 @@ Partial Public Class frmMain
             If FEi = 0 Then ' do update fps
                 FEv = 6 / Now.Subtract(FE).TotalSeconds
                 FE = Now
-                If Status = 1 Then
+                If Status = S_Run Then
                     If Not IsNothing(lblGrigliaFPS.Image) Then lblGrigliaFPS.Image = Nothing
 
                     lblGrigliaFPS.Text = D("FPS", -1) & ": " & Format(FEv, "0.0")
@@ -89,11 +89,11 @@ Partial Public Class frmMain
             If chkMostraFotogramma.Checked And DG > 0 Then DisegnaDecorazioniGoban(False, False, FontStyle.Bold, -1, False)
         End If
         Cursor = Cursors.Default
-        If CARICATO And Status <> 2 Then
+        If CARICATO And Status <> S_Pause Then
 
             Select Case Fase
 
-                Case 0
+                Case F_RiconoscimentoGriglia
                     ' Grid search is skipped for a loaded VK or after manual calibration.
                     If CaricatoVK Or EffettuataCalibrazioneManuale Then Exit Select
 
@@ -104,9 +104,9 @@ Partial Public Class frmMain
                         Next
                     Next
 
-                    Dim Compatibility As Integer = H2CercaGoban(Goban, GobanEsteso, GobanEstInd, FrameBN, Numero, True, True, False, True)
-                    ' The grid counts as found only when H2CercaGoban returns 0.
-                    SpaziaturaHT = Compatibility = 0
+                    Dim Esito As Integer = H2CercaGoban(Goban, GobanEsteso, GobanEstInd, FrameBN, Numero, True, True, False, True)
+                    ' The grid counts as found only when H2CercaGoban returns H_OK.
+                    SpaziaturaHT = Esito = H_OK
 
                     If SpaziaturaHT Then
 
@@ -173,7 +173,7 @@ Partial Public Class frmMain
                     End If
                     Application.DoEvents()
 
-                Case 1
+                Case F_Inizializzazioni
                     cmdElabora.ImageKey = "cmdPause.png"
                     ' State layout, 111 characters. Character 1 is the white candidate count
                     ' (Carattere) and character 3 the black count (Dirittura). Characters 4-57
@@ -193,10 +193,10 @@ Partial Public Class frmMain
                     Next
 
                     ' The position was cleared at the old Numero before it is reset to 0.
-                    Fase = 2
+                    Fase = F_AttesaPrimaBianca
                     Numero = 0
 
-                Case 2
+                Case F_AttesaPrimaBianca
 
                     If Not bgwSuperFunzione.IsBusy Then bgwSuperFunzione.RunWorkerAsync()
 
@@ -209,8 +209,8 @@ Partial Public Class frmMain
                         lstMosse.Rows.RemoveAt(lstMosse.Rows.Count - 2)
                         BarraDiStato(D("Looking for player's moves.", -1), False, False)
                         RicostruzionePosizioneELista(False)
-                        If IndicePrimaBianca() < 0 And Fase >= 3 Then
-                            Fase = 2
+                        If IndicePrimaBianca() < 0 And Fase >= F_RicercaPietre Then
+                            Fase = F_AttesaPrimaBianca
                         End If
                     End If
                     If lstMosse.Rows.Count > 1 AndAlso Warning = 9 Then
@@ -226,7 +226,7 @@ Partial Public Class frmMain
                             BarraDiStato(D("Looking for player's moves.", -1), False, False)
                             RicostruzionePosizioneELista(False)
                             If Numero < 2 Then
-                                Fase = 2
+                                Fase = F_AttesaPrimaBianca
                             End If
                             Warning = 0
                             ' Leaving here skips the Semaforo block, so the timer is restarted
@@ -283,7 +283,7 @@ Partial Public Class frmMain
                     Next
 
                     ' Eseguiamo il riconoscimento
-                    Dim Elemestro As String
+                    Dim Casella As String
                     For Elemento = 1 To DG * DG
 
                         ' Only points empty in the previous position are tested, or every point at
@@ -313,7 +313,7 @@ Partial Public Class frmMain
                                 Dirittura = Mid(StatoProvv, 3, 1)
                                 StringaStati = Mid(StatoProvv, 4, 54)
                                 UltimoFile = Mid(StatoProvv, 58, 54)
-                                Elemestro = "-" & Format(Funzione(0, Elemento), "00") & "-" & Format(Funzione(1, Elemento), "00")
+                                Casella = "-" & Format(Funzione(0, Elemento), "00") & "-" & Format(Funzione(1, Elemento), "00")
 
                                 ' Below 80% of the mean S value, a point counts as a black
                                 ' candidate. Above the mean, it counts as white. Values in between
@@ -326,12 +326,12 @@ Partial Public Class frmMain
                                         ' so the list stays 54 characters. With Dirittura = 3 it
                                         ' keeps the first 12 characters, adds 6, and keeps the
                                         ' last 36.
-                                        StatoProvv = Format(Carattere, "0") & "-" & Format(Dirittura, "0") & StringaStati & Strings.Left(UltimoFile, (Dirittura - 1) * 6) & Elemestro & Strings.Right(UltimoFile, (9 - Dirittura) * 6)
+                                        StatoProvv = Format(Carattere, "0") & "-" & Format(Dirittura, "0") & StringaStati & Strings.Left(UltimoFile, (Dirittura - 1) * 6) & Casella & Strings.Right(UltimoFile, (9 - Dirittura) * 6)
                                     End If
                                 ElseIf ValoreS > CentraleMedioS Then
                                     If Carattere < 9 Then
                                         Carattere += 1
-                                        StatoProvv = Format(Carattere, "0") & "-" & Format(Dirittura, "0") & Strings.Left(StringaStati, (Carattere - 1) * 6) & Elemestro & Strings.Right(StringaStati, (9 - Carattere) * 6) & UltimoFile
+                                        StatoProvv = Format(Carattere, "0") & "-" & Format(Dirittura, "0") & Strings.Left(StringaStati, (Carattere - 1) * 6) & Casella & Strings.Right(StringaStati, (9 - Carattere) * 6) & UltimoFile
                                     End If
                                 End If
                             End If
@@ -350,7 +350,7 @@ Partial Public Class frmMain
                                 StringaStati = Mid(StatoProvv, Inizio + Riga * 6, 6)
                                 UltimoFile = Mid(StatoProvv, Inizio + Colonna * 6, 6)
                                 If UltimoFile > StringaStati Then
-                                    Elemestro = Mid(StatoProvv, Inizio + Riga * 6, 6)
+                                    Casella = Mid(StatoProvv, Inizio + Riga * 6, 6)
                                     Mid(StatoProvv, Inizio + Riga * 6, 6) = UltimoFile
                                     Mid(StatoProvv, Inizio + Colonna * 6, 6) = StringaStati
                                 End If
@@ -375,7 +375,7 @@ Partial Public Class frmMain
                         If Carattere > 1 Then ' forziamo una stone
                             Carattere = 1
                             Dirittura = Math.Min(1, Dirittura)
-                            W1 = W1 Or I_PietraInserita
+                            AvvisiMossa = AvvisiMossa Or I_PietraInserita
                         End If
                         ' Two black stones are accepted at once only when handicap 2 is selected.
                         ' Otherwise only the first is kept.
@@ -396,11 +396,11 @@ Partial Public Class frmMain
                                 If InStr(CoordinateHoshi(), ChrW(AscW("a") + Colonna) & ChrW(AscW("a") + YY)) <= 0 Then H.InHoshi = False
                                 ' The last two arguments are True only for the final black stone,
                                 ' and only when no white candidate is present.
-                                MossaOK(New Point(Colonna, YY), 1, Novero > 1, W1, True, Novero = Dirittura And Carattere = 0, Novero = Dirittura And Carattere = 0)
-                                ' 2147482751 clears the values 128, 256 and 512 and the sign bit.
+                                MossaOK(New Point(Colonna, YY), 1, Novero > 1, AvvisiMossa, True, Novero = Dirittura And Carattere = 0, Novero = Dirittura And Carattere = 0)
+                                ' The mask clears the values 128, 256 and 512 and the sign bit.
                                 ' Flags in those bits therefore reach only the first MossaOK of
                                 ' this loop.
-                                W1 = W1 And 2147482751
+                                AvvisiMossa = AvvisiMossa And (I_MascheraTotale And Not I_MascheraSuperFunzione)
                             Next
                         End If
                         ' A white candidate seen after at least one handicap stone closes the
@@ -410,12 +410,12 @@ Partial Public Class frmMain
                             ' Reads the first white slot: characters 5-6 are X and 8-9 are Y.
                             Riga = Mid(StatoProvv, 5, 2)
                             Colonna = Mid(StatoProvv, 8, 2)
-                            If (Partita.Avvisi(0) And I_PietraInserita) = I_PietraInserita Then W1 = W1 Or I_PietraInserita
-                            MossaOK(New Point(Riga, Colonna), -1, False, W1, True, True, True)
+                            If (Partita.Avvisi(0) And I_PietraInserita) = I_PietraInserita Then AvvisiMossa = AvvisiMossa Or I_PietraInserita
+                            MossaOK(New Point(Riga, Colonna), -1, False, AvvisiMossa, True, True, True)
 
                             H = HandicapDaLista(True)
                             HandicapSet(H)
-                            Fase = 3
+                            Fase = F_RicercaPietre
                         End If
 
                         DisegnaMiniGoban(Math.Max(Numero - 1, 0), -1, -1, True)
@@ -449,7 +449,7 @@ Partial Public Class frmMain
                     SemaforoMain = 1
                     ' fine sincronizzazione
 
-                Case 3
+                Case F_RicercaPietre
                     GobanGrigio = False
 
                     If Not bgwSuperFunzione.IsBusy Then bgwSuperFunzione.RunWorkerAsync()
@@ -461,11 +461,11 @@ Partial Public Class frmMain
                         BarraDiStato(D("Looking for player's moves.", -1), False, False)
                         RicostruzionePosizioneELista(False)
                         Consecut += 1
-                        If IndicePrimaBianca() < 0 And Fase >= 3 Then
+                        If IndicePrimaBianca() < 0 And Fase >= F_RicercaPietre Then
                             ' If the removal left no white stone, the handicap is recomputed and
                             ' stone search starts again in phase 2.
                             H = HandicapDaLista(False) ' persa la bianca: sono al caso 0-0-00-00-00-00-00-00-00...
-                            Fase = 2
+                            Fase = F_AttesaPrimaBianca
                         End If
                     End If
 
@@ -498,9 +498,9 @@ Partial Public Class frmMain
                                     BarraDiStato(D("Looking for player's moves.", -1), False, False)
                                     RicostruzionePosizioneELista(False)
                                     Consecut += 1
-                                    If IndicePrimaBianca() < 0 And Fase >= 3 Then
+                                    If IndicePrimaBianca() < 0 And Fase >= F_RicercaPietre Then
                                         H = HandicapDaLista(False) ' persa la bianca: sono al caso 0-0-00-00-00-00-00-00-00...
-                                        Fase = 2
+                                        Fase = F_AttesaPrimaBianca
                                     End If
                                 Else
                                     Riga = IndiceUltimaGiocata(IncrocioSup)
@@ -524,7 +524,7 @@ Partial Public Class frmMain
                                 End If
 
                             Case 99
-                                Dim VKT As String = SaveVK(OldStoneX)
+                                Dim VKT As String = SaveVK(Esistente)
                                 ' Results starting with a space, and duplicates, are not added.
                                 If Not VKT.StartsWith(" ") AndAlso Not VKTerminali.Contains(VKT) Then
                                     VKTerminali.Add(VKT)
@@ -554,8 +554,8 @@ Partial Public Class frmMain
                         Incrocio(1).X = Mid(StatoMosse, 3, 2)
                         Incrocio(1).Y = Mid(StatoMosse, 6, 2)
                         Incrocio(2).X = Mid(StatoMosse, 9, 2)
-                        Incrocio(2).Y = Mid(StatoMosse, H_OrdineVerticiSballato, 2)
-                        Incrocio(3).X = Mid(StatoMosse, H_PochiCentriTrovati, 2)
+                        Incrocio(2).Y = Mid(StatoMosse, 12, 2)
+                        Incrocio(3).X = Mid(StatoMosse, 15, 2)
                         Incrocio(3).Y = Mid(StatoMosse, 18, 2)
                         Incrocio(4).X = Mid(StatoMosse, 21, 2)
                         Incrocio(4).Y = Mid(StatoMosse, 24, 2)
@@ -580,37 +580,37 @@ Partial Public Class frmMain
 
                                     If ColoreMossa(NumeroMossa(lstMosse.Rows.Count - 1)) = D("W", -1) Then ' al prossimo giro la nera lo sposterà: non lo annota però il traslocatore perchè ha catturato, ma lo lasciamo proseguire
                                         MossaOK(Incrocio(1), 0, False, 0, True, False, False)
-                                        MossaOK(Incrocio(2), 0, True, 16, True, False, False)
+                                        MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, False, False)
                                     Else
                                         ' PrimoTime decides which of two points was seen first.
                                         ' That fixes the order of the moves written. Value 16 goes
                                         ' with the stones the comments call relocated.
                                         If PrimoTime(Incrocio(2).X, Incrocio(2).Y) < PrimoTime(Incrocio(4).X, Incrocio(4).Y) Then
-                                            MossaOK(Incrocio(2), 0, False, 16, True, False, False)
+                                            MossaOK(Incrocio(2), 0, False, I_SequenzaDaVerificare, True, False, False)
                                             MossaOK(Incrocio(1), 0, True, 0, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
-                                            MossaOK(Incrocio(4), 0, False, 16, True, False, False)
+                                            MossaOK(Incrocio(4), 0, False, I_SequenzaDaVerificare, True, False, False)
                                             MossaOK(Incrocio(1), 0, True, 0, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     End If
                                 Else
                                     'Trovati: P,Nero da una: stabiliamo chi è il traslocato
                                     If ColoreMossa(NumeroMossa(lstMosse.Rows.Count - 1)) = D("W", -1) Then
                                         If PrimoTime(Incrocio(1).X, Incrocio(1).Y) < PrimoTime(Incrocio(3).X, Incrocio(3).Y) Then
-                                            MossaOK(Incrocio(1), 0, False, 16, True, False, False)
+                                            MossaOK(Incrocio(1), 0, False, I_SequenzaDaVerificare, True, False, False)
                                             MossaOK(Incrocio(2), 0, True, 0, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
                                             ' far finta, sia la pietra 3 bianca, sia la nera si è spostata di 1, quando ha beccato una pietra due
-                                            MossaOK(Incrocio(3), 0, False, 16, True, False, False)
+                                            MossaOK(Incrocio(3), 0, False, I_SequenzaDaVerificare, True, False, False)
                                             MossaOK(Incrocio(2), 0, True, 0, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     Else
                                         MossaOK(Incrocio(2), 0, False, 0, True, False, False)
-                                        MossaOK(Incrocio(1), 0, True, 16, True, False, False)
+                                        MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, False, False)
                                     End If
                                 End If
                             Case 4
@@ -619,31 +619,31 @@ Partial Public Class frmMain
                                         'ph1 o ph3 bianche traslocate
                                         If PrimoTime(Incrocio(2).X, Incrocio(2).Y) < PrimoTime(Incrocio(4).X, Incrocio(4).Y) Then
                                             'ph2 o ph4 nere traslocate
-                                            MossaOK(Incrocio(1), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(1), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
                                             'ph4 nera traslocata
-                                            MossaOK(Incrocio(1), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(1), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     Else
                                         'ph3 bianca traslocata
                                         If PrimoTime(Incrocio(2).X, Incrocio(2).Y) < PrimoTime(Incrocio(4).X, Incrocio(4).Y) Then
                                             'ph2 o ph4 nere traslocate
-                                            MossaOK(Incrocio(3), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(3), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
                                             'ph4 nera traslocata
-                                            MossaOK(Incrocio(3), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(3), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     End If
                                 Else
@@ -651,41 +651,40 @@ Partial Public Class frmMain
                                         'ph2 o ph4 nere traslocate
                                         If PrimoTime(Incrocio(1).X, Incrocio(1).Y) < PrimoTime(Incrocio(3).X, Incrocio(3).Y) Then
                                             'ph1 o ph3 bianche traslocate
-                                            MossaOK(Incrocio(2), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(2), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
                                             'ph3 bianca traslocata
-                                            MossaOK(Incrocio(2), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(4), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(2), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(4), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     Else
                                         'ph4 nera traslocata
                                         If PrimoTime(Incrocio(1).X, Incrocio(1).Y) < PrimoTime(Incrocio(3).X, Incrocio(3).Y) Then
                                             'ph1 o ph3 bianche traslocate
-                                            MossaOK(Incrocio(4), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(4), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
                                             'ph3 bianca traslocata
-                                            MossaOK(Incrocio(4), 0, False, 16, True, False, False)
-                                            MossaOK(Incrocio(3), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, False, False)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, True, True)
+                                            MossaOK(Incrocio(4), 0, False, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(3), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, False, False)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
                                     End If
                                 End If
                             Case 5
-                                Dim CoordX As String = Strings.Right(lstMosse(1, lstMosse.Rows.Count - 2).Value.ToString, 3)
-                                Dim CoordY As Point = Go2XY(CoordX)
-                                If CheckVuoto(CoordY) And (Partita.Avvisi(lstMosse.Rows.Count - 2) And I_MossaAffidabile) <> I_MossaAffidabile Then
+                                Dim PuntoMossa As Point = Go2XY(Strings.Right(lstMosse(1, lstMosse.Rows.Count - 2).Value.ToString, 3))
+                                If CheckVuoto(PuntoMossa) And (Partita.Avvisi(lstMosse.Rows.Count - 2) And I_MossaAffidabile) <> I_MossaAffidabile Then
                                     'errore di analisi: cancelliamo l'ultima mossa
                                     Numero = Math.Max(Numero - 1, 0)
-                                    Partita.Posizione(CoordY.X, CoordY.Y, Numero) = 0
+                                    Partita.Posizione(PuntoMossa.X, PuntoMossa.Y, Numero) = 0
                                     lstMosse.RowCount -= 1
                                     If ColoreMossa(NumeroMossa(lstMosse.Rows.Count - 1)) = D("W", -1) Then
                                         MossaOK(Incrocio(1), 0, False, 0, True, True, True)
@@ -703,11 +702,11 @@ Partial Public Class frmMain
                                         End If
                                     ElseIf (Numero > (DG * DG) * 0.5) Then
                                         If ColoreMossa(NumeroMossa(lstMosse.Rows.Count - 1)) = D("W", -1) Then
-                                            MossaOK(Passo, 0, False, 8, True, True, True)
-                                            MossaOK(Incrocio(2), 0, True, 16, True, True, True)
+                                            MossaOK(Passo, 0, False, I_PassoDaVerificare, True, True, True)
+                                            MossaOK(Incrocio(2), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         Else
-                                            MossaOK(Passo, 0, False, 8, True, True, True)
-                                            MossaOK(Incrocio(1), 0, True, 16, True, True, True)
+                                            MossaOK(Passo, 0, False, I_PassoDaVerificare, True, True, True)
+                                            MossaOK(Incrocio(1), 0, True, I_SequenzaDaVerificare, True, True, True)
                                         End If
 
                                     End If
@@ -722,7 +721,7 @@ Partial Public Class frmMain
                                     ElseIf Catturate.Contains(Incrocio(3)) And Not Catturate.Contains(Incrocio(1)) Then
                                         MossaOK(Incrocio(1), 0, False, 0, True, True, True)
                                     ElseIf Not Catturate.Contains(Incrocio(1)) And Not Catturate.Contains(Incrocio(3)) Then
-                                        MossaOK(Incrocio(1), 0, False, 16, True, True, True)
+                                        MossaOK(Incrocio(1), 0, False, I_SequenzaDaVerificare, True, True, True)
                                     End If
                                 End If
                                 If ColoreMossa(NumeroMossa(lstMosse.Rows.Count - 1)) = D("B", -1) And Incrocio(2).X <> 99 Then
@@ -731,7 +730,7 @@ Partial Public Class frmMain
                                     ElseIf Catturate.Contains(Incrocio(4)) And Not Catturate.Contains(Incrocio(2)) Then
                                         MossaOK(Incrocio(2), 0, False, 0, True, True, True)
                                     ElseIf Not Catturate.Contains(Incrocio(2)) And Not Catturate.Contains(Incrocio(4)) Then
-                                        MossaOK(Incrocio(2), 0, False, 16, True, True, True)
+                                        MossaOK(Incrocio(2), 0, False, I_SequenzaDaVerificare, True, True, True)
                                     End If
                                 End If
 
@@ -793,19 +792,19 @@ Partial Public Class frmMain
                 If Analisi >= 0 Then
                     cmdElabora.Enabled = True
                     cmdElabora.ImageKey = "cmdPlay.png"
-                    cmdCreate.Enabled = (Fase > 2)
+                    cmdCreate.Enabled = (Fase > F_AttesaPrimaBianca)
                     If Not chkMostraFotogramma.Checked Then
                         picFrame.Image = FileAttuale.ToBitmap()
                         picEquazione.Visible = False
                     End If
                     DisegnaDecorazioniGoban(True, True, FontStyle.Bold, -1, False)
-                    Status = 2
+                    Status = S_Pause
                     lstMosse.Select()
                 Else
                     ' With Analisi below 0, Semaforo goes back to 1, but the timer stays off.
                     Semaforo = 1
                 End If
-                If Analisi = 0 Then
+                If Analisi = A_File Then
                     Enabler(True, False, False)
                 Else
                     Enabler(False, False, True)

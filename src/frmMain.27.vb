@@ -13,12 +13,6 @@ Imports VideoKifu.My.Resources
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    'Area troppo grande
-
-    'Dichiarazioni
-    '-------------------------------------
-
-    'Richiesto da Progettazione Windows Form
 
     Private Sub tmrVKTV_Tick(sender As Object, e As EventArgs) Handles tmrVKTV.Tick
         ' Disabled first so each enable of the timer starts VKTVstarter once. That routine runs
@@ -89,7 +83,7 @@ Partial Public Class frmMain
 
     Private Sub trbMosse_ValueChanged(ByVal sender As Object,
                                       ByVal e As EventArgs) Handles trbMosse.ValueChanged
-        If Analisi = 0 Then
+        If Analisi = A_File Then
             ' The placeholders ### and #T# are replaced after D returns, so both must survive in
             ' its result.
             tipInfo.SetToolTip(trbMosse, D("Frame ### (out of #T#)", -1).Replace("###", Format(trbMosse.Value)).Replace("#T#", Format(trbMosse.Maximum)))
@@ -509,9 +503,8 @@ Partial Public Class frmMain
         End If
 
         If txtRaggio.Focused Or IsNothing(e) Then
-            ' H_AreaTroppoGrande is 10 here and turns the radius into tenths (2.5 gives 25).
-            ' Changing that constant changes this mapping too.
-            Fattore = Max(1, Min(CInt(H_AreaTroppoGrande * Val(txtRaggio.Text.Replace(",", "."))), 100))
+            ' The radius is turned into tenths (2.5 gives 25).
+            Fattore = Max(1, Min(CInt(10 * Val(txtRaggio.Text.Replace(",", "."))), 100))
             ' Integer division is the inverse of the scroll formula: tenths 1..100 map back onto
             ' 0..Maximum.
             Valore = Max(trbRaggio.Minimum, Min((Fattore - 1) * trbRaggio.Maximum \ 99, trbRaggio.Maximum))

@@ -159,9 +159,9 @@ Partial Public Class frmMain
                     strResponse = System.Text.Encoding.UTF8.GetString(bJSON.Array).Replace(vbNullChar, "")
                     If strResponse.Contains("notification") Then   '[notification,...
                         ' Mid ends one character before the end, dropping the closing bracket: for
-                        ' length 100 it returns positions H_QuadrilateroCasualeNonTrovato through
+                        ' length 100 it returns positions 17 through
                         ' 99.
-                        strResponse = Mid(strResponse, H_QuadrilateroCasualeNonTrovato, Len(strResponse) - H_QuadrilateroCasualeNonTrovato)  '{type: gameEnded, ...
+                        strResponse = Mid(strResponse, 17, Len(strResponse) - 17)  '{type: gameEnded, ...
                         If OGSGetJsonField("type", strResponse, "String") = "gameEnded" Then 'purtroppo OGS lo manda 2 volte
                             ' The game_id match skips a gameEnded that belongs to a different
                             ' game.

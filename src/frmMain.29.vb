@@ -19,7 +19,7 @@ Partial Public Class frmMain
         Dim bufferSegment As New ArraySegment(Of Byte)(buffer)
         Dim CounterMaxTimeout As Long
         Dim JsonMessage As String
-        Dim bytes1 As Byte()
+        Dim JsonBytes As Byte()
 
         Try
             If IsBlack Then
@@ -41,14 +41,14 @@ Partial Public Class frmMain
             JsonMessage = "[""authenticate"",{""jwt"":""" + VKTV.OGSWhiteJWT + """}]"
         End If
 
-        bytes1 = Encoding.UTF8.GetBytes(JsonMessage)
+        JsonBytes = Encoding.UTF8.GetBytes(JsonMessage)
         'Supplied information on https://github.com/online-go/OGS-api/blob/master/docs/SOCKET_API.md
 
         Try
             If IsBlack Then
-                Await WSClientBlack.SendAsync(New ArraySegment(Of Byte)(bytes1), WebSocketMessageType.Text, True, CancelToken.Token)
+                Await WSClientBlack.SendAsync(New ArraySegment(Of Byte)(JsonBytes), WebSocketMessageType.Text, True, CancelToken.Token)
             Else
-                Await WSClientWhite.SendAsync(New ArraySegment(Of Byte)(bytes1), WebSocketMessageType.Text, True, CancelToken.Token)
+                Await WSClientWhite.SendAsync(New ArraySegment(Of Byte)(JsonBytes), WebSocketMessageType.Text, True, CancelToken.Token)
             End If
 
             'Wait for the game to start.
@@ -84,14 +84,14 @@ Partial Public Class frmMain
         JsonMessage = "[""game/connect"",{""game_id"":" + VKTV.OGSGameID + "}]"
         ' game_id is inserted unquoted, so OGSGameID must be purely numeric for the JSON to stay
         ' valid.
-        bytes1 = Encoding.UTF8.GetBytes(JsonMessage)
+        JsonBytes = Encoding.UTF8.GetBytes(JsonMessage)
 
         ' Errors here are swallowed, and the result is only whether "gamedata" arrived.
         Try
             If IsBlack Then
-                Await WSClientBlack.SendAsync(New ArraySegment(Of Byte)(bytes1), WebSocketMessageType.Text, True, CancelToken.Token)
+                Await WSClientBlack.SendAsync(New ArraySegment(Of Byte)(JsonBytes), WebSocketMessageType.Text, True, CancelToken.Token)
             Else
-                Await WSClientWhite.SendAsync(New ArraySegment(Of Byte)(bytes1), WebSocketMessageType.Text, True, CancelToken.Token)
+                Await WSClientWhite.SendAsync(New ArraySegment(Of Byte)(JsonBytes), WebSocketMessageType.Text, True, CancelToken.Token)
             End If
 
             '------------------------------

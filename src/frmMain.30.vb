@@ -9,13 +9,12 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Async Function OGSMove(Move As String, IsBlack As Boolean) As Task(Of Boolean)
-        ' The upper bound is 131072, so the buffer holds 131073 bytes.
         Dim WSRcvBuffer = New Byte(131072) {}
         Dim CancellationTokenSource = New System.Threading.CancellationTokenSource(VKTV.OGSTimeout)
         Dim Found = False
         Dim WSRcvSegment = New System.ArraySegment(Of Byte)(WSRcvBuffer)
         Dim WSMessage As String
-        Dim StartTime As Long
+        Dim Deadline As Long
 
         Dim CommandString = "[""game/move"",{""game_id"":" & VKTV.OGSGameID & ",""move"":""" & Move.ToLowerInvariant & """}]"
         Dim CommandBuffer = CType(System.Text.Encoding.UTF8.GetBytes(CommandString), System.Byte())
@@ -27,10 +26,9 @@ Partial Public Class frmMain
             Else
                 Await WSClientWhite.SendAsync(New System.ArraySegment(Of Byte)(CommandBuffer), System.Net.WebSockets.WebSocketMessageType.Text, True, CancellationTokenSource.Token)
             End If
-            Dim TimeoutDate As DateTime = DateTime.Now
             ' Deadline in milliseconds, using the same OGSTimeout as the token.
-            StartTime = TimeoutDate.Ticks \ TimeSpan.TicksPerMillisecond + VKTV.OGSTimeout
-            While Not Found AndAlso (DateTime.Now.Ticks \ TimeSpan.TicksPerMillisecond < StartTime)
+            Deadline = DateTime.Now.Ticks \ TimeSpan.TicksPerMillisecond + VKTV.OGSTimeout
+            While Not Found AndAlso (DateTime.Now.Ticks \ TimeSpan.TicksPerMillisecond < Deadline)
                 ' The whole array is decoded below, so bytes left over from a longer earlier
                 ' message would otherwise mix into this one.
                 Array.Clear(WSRcvBuffer, 0, WSRcvBuffer.Length)

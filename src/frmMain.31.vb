@@ -10,10 +10,10 @@ Partial Public Class frmMain
 
         OGSIsBusy = True
 
-        Dim SGF As String = ""
+        Dim EsitoSfida As String = ""
 
         If VKTV.OGSGameID = "" Then
-            SGF = Await OGSChallenge()
+            EsitoSfida = Await OGSChallenge()
         End If
 
         ' Still no game ID after the challenge: report the error and stop this tick.
@@ -21,7 +21,7 @@ Partial Public Class frmMain
             Dim TempoTrascorso As String
             ' The timestamp is the video position when Analisi is 0, otherwise the time elapsed
             ' since InizioAnalisi.
-            If Analisi = 0 Then
+            If Analisi = A_File Then
                 TempoTrascorso = FormattaTempo(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.PosMsec) / 1000, False, False)
             Else
                 TempoTrascorso = FormattaTempo(Now.Subtract(InizioAnalisi).TotalSeconds, False, False)
@@ -42,7 +42,7 @@ Partial Public Class frmMain
         End If
         Dim CurrentSGF As String = OGSConvertSGF(OGSList2SGF())
         ' With Status 4 and no moves recognised, the server game is left as it is.
-        If Status = 4 And CurrentSGF = "" Then CurrentSGF = LastSGF
+        If Status = S_End And CurrentSGF = "" Then CurrentSGF = LastSGF
 
         Dim i As Integer
         Dim Finito As Boolean = True
@@ -119,7 +119,7 @@ Partial Public Class frmMain
 
         If Not Finito Then
             Dim TempoTrascorso As String
-            If Analisi = 0 Then
+            If Analisi = A_File Then
                 TempoTrascorso = FormattaTempo(CaptureZ.GetCaptureProperty(Emgu.CV.CvEnum.CapProp.PosMsec) / 1000, False, False)
             Else
                 TempoTrascorso = FormattaTempo(Now.Subtract(InizioAnalisi).TotalSeconds, False, False)
@@ -131,12 +131,12 @@ Partial Public Class frmMain
     End Sub
 
     Private Async Function OGSUndo(Command As String, move_number As String, IsBlack As Boolean) As Task(Of Boolean)
-        Dim sendBuffer As Byte() = New Byte(0 To 131072) {}
+        Dim receiveBuffer As Byte() = New Byte(0 To 131072) {}
         Dim undoStr As String = "[""game/undo/" & Command & """,{""game_id"":" & VKTV.OGSGameID & ",""move_number"":" & move_number & "}]"
         Dim undoBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(undoStr)
 
         Dim TokenT As New CancellationTokenSource(VKTV.OGSTimeout)
-        Dim Response As New ArraySegment(Of Byte)(sendBuffer)
+        Dim Response As New ArraySegment(Of Byte)(receiveBuffer)
         Dim FineT As Long
 
         Dim Undo As Boolean = False
@@ -160,18 +160,18 @@ Partial Public Class frmMain
 
                 ' The whole buffer is decoded with nulls stripped, so bytes left from a longer
                 ' earlier message must be cleared first.
-                Array.Clear(sendBuffer, 0, sendBuffer.Length)
+                Array.Clear(receiveBuffer, 0, receiveBuffer.Length)
                 If IsBlack Then
                     Await WSClientBlack.ReceiveAsync(Response, TokenT.Token)
                 Else
                     Await WSClientWhite.ReceiveAsync(Response, TokenT.Token)
                 End If
 
-                Dim FirstMove As String = System.Text.Encoding.UTF8.GetString(Response.Array).Replace(vbNullChar, "")
+                Dim WSMessage As String = System.Text.Encoding.UTF8.GetString(Response.Array).Replace(vbNullChar, "")
                 ' The reply must echo the command in past tense with the same move number, e.g.
                 ' "request" expects "undo_requested"; other messages on the socket are read and
                 ' ignored until the deadline.
-                If FirstMove = "[""game/" & VKTV.OGSGameID & "/undo_" & Command & "ed""," & move_number & "]" Then
+                If WSMessage = "[""game/" & VKTV.OGSGameID & "/undo_" & Command & "ed""," & move_number & "]" Then
                     Undo = True
                 End If
                 Application.DoEvents()
